@@ -1,0 +1,6 @@
+Imports System.Data.SqlClient
+Imports System.Web
+
+Public Class INI___OBSOLETE
+
+End Class

@@ -1,0 +1,213 @@
+Public Class PDFdevConstructors
+    Public Class XLayout
+
+        ''' <summary>
+        ''' Page size in millimetres; the defaults 210 x 297 are A4. These settings are Shared,
+        ''' so every call reads the values set last.
+        ''' </summary>
+        Public Class Dimensions
+            Public Shared Property PageWidth As Integer = 210
+            Public Shared Property PageHeight As Integer = 297
+            Public Class Margin
+                Public Shared Property Top As Integer = 10
+                Public Shared Property Bottom As Integer = 10
+                Public Shared Property Left As Integer = 15
+                Public Shared Property Right As Integer = 10
+            End Class
+
+        End Class
+
+        Public Class CSS
+            Public Shared Property Content As String = ""
+        End Class
+
+        Public Class Content
+            Public Shared Property Content As String = "&nbsp;"
+            Public Shared Property AddBlankPageForDuplex As Boolean = False
+        End Class
+
+        Public Class Header
+            Public Shared Property Show As Boolean = True
+            Public Shared Property ShowOnEveryPage As Boolean = False
+            Public Shared Property Content As String = "&nbsp;"
+            Public Shared Property Height As Integer = 75
+        End Class
+
+        Public Class Footer
+            Public Shared Property Show As Boolean = True
+            Public Shared Property ShowOnEveryPage As Boolean = False
+            Public Shared Property Content As String = "&nbsp;"
+            Public Shared Property Height As Integer = 20
+        End Class
+
+        Public Class Watermark
+            Public Shared Property Show As Boolean = False
+            Public Shared Property Content As String = ""
+        End Class
+
+    End Class
+End Class
+
+Public Class PDFdev
+    Public Shared Function PrintPDF(ByVal layout As PDFdevConstructors.XLayout) As Byte()
+        Dim ft As String, fh As String, ctrBox As String, ctr As String
+        Dim g As Integer, c As Integer
+
+        ' Each array holds left, bottom, right and top, the order the rect strings below are
+        ' written in.
+        Dim area(3) As String, content(3) As String, footer(3) As String, header(3) As String, media(3) As String
+
+        media(0) = Converts.MilimeterToDidot(0)
+        media(1) = Converts.MilimeterToDidot(0)
+        media(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth)
+        media(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight)
+
+        content(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        ' With the defaults this is 297 - 15 - 75 = 207 mm.
+        content(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Left - PDFdevConstructors.XLayout.Header.Height)
+        content(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        content(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
+
+        area(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        ' With the defaults the bottom is 10 + 20 = 30 mm and the top is 297 - 10 - 75 = 212
+        ' mm.
+        area(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+        area(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        area(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
+
+        footer(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        footer(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+        footer(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        ' With the defaults this rect runs from 30 mm to 287 mm. It holds the content on the
+        ' first page.
+        footer(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
+
+        header(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        header(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom)
+        header(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        ' With the defaults this band runs from 10 mm to 30 mm. It holds the content on every
+        ' chained page.
+        header(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+
+        ' The MediaBox string uses commas, while the rect strings use spaces.
+        Dim pureMedia = String.Format("{0},{1},{2},{3}", media)
+        fh = String.Format("{0} {1} {2} {3}", content)
+        ft = String.Format("{0} {1} {2} {3}", area)
+        ctrBox = String.Format("{0} {1} {2} {3}", footer)
+        ctr = String.Format("{0} {1} {2} {3}", header)
+
+        Dim dc As New WebSupergoo.ABCpdf9.Doc()
+        g = 0
+        Dim pagesBefore As Integer = 0
+        c = 0
+        dc.MediaBox.String = pureMedia
+
+        dc.Rect.String = ctrBox
+        ' The second argument is True, so the HTML is paged, and the returned ID can be
+        ' chained onto further pages.
+        g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Content.Content, True, 0, True)
+        ' Each new page needs its rect set before the chain is continued onto it.
+        Do While dc.Chainable(g)
+            dc.Page = dc.AddPage()
+            dc.Rect.String = ctr
+            g = dc.AddImageToChain(g)
+        Loop
+
+        For c = 1 To dc.PageCount
+            dc.PageNumber = c
+            dc.Flatten()
+        Next
+
+        ' The count is taken before any duplex page is added. The header, footer and watermark
+        ' loops stop here, so the blank page stays empty.
+        pagesBefore = dc.PageCount
+
+        If PDFdevConstructors.XLayout.Content.AddBlankPageForDuplex Then
+            ' An odd count gets one extra page to make it even, for example 3 pages become 4.
+            Dim lastPage As Boolean = pagesBefore Mod 2 = 1
+            If lastPage Then
+                dc.Page = dc.AddPage()
+            End If
+        End If
+
+        If PDFdevConstructors.XLayout.Header.Show Then
+            dc.Rect.String = fh
+            If PDFdevConstructors.XLayout.Header.ShowOnEveryPage Then
+                For c = 1 To pagesBefore
+                    dc.PageNumber = c
+                    g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
+                Next
+
+                ' Flattening covers the duplex page too, since this loop runs to PageCount.
+                For c = 1 To dc.PageCount
+                    dc.PageNumber = c
+                    dc.Flatten()
+                Next
+
+            Else
+                dc.PageNumber = 1
+                g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
+                dc.Flatten()
+            End If
+        End If
+
+        If PDFdevConstructors.XLayout.Footer.Show Then
+            If PDFdevConstructors.XLayout.Footer.ShowOnEveryPage Then
+                ' Only this branch sets the footer rect. The first-page-only branch draws into
+                ' whichever rect was set last.
+                dc.Rect.String = ft
+                For c = 1 To pagesBefore
+                    dc.PageNumber = c
+                    ' Unlike the content and header, the footer HTML is added without the CSS
+                    ' prefix.
+                    g = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
+                Next
+
+                For c = 1 To dc.PageCount
+                    dc.PageNumber = c
+                    dc.Flatten()
+                Next
+
+            Else
+                dc.PageNumber = 1
+                g = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
+                dc.Flatten()
+            End If
+        End If
+
+        If PDFdevConstructors.XLayout.Watermark.Show Then
+            dc.Color.String = "210 0 0"
+            ' An alpha of 128 out of 255 draws the watermark at about half opacity.
+            dc.Color.Alpha = 128
+            dc.TextStyle.Justification = 0.5
+            dc.TextStyle.Bold = True
+            dc.TextStyle.Size = 52
+            dc.Font = dc.AddFont("Verdana")
+            dc.Rect.String = pureMedia
+            ' The rotation is about the page origin at the bottom left. The move then shifts
+            ' the full-page rect back toward the visible area.
+            dc.Transform.Rotate(-30, 0, 0)
+            dc.Rect.Move(-200, -280)
+            For c = 1 To pagesBefore
+                dc.PageNumber = c
+                dc.AddText(PDFdevConstructors.XLayout.Watermark.Content)
+            Next
+        End If
+
+        Return dc.GetData()
+    End Function
+
+    ''' <summary>
+    ''' Documents are appended in list order. Every element must be a Byte(), because any other
+    ''' type fails the cast in the loop.
+    ''' </summary>
+    Public Shared Function CollectivePDFs(ByVal pdfs As ArrayList) As Byte()
+        Dim ps As New WebSupergoo.ABCpdf9.Doc
+        For Each pdf As Byte() In pdfs
+            Dim fp As New WebSupergoo.ABCpdf9.Doc
+            fp.Read(pdf)
+            ps.Append(fp)
+        Next
+        Return ps.GetData()
+    End Function
+End Class

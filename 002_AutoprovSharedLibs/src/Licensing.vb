@@ -36,15 +36,15 @@ Public Class CustomerLicenseCodes
 
             ' Every request uses the same steps: serialize with the salt key, then POST with the
             ' same timeout.
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
             ' The status text is not checked here. The result depends only on what came back in
             ' resp.
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
-            Return BrileVia.Helpers.HelpersBrileVia.Data.DeserializeList(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
+            Return HelpersBrileVia.Data.DeserializeList(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
         End Function
 
         ''' <summary>
@@ -60,13 +60,13 @@ Public Class CustomerLicenseCodes
             req.CustomerGUID = customerGUID
             req.LicenseKey = licenseKey
 
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
-            Return BrileVia.Helpers.HelpersBrileVia.Data.DeserializeList(Of Structures.LicenseCodesPhoneID)(resp, True, Consts.Security.RequestSaltKey)
+            Return HelpersBrileVia.Data.DeserializeList(Of Structures.LicenseCodesPhoneID)(resp, True, Consts.Security.RequestSaltKey)
         End Function
 
         ''' <summary>
@@ -82,13 +82,13 @@ Public Class CustomerLicenseCodes
             req.InvoiceGUID = invoiceGUID
             req.ArticleGUID = articleGUID
 
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
-            Return BrileVia.Helpers.HelpersBrileVia.Data.DeserializeObject(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
+            Return HelpersBrileVia.Data.DeserializeObject(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
         End Function
 
     End Class
@@ -128,13 +128,13 @@ Public Class CustomerLicenseCodes
             req.Lastname = lastname
             req.Company = company
 
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
-            Return BrileVia.Helpers.HelpersBrileVia.Data.DeserializeObject(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
+            Return HelpersBrileVia.Data.DeserializeObject(Of Structures.LicenseCode)(resp, True, Consts.Security.RequestSaltKey)
         End Function
 
         ''' <summary>
@@ -153,11 +153,11 @@ Public Class CustomerLicenseCodes
             req.LicenseDate = newLicenseDate
             req.Quantity = newQuantity
 
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
             ' Success means the POST left respStatus empty. The response body is not read.
             Return (respStatus = "")
@@ -172,11 +172,11 @@ Public Class CustomerLicenseCodes
             req.CustomerGUID = customerGUID
             req.PhoneIdGUID = phoneIdGUID
 
-            Dim reqBytes As Byte() = BrileVia.Helpers.HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
+            Dim reqBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of Structures.Licensing.Request)(req, True, Consts.Security.RequestSaltKey)
 
             Dim resp As Byte() = Nothing
             Dim respStatus As String = ""
-            BrileVia.Helpers.HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
+            HelpersBrileVia.HTTP.RequestPostFromURL(serviceURI, reqBytes, 120, resp, respStatus)
 
             ' Same rule as UpdateLicenseKey: an empty status counts as success.
             Return (respStatus = "")

@@ -73,6 +73,8 @@ Public Module Enums
         RealSuperAdmin = 0
         SuperAdmin = 1
         Agent = 2
+        distributor = 3
+        partner = 4
         SupportTicketCustomer = 5
     End Enum
 
@@ -91,6 +93,7 @@ Public Module Enums
         phone
 
         gcmClientST
+        intNumber
     End Enum
 
     Public Enum GenderType

@@ -414,7 +414,7 @@ Public Class Data
 
     Public Shared Function GenericToXML(Of T As New)(ByVal obj As T, ByVal rootNode As String) As XmlDocument
         Dim result As XmlDocument = Nothing
-        Dim serializer As New Xml.Serialization.XmlSerializer(obj.GetType(), New XmlRootAttribute(rootNode))
+        Dim serializer As New System.Xml.Serialization.XmlSerializer(obj.GetType(), New XmlRootAttribute(rootNode))
         Using ms As New MemoryStream()
             serializer.Serialize(ms, obj)
             ms.Position = 0
@@ -434,7 +434,7 @@ Public Class Data
         Dim XR As XmlTextReader = Nothing
 
         Try
-            Dim serializer As New Xml.Serialization.XmlSerializer(GetType(T), New XmlRootAttribute(rootNode))
+            Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(T), New XmlRootAttribute(rootNode))
 
             SR = New StringReader(xml)
             XR = New XmlTextReader(SR)

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Drawing
 Imports System.Web.UI
 Imports System.Drawing.Imaging
-Imports Structures.UploadFile
+Imports HelpersBrileVia.Structures.UploadFile
 
 ''' <summary>
 ''' Static helpers that detect image types from file extensions and scale images down to fit a

@@ -197,7 +197,7 @@ Public Class SQL2
             File.Delete(IniConfigFilePath)
 
             Dim xtw As New XmlTextWriter(IniConfigFilePath, Encoding.UTF8)
-            xtw.Formatting = Formatting.Indented
+            xtw.Formatting = System.Xml.Formatting.Indented
             xtw.Indentation = 2
             xtw.WriteStartDocument(True)
             xtw.WriteStartElement(rootNodeName)

@@ -1,6 +1,11 @@
 Public Class Structures
 
     Public Class Agent
+        ''' <summary>Agent types below WebMasterRole (the super admins) hold every right.</summary>
+        Public Enum AgentTypes
+            WebMasterRole = Enums.AgentType.Agent
+        End Enum
+
         Public Property GUID As String
         Public Property AgentType As Enums.AgentType
         Public Property AgentLevel As Enums.AgentLevel

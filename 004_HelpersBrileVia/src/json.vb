@@ -14,7 +14,7 @@ Public Class json
         _response.Charset = "utf-8"
         _response.ContentType = "application/json; charset=utf-8"
 
-        _response.Write(JsonConvert.SerializeObject(obj, Formatting.None))
+        _response.Write(JsonConvert.SerializeObject(obj, Newtonsoft.Json.Formatting.None))
         ' Response.End throws ThreadAbortException, so no code after this call runs, and a
         ' surrounding Try/Catch sees that exception.
         _response.End()
@@ -35,7 +35,7 @@ Public Class json
         Dim _datetimeConverter = New IsoDateTimeConverter()
         _datetimeConverter.DateTimeFormat = datetimeFormat
 
-        _response.Write(JsonConvert.SerializeObject(obj, Formatting.None, _datetimeConverter))
+        _response.Write(JsonConvert.SerializeObject(obj, Newtonsoft.Json.Formatting.None, _datetimeConverter))
         _response.End()
     End Sub
 End Class

@@ -9,7 +9,7 @@ Public Class jsonp
         If callbackFunctionName Is Nothing OrElse Not Regex.IsMatch(callbackFunctionName, "^[A-Za-z_$][0-9A-Za-z_$]*(\.[A-Za-z_$][0-9A-Za-z_$]*)*$") Then
             Throw New ArgumentException("Invalid callback function name.", "callbackFunctionName")
         End If
-        Dim _data As String = String.Format("{0}({1})", callbackFunctionName, JsonConvert.SerializeObject(obj, Formatting.Indented))
+        Dim _data As String = String.Format("{0}({1})", callbackFunctionName, JsonConvert.SerializeObject(obj, Newtonsoft.Json.Formatting.Indented))
         Dim _response = HttpContext.Current.Response
 
         _response.Clear()

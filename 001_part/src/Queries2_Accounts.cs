@@ -62,5 +62,83 @@ public partial class Queries2
             dTable = SQL2.GetDataTable(sbFilter.ToString());
             return dTable;
         }
+        /// <summary>
+        /// Returns the scheme's accounts, of one group or (groupGUID "") of all groups, as the
+        /// table Accounts with the value/name table Polls. When deletedAccounts is true only
+        /// accounts that are not deleted are kept; alphaIndex filters the field that filter names.
+        /// An optional blank first row, with an empty GUID and an empty description, is added.
+        /// </summary>
+        public static DataSet getAccounts(string schemeGUID, string groupGUID, bool addEmptyRow, bool deletedAccounts,
+            string alphaIndex, Consts.Filter.Accounts filter)
+        {
+            StringBuilder sbFilter = new StringBuilder();
+            sbFilter.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID='{1}'", tableNameAccounts, EscapeSqlValue(schemeGUID));
+            if (groupGUID != "")
+                sbFilter.AppendFormat(" AND GroupGUID='{0}'", EscapeSqlValue(groupGUID));
+            if (deletedAccounts)
+                sbFilter.Append(" AND Deleted=0");
+            sbFilter.Append(AlphaIndexFilter(filter.ToString(), alphaIndex));
+            sbFilter.Append(" ORDER BY description");
+            DataTable dAccounts = SQL2.GetDataTable(sbFilter.ToString());
+            dAccounts.Columns.Add(new DataColumn("boolActive", typeof(bool)));
+            foreach (DataRow row in dAccounts.Rows)
+                row["boolActive"] = System.Convert.ToBoolean(row["active"]);
+            if (addEmptyRow)
+            {
+                DataRow newRow = dAccounts.NewRow();
+                newRow["GUID"] = "";
+                newRow["description"] = "";
+                newRow["Deleted"] = 0;
+                dAccounts.Rows.InsertAt(newRow, 0);
+            }
+            DataSet dSet = new DataSet();
+            dAccounts.TableName = "Accounts";
+            dSet.Tables.Add(dAccounts);
+            dSet.Tables.Add(EnumTable(typeof(Polls), "Polls"));
+            return dSet;
+        }
+        /// <summary>
+        /// Copies the credentials of each old account to the new account at the same index.
+        /// </summary>
+        public static bool DuplicateCredentials(ArrayList oldAccountGUIDs, ArrayList newAccountGUIDs)
+        {
+            ArrayList aCredentials = new ArrayList();
+            string filter = string.Format("AccountGUID IN ({0})", InList(oldAccountGUIDs));
+            foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableNameCredentials, filter).Rows)
+            {
+                ArrayList aParams = new ArrayList();
+                aParams.Add(new SQL2.FieldValue("AccountGUID", newAccountGUIDs[oldAccountGUIDs.IndexOf(row["AccountGUID"])]));
+                aParams.Add(new SQL2.FieldValue("CredentialsIndex", row["CredentialsIndex"]));
+                aParams.Add(new SQL2.FieldValue("DisplayName", row["DisplayName"]));
+                aParams.Add(new SQL2.FieldValue("Username", row["Username"]));
+                aParams.Add(new SQL2.FieldValue("AuthUsername", row["AuthUsername"]));
+                aParams.Add(new SQL2.FieldValue("Password", row["Password"]));
+                aCredentials.Add(aParams);
+            }
+            int savedRows = 0;
+            return aCredentials.Count == 0 || SQL2.SaveMultiRow(tableNameCredentials, aCredentials, "GUID", typeof(string), ref savedRows);
+        }
+        /// <summary>
+        /// Deletes the group's accounts and their credentials.
+        /// </summary>
+        public static bool RemoveAccounts_FromGroup(string groupGUID)
+        {
+            return RemoveAccounts("Queries.Accounts.RemoveAccounts_FromGroup()", "GroupGUID", groupGUID);
+        }
+        /// <summary>
+        /// Deletes the scheme's accounts and their credentials.
+        /// </summary>
+        public static bool RemoveAccounts_FromScheme(string schemeGUID)
+        {
+            return RemoveAccounts("Queries.Accounts.RemoveAccounts_FromScheme()", "SchemeGUID", schemeGUID);
+        }
+        private static bool RemoveAccounts(string callerFunction, string field, string value)
+        {
+            SQL2.CallerFunction = callerFunction;
+            StringBuilder sbFilter = new StringBuilder();
+            sbFilter.AppendFormat("AccountGUID IN (SELECT GUID FROM {0} WHERE {1}='{2}')", tableNameAccounts, field, EscapeSqlValue(value));
+            SQL2.DELETE_FROM_TABLE(tableNameCredentials, sbFilter);
+            return Common.DELETE_FROM_TABLE(callerFunction, dbTables.Accounts, value, field);
+        }
     }
 }

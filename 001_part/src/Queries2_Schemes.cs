@@ -26,6 +26,130 @@ public partial class Queries2
 
     public partial class Schemes
     {
+        public static string dbTable = DB.GetTableName(dbTables.Schemes);
+
+        /// <summary>
+        /// The grid's columns that are not in the table: links, buttons and the compiled version
+        /// are filled in by the page, the bool* ones are copies of the int flags.
+        /// </summary>
+        static string[] gridTextColumns = { "ShowParams", "ShowParamsEditor", "ShowAccounts", "ShowContacts", "ShowLogs",
+            "ShowBrandFiles", "ShowSetup", "ShowStats", "Force", "CompiledVersion",
+            "COMMAND_CopyGUID", "COMMAND_SendMessage", "COMMAND_Echo", "COMMAND_Duplicate" };
+        static string[] gridBoolColumns = { "boolActive", "boolDisablePoll", "boolPriorPoll", "boolACSActive",
+            "boolForceDisplayName", "boolForceUsername", "boolForceAuthUsername", "boolForcePassword" };
+
+        /// <summary>
+        /// Saves a scheme row keyed by GUID. Deleted is written only when saveDeleted is true;
+        /// otherwise the stored value is left as it is.
+        /// </summary>
+        public static bool Save(string schemeGUID, string description, int active, int isBrand, string phoneId,
+            int disablePoll, int pollTimer, int priorPoll, Polls pollIndex, int brandId, string setupTemplate,
+            int ACSActive, string ACSServer, int maxLicences, DateTime validUntil, int forceDisplayName,
+            int forceUsername, int forceAuthUsername, int forcePassword, fetchUrlSequence fetchUrlSequence,
+            int deleted, bool saveDeleted)
+        {
+            ArrayList aParams = new ArrayList();
+            aParams.Add(new SQL2.FieldValue("GUID", schemeGUID));
+            aParams.Add(new SQL2.FieldValue("Description", description));
+            aParams.Add(new SQL2.FieldValue("active", active));
+            aParams.Add(new SQL2.FieldValue("isBrand", isBrand));
+            aParams.Add(new SQL2.FieldValue("fetchUrlSequence", (int)fetchUrlSequence));
+            aParams.Add(new SQL2.FieldValue("phoneId", phoneId));
+            aParams.Add(new SQL2.FieldValue("disablePoll", disablePoll));
+            aParams.Add(new SQL2.FieldValue("priorPoll", priorPoll));
+            aParams.Add(new SQL2.FieldValue("pollTimer", pollTimer));
+            // The Polls enum is stored as its integer value.
+            aParams.Add(new SQL2.FieldValue("pollIndex", (int)pollIndex));
+            aParams.Add(new SQL2.FieldValue("brandId", brandId));
+            aParams.Add(new SQL2.FieldValue("setupTemplate", setupTemplate));
+            aParams.Add(new SQL2.FieldValue("ACSActive", ACSActive));
+            aParams.Add(new SQL2.FieldValue("ACSServer", ACSServer));
+            aParams.Add(new SQL2.FieldValue("maxLicences", maxLicences));
+            aParams.Add(new SQL2.FieldValue("validUntil", validUntil));
+            aParams.Add(new SQL2.FieldValue("forceDisplayName", forceDisplayName));
+            aParams.Add(new SQL2.FieldValue("forceUsername", forceUsername));
+            aParams.Add(new SQL2.FieldValue("forceAuthUsername", forceAuthUsername));
+            aParams.Add(new SQL2.FieldValue("forcePassword", forcePassword));
+            if (saveDeleted)
+            {
+                aParams.Add(new SQL2.FieldValue("Deleted", deleted));
+            }
+            bool booReturn = SQL2.SaveRow(dbTable, aParams, "GUID", schemeGUID, false);
+            return booReturn;
+        }
+
+        /// <summary>
+        /// Returns the DataSet the schemes grid binds: Schemes (brand or phone schemes, by
+        /// description), and the Brands, PollTimer, Polls, FetchUrlSequences value/name lists and
+        /// the SetupTemplates. An agent who may not view all sees only agentSchemes; otherwise a
+        /// chosen agentGUID limits the list to that agent's schemes. When deletedSchemes is true
+        /// the list keeps only schemes that are not deleted.
+        /// </summary>
+        public static DataSet getSchemes(bool viewAll, ArrayList agentSchemes, string agentGUID, bool brands,
+            bool deletedSchemes, string alphaIndex, int pollTimer, List<XLicense.LicBrand> licenceBrands, string setupsPath)
+        {
+            StringBuilder sbFilter = new StringBuilder();
+            sbFilter.AppendFormat("isBrand={0}", brands ? 1 : 0);
+            if (deletedSchemes)
+                sbFilter.Append(" AND Deleted=0");
+            sbFilter.Append(AlphaIndexFilter("Description", alphaIndex));
+            if (!viewAll)
+                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(agentSchemes));
+            else if (!string.IsNullOrEmpty(agentGUID))
+            {
+                string schemes = Convert.ToString(SQL2.SELECT_SCALAR_FROM_TABLE(DB.GetTableName(dbTables.ninja_agents), "Schemes",
+                    string.Format("GUID='{0}'", EscapeSqlValue(agentGUID)), typeof(string)));
+                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(HelpersBrileVia.Common.StringToArrayList(schemes, ";", typeof(string))));
+            }
+            DataTable dSchemes = SQL2.SELECT_FROM_TABLE(dbTable, "*", "Description", SQL2.OrderBY.ASC, sbFilter.ToString());
+            foreach (string column in gridTextColumns)
+                dSchemes.Columns.Add(new DataColumn(column, typeof(string)));
+            foreach (string column in gridBoolColumns)
+                dSchemes.Columns.Add(new DataColumn(column, typeof(bool)));
+            dSchemes.Columns.Add(new DataColumn("hasAlternativeSetupTemplate", typeof(bool)));
+            foreach (DataRow row in dSchemes.Rows)
+            {
+                foreach (string column in gridTextColumns)
+                    row[column] = "";
+                // boolActive is read from active and so on; Convert.ToBoolean maps any non-zero
+                // value to true.
+                foreach (string column in gridBoolColumns)
+                    row[column] = Convert.ToBoolean(row[column.Substring(4)]);
+                // A scheme's own setup in the setups folder replaces the brand's template.
+                row["hasAlternativeSetupTemplate"] = File.Exists(Path.Combine(setupsPath, Convert.ToString(row["GUID"]) + ".exe"));
+            }
+            DataTable dBrands = new DataTable("Brands");
+            dBrands.Columns.Add("value", typeof(int));
+            dBrands.Columns.Add("name", typeof(string));
+            foreach (XLicense.LicBrand brand in licenceBrands)
+                if (brand.Enabled)
+                    dBrands.Rows.Add(brand.BrandID, brand.BrandName);
+            // The poll timer list offers the licence's timer and its multiples; 0 (no timer of its
+            // own) shows empty and the page writes the licence's timer there.
+            DataTable dPollTimer = new DataTable("PollTimer");
+            dPollTimer.Columns.Add("value", typeof(int));
+            dPollTimer.Columns.Add("name", typeof(string));
+            dPollTimer.Rows.Add(0, "");
+            for (int i = 1; pollTimer > 0 && i <= 12; i++)
+                dPollTimer.Rows.Add(pollTimer * i, string.Format("{0}\"", pollTimer * i));
+            DataTable dSetupTemplates = new DataTable("SetupTemplates");
+            dSetupTemplates.Columns.Add("BrandID", typeof(int));
+            dSetupTemplates.Columns.Add("BrandName", typeof(string));
+            dSetupTemplates.Columns.Add("Version", typeof(string));
+            dSetupTemplates.Columns.Add("Build", typeof(string));
+            foreach (SetupTemplate template in GetSetupTemplates(licenceBrands))
+                dSetupTemplates.Rows.Add(template.BrandID, template.BrandName, template.Version, template.Build);
+            DataSet dSet = new DataSet();
+            dSchemes.TableName = "Schemes";
+            dSet.Tables.Add(dSchemes);
+            dSet.Tables.Add(dBrands);
+            dSet.Tables.Add(dPollTimer);
+            dSet.Tables.Add(EnumTable(typeof(Polls), "Polls"));
+            dSet.Tables.Add(EnumTable(typeof(fetchUrlSequence), "FetchUrlSequences"));
+            dSet.Tables.Add(dSetupTemplates);
+            return dSet;
+        }
+
         /// <summary>
         /// Copies a scheme row, then its files and its Scheme and Settings params, and optionally
         /// its non-deleted groups and, only when groups are copied too, their accounts and

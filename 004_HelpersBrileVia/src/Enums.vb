@@ -79,6 +79,26 @@ Public Module Enums
     End Enum
 
     ''' <summary>
+    ''' The rights an agent holds, stored by number in the agent's Rights list (see PageRights).
+    ''' </summary>
+    Public Enum Rights
+        Scheme_View = 1
+        Scheme_Edit = 2
+        Params_SchemeParams = 3
+        Params_ParamsEditor = 4
+        Params_SchemeAccounts = 5
+        Params_SchemeContacts = 6
+        Setups_View = 7
+        Brands_BrandedFiles_View = 8
+        Setups_SetupTemplate_View = 9
+    End Enum
+
+    ''' <summary>Who sends a message to the phones; the number is passed to the message editor.</summary>
+    Public Enum AutoprovMessageSenders
+        ByScheme = 1
+    End Enum
+
+    ''' <summary>
     ''' There are no explicit values, so inserting a member renumbers every member after it.
     ''' </summary>
     Public Enum CheckInputType

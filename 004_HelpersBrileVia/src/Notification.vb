@@ -69,7 +69,7 @@ Public Class Notification
             ' The key comes from Common.NewGUID(12) rather than a constant. A startup script
             ' repeating the same type and key is registered only once, which would drop a second
             ' message shown in the same request.
-            System.Web.UI.ScriptManager.RegisterStartupScript(pPage, pPage.GetType, Common.NewGUID(12), sSTARTUP, True)
+            pPage.ClientScript.RegisterStartupScript(pPage.GetType, Common.NewGUID(12), sSTARTUP, True)
         End Sub
     End Class
 
@@ -122,7 +122,7 @@ Public Class Notification
             Dim sSTARTUP As String = String.Format("$(function(){{ akLoadingShow('{0}'); }});", message)
 
             Dim pPage As System.Web.UI.Page = System.Web.HttpContext.Current.Handler
-            System.Web.UI.ScriptManager.RegisterStartupScript(pPage, pPage.GetType, Common.NewGUID(12), sSTARTUP, True)
+            pPage.ClientScript.RegisterStartupScript(pPage.GetType, Common.NewGUID(12), sSTARTUP, True)
         End Sub
     End Class
 

@@ -273,7 +273,7 @@ Public Class editor_phone_params_brandSetup
       c = New TableCell
       r.Cells.Add(c)
 
-      c.Text = HTML.LinkTag(setupURL, HTML.ImageTag(Consts.URLs.Images.Icons.x16.link, _t_link, "", ""), "", HTML.LinkTarget._blank)
+      c.Text = HTML.LinkTag(setupURL, HTML.ImageTag(Consts.URLs.Images.Icons.x16.link, _t_link, "", ""), "", HTML.LinkTarget.blank)
       c.VerticalAlign = VerticalAlign.Top
       c = New TableCell
       c.Text = setupURL

@@ -7,8 +7,8 @@ Namespace Consts
     Public Class URLs
 
         Public Class CSS
-            Public Const kendoCommon As String = "../../css/kendo.common.min.css"
-            Public Const kendoSilver As String = "../../css/kendo.silver.min.css"
+            Public Const kendoCommon As String = "../../styles/kendo.common.min.css"
+            Public Const kendoSilver As String = "../../styles/kendo.silver.min.css"
         End Class
 
         ''' <summary>Icons are named ico{size}_{name}.png; a name ending in "_" is the greyed (disabled) one.</summary>

@@ -9,7 +9,15 @@ Public Class EMailTests
         Dim mailDir As String = Path.Combine(Path.GetTempPath(), "mail_" & Guid.NewGuid.ToString("N"))
         Dim server As Process = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox " & mailDir)
         Try
-            Threading.Thread.Sleep(1500)
+            For i As Integer = 1 To 50
+                Try
+                    Using probe As New Net.Sockets.TcpClient("127.0.0.1", 25)
+                    End Using
+                    Exit For
+                Catch ex As Net.Sockets.SocketException
+                    Threading.Thread.Sleep(200)
+                End Try
+            Next
             Dim smtp As New Structures.SMTP With {.Host = "127.0.0.1", .EMail = "site@localhost", .Name = "Site", .Username = "", .Password = ""}
             Dim receivers As New List(Of EMail.EmailReceiver) From {New EMail.EmailReceiver(EMail.EmailReceiverType.To, "agent@localhost"),
                                                                   New EMail.EmailReceiver(EMail.EmailReceiverType.BCC, "not an address")}

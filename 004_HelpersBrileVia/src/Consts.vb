@@ -63,9 +63,9 @@ Namespace Consts
     End Class
 
     Public Class Filter
-        ''' <summary>Which accounts a list of accounts holds.</summary>
+        ''' <summary>The accounts field (column) that an A-Z index filters on.</summary>
         Public Enum Accounts
-            All = 0
+            description = 0
         End Enum
     End Class
 

@@ -12,7 +12,7 @@ Public Class HTTP
 
     ''' <summary>
     ''' POSTs the bytes to url and puts the answer's bytes in response. Returns "" on success,
-    ''' else the error text; status gets the HTTP status (or the error text).
+    ''' else the error text; status is "" on success, else the error text.
     ''' </summary>
     Public Shared Function RequestPostFromURL(url As String, data As Byte(), timeoutSeconds As Integer, ByRef response As Byte(), ByRef status As String) As String
         Try
@@ -25,7 +25,7 @@ Public Class HTTP
                 stream.Write(data, 0, data.Length)
             End Using
             Using answer As HttpWebResponse = CType(request.GetResponse, HttpWebResponse)
-                status = CInt(answer.StatusCode) & " " & answer.StatusDescription
+                status = ""
                 Using ms As New MemoryStream
                     answer.GetResponseStream.CopyTo(ms)
                     response = ms.ToArray

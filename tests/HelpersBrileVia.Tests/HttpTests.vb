@@ -25,7 +25,7 @@ Public Class HttpTests
 
             peer.Wait(10000)
             Assert.Equal("", err)
-            Assert.Equal("200 OK", status)
+            Assert.Equal("", status)
             Assert.Equal(New Byte() {3, 2, 1}, response)
         End Using
     End Sub

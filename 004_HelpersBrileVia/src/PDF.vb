@@ -280,8 +280,8 @@ Public Class PDF
         End If
 
         If PDF.Layout.Footer.pShow = True Then
+            theDoc.Rect.String = _areaFooter
             If PDF.Layout.Footer.pShowOnEveryPage Then
-                theDoc.Rect.String = _areaFooter
                 For theEstimatedNoOfPages = 1 To theAbsolutePages
                     theDoc.PageNumber = theEstimatedNoOfPages
                     ' Footer HTML is rendered without the CSS block, so any styling must be inline

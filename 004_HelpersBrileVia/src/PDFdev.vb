@@ -78,23 +78,22 @@ Public Class PDFdev
         footer(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
         footer(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
         footer(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
-        ' With the defaults this rect runs from 30 mm to 287 mm. It holds the content on the
-        ' first page.
+        ' With the defaults this rect runs from 30 mm to 287 mm. It holds the content on every
+        ' chained page.
         footer(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
 
         header(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
         header(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom)
         header(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
-        ' With the defaults this band runs from 10 mm to 30 mm. It holds the content on every
-        ' chained page.
+        ' With the defaults this band runs from 10 mm to 30 mm. It holds the footer.
         header(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
 
         ' The MediaBox string uses commas, while the rect strings use spaces.
         Dim pureMedia = String.Format("{0},{1},{2},{3}", media)
         fh = String.Format("{0} {1} {2} {3}", content)
-        ft = String.Format("{0} {1} {2} {3}", area)
-        ctrBox = String.Format("{0} {1} {2} {3}", footer)
-        ctr = String.Format("{0} {1} {2} {3}", header)
+        ft = String.Format("{0} {1} {2} {3}", header)
+        ctrBox = String.Format("{0} {1} {2} {3}", area)
+        ctr = String.Format("{0} {1} {2} {3}", footer)
 
         Dim dc As New WebSupergoo.ABCpdf9.Doc()
         g = 0
@@ -152,10 +151,8 @@ Public Class PDFdev
         End If
 
         If PDFdevConstructors.XLayout.Footer.Show Then
+            dc.Rect.String = ft
             If PDFdevConstructors.XLayout.Footer.ShowOnEveryPage Then
-                ' Only this branch sets the footer rect. The first-page-only branch draws into
-                ' whichever rect was set last.
-                dc.Rect.String = ft
                 For c = 1 To pagesBefore
                     dc.PageNumber = c
                     ' Unlike the content and header, the footer HTML is added without the CSS

@@ -24,9 +24,8 @@ Public Class XRect
             Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} {2} {3}", X1, Y1, X2, Y2)
         End Get
         Set(value As String)
-            Dim size As PdfSharp.PageSize
-            If [Enum].TryParse(value.Trim, True, size) AndAlso Not IsNumeric(value.Trim) Then
-                Dim s As PD.XSize = PdfSharp.PageSizeConverter.ToSize(size)
+            If Char.IsLetter(value.Trim()(0)) Then
+                Dim s As PD.XSize = PdfSharp.PageSizeConverter.ToSize(CType([Enum].Parse(GetType(PdfSharp.PageSize), value.Trim, True), PdfSharp.PageSize))
                 X1 = 0 : Y1 = 0 : X2 = s.Width : Y2 = s.Height
                 Return
             End If

@@ -3,7 +3,7 @@ Option Strict On
 
 Imports HelpersBrileVia
 Imports AutoprovLibs.v1.KeysLicense
-Imports AutoprovLibs.v1.Enums
+Imports HelpersAutoprov.Enums
 
 ''' <summary>
 ''' Holds only the nested Poll type, which turns one phone request's query string into decoded
@@ -67,11 +67,11 @@ Public Class IncomingParams
             ' Nothing and "" both compare as not greater than "", so a missing "lic" skips
             ' decryption.
             If LICID > "" Then
-                If Not Common.CheckInput(LICID, HelpersBrileVia.Enums.CheckInputType.intNumber) Then
+                If Not HelpersBrileVia.Common.CheckInput(LICID, HelpersBrileVia.Enums.CheckInputType.intNumber) Then
                     ' Form decoding turns "+" into spaces, so they are put back before decrypting.
                     ' A result that is not a number clears LICID.
                     LICID = HelpersNinjaTools.DecryptString(Replace(LICID, " ", "+"), SaltKey)
-                    If Not Common.CheckInput(LICID, HelpersBrileVia.Enums.CheckInputType.intNumber) Then LICID = ""
+                    If Not HelpersBrileVia.Common.CheckInput(LICID, HelpersBrileVia.Enums.CheckInputType.intNumber) Then LICID = ""
                 End If
             End If
 

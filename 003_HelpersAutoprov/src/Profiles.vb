@@ -37,7 +37,7 @@ Public Class Profiles
         Dim r As New v2.Structures.AutoprovProfile
 
         If profiles IsNot Nothing Then
-            For Each profile In profiles
+            For Each profile As v2.Structures.AutoprovProfile In profiles
                 If profile.Scheme.GUID = schemeGUID Then
                     r = profile
                     Exit For
@@ -59,7 +59,7 @@ Public Class Profiles
         Dim r As New List(Of v2.Structures.Scheme)
 
         If profiles IsNot Nothing Then
-            For Each profile In profiles
+            For Each profile As v2.Structures.AutoprovProfile In profiles
                 r.Add(profile.Scheme)
             Next
         End If

@@ -1,4 +1,4 @@
-Imports HelpersAutoprov.AutoprovConsts
+Imports AutoprovConsts
 Imports HelpersBrileVia.Consts
 
 Partial Public Class Queries
@@ -42,7 +42,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("Remark", FieldType.Text, "IsPresenceRelevant"))
                 listFields.Add(New TableField("CreatedDate", FieldType.DateTime, "Remark"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "CreatedDate", True))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_contacts), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_contacts), listFields)
             End Sub
 
             ''' <summary>
@@ -59,7 +59,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("FileBytes", FieldType.MediumBlob, "FileSize"))
                 listFields.Add(New TableField("CreatedDate", FieldType.DateTime, "FileBytes"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "CreatedDate", True))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_files), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_files), listFields)
             End Sub
 
             Private Shared Sub forms()
@@ -74,7 +74,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("positioning", FieldType.EnumInt, "height"))
                 listFields.Add(New TableField("Deleted", FieldType.Int, "positioning"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "Deleted", True))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_forms), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_forms), listFields)
             End Sub
 
             Private Shared Sub groups()
@@ -88,13 +88,13 @@ Partial Public Class Queries
                 listFields.Add(New TableField("params", FieldType.Text, "pollForceMessage"))
                 listFields.Add(New TableField("Deleted", FieldType.Int, "params"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "Deleted", True))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_groups), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), listFields)
             End Sub
 
             Private Shared Sub logs()
                 ' The name is looked up once because both ALTER statements and CheckDBTable need
                 ' it.
-                Dim tableName As String = DB.GetTableName(dbTables.ninja_logs)
+                Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_logs)
                 Dim listFields As New ArrayList
                 listFields.Add(New TableField("GUID", FieldType.CharGUID, , , , True))
                 listFields.Add(New TableField("schemeGUID", FieldType.CharGUID, "GUID"))
@@ -157,7 +157,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("FormBorder", FieldType.Int, "FadeInMS"))
                 listFields.Add(New TableField("Position", FieldType.EnumInt, "FormBorder"))
                 listFields.Add(New TableField("TopMost", FieldType.Int, "Position"))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_message_editor), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_message_editor), listFields)
             End Sub
 
             Private Shared Sub messages()
@@ -170,7 +170,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("messageXML", FieldType.Text, "messageId"))
                 listFields.Add(New TableField("Deleted", FieldType.Int, "messageXML"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "Deleted", True))
-                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(dbTables.ninja_messages), listFields)
+                HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_messages), listFields)
             End Sub
 
         End Class

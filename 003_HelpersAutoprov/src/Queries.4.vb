@@ -70,7 +70,7 @@ Partial Public Class Queries
                 tableFields.Add(New TableField("FileBytes", FieldType.ftVarBinary, "", False))
                 ' This default comes from Common.OleDbDate rather than a literal, and is the same
                 ' call logs uses for its CreatedDate.
-                tableFields.Add(New TableField("CreatedDate", FieldType.ftDate, Common.OleDbDate(Nothing, True), False))
+                tableFields.Add(New TableField("CreatedDate", FieldType.ftDate, HelpersBrileVia.Common.OleDbDate(Nothing, True), False))
                 tableFields.Add(New TableField("RoboTimeStamp", FieldType.ftDate, "", False))
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_files), tableFields)
             End Sub
@@ -144,7 +144,7 @@ Partial Public Class Queries
                 tableFields.Add(New TableField("responseParams", FieldType.ftVarchar255, "", False))
 
                 ' Rows get their CreatedDate from the column default, as in files.
-                tableFields.Add(New TableField("CreatedDate", FieldType.ftDate, Common.OleDbDate(Nothing, True), False))
+                tableFields.Add(New TableField("CreatedDate", FieldType.ftDate, HelpersBrileVia.Common.OleDbDate(Nothing, True), False))
                 tableFields.Add(New TableField("Deleted", FieldType.ftBoolean, "0", False))
                 tableFields.Add(New TableField("RoboTimeStamp", FieldType.ftDate, "", False))
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_logs), tableFields)

@@ -1,4 +1,4 @@
-Imports HelpersAutoprov.AutoprovConsts.dbTables
+Imports AutoprovConsts.dbTables
 Imports System.Security.Cryptography
 
 Partial Public Class Queries

@@ -166,7 +166,7 @@ Partial Public Class Queries
                 Dim primaryGUID As String
                 Dim listFields As New ArrayList
 
-                primaryGUID = Common.NewGUID(32)
+                primaryGUID = HelpersBrileVia.Common.NewGUID(32)
                 listFields.Add(New FieldValue("GUID", primaryGUID))
                 listFields.Add(New FieldValue("active", 1))
                 listFields.Add(New FieldValue("AprTemplatePath", "c:\xwcg\xwcg_template.apr"))
@@ -191,7 +191,7 @@ Partial Public Class Queries
 
                 ' A new GUID is generated on every seed, so the default agent's key differs
                 ' between databases.
-                primaryGUID = Common.NewGUID(32)
+                primaryGUID = HelpersBrileVia.Common.NewGUID(32)
                 listFields.Add(New FieldValue("GUID", primaryGUID))
                 listFields.Add(New FieldValue("active", 1))
                 listFields.Add(New FieldValue("isSuperAdmin", 1))

@@ -193,13 +193,14 @@ Public Class dbSync
                     Dim countLicenseCodesParams As Integer = 0
                     Dim countLicenseCodesPhoneIDs As Integer = 0
                     Dim countLicenseCodesLogs As Integer = 0
+                    Dim countInserts As Integer = 0
 
                     ' sync license codes and its params
                     ' ---------------------------------
                     '
-                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, errCountPhoneIDs, , countLicenseCodes)
-                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, errCountPhoneIDs, , countLicenseCodesParams)
-                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, errCountPhoneIDs, , countLicenseCodesPhoneIDs)
+                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, errCountPhoneIDs, countInserts, countLicenseCodes)
+                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, errCountPhoneIDs, countInserts, countLicenseCodesParams)
+                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, errCountPhoneIDs, countInserts, countLicenseCodesPhoneIDs)
                     Queries.Sync.DeletePhoneIDs(syncResponse.LicenseCodesPhoneIDsDeletes, errCountPhoneIDs, countLicensePhoneIDsDeletes)
 
                     ' set counters

@@ -40,4 +40,11 @@ Public Class Log
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Writes one line to the application's log file (autoprov.log in the application root), as WriteLine does.
+    ''' </summary>
+    Public Shared Sub WriteLog(ByVal name As String, ByVal value As String)
+        WriteLine("autoprov.log", name, value)
+    End Sub
 End Class

@@ -1041,7 +1041,7 @@ Public Class SQL2
                 Public isPrimaryKey As Boolean
                 Public isAutoIncrement As Boolean
 
-                Public Sub New(inFieldName As String, inFieldType As FieldType, inAddAfterField As String, Optional inAllowNull As Boolean = False, Optional inDefaultValue As String = "", Optional inIsPrimaryKey As Boolean = False, Optional inIsAutoIncrement As Boolean = False)
+                Public Sub New(inFieldName As String, inFieldType As FieldType, Optional inAddAfterField As String = "", Optional inAllowNull As Boolean = False, Optional inDefaultValue As String = "", Optional inIsPrimaryKey As Boolean = False, Optional inIsAutoIncrement As Boolean = False)
                     Me.fieldName = inFieldName
                     Me.fieldType = inFieldType
                     Me.addAfterField = inAddAfterField
@@ -1071,6 +1071,8 @@ Public Class SQL2
                 smallint_5_unsigned
                 smallint_6_unsigned
                 int_10_unsigned
+                int_11
+                bigint_20
                 [double]
                 timestamp
                 [date]
@@ -1080,6 +1082,56 @@ Public Class SQL2
                 blob
                 mediumblob
                 largeblob
+                varchar_512
+                longtext
+
+                ' The names 003's table lists use, each the type of what its columns hold.
+                ' GetFieldType reads the first declared name of a value, so these stay after the types.
+                _ID_ = varchar_40
+                _Link_ = varchar_40
+                _String_ = varchar_255
+                _String_Max_ = mediumtext
+                _Int16_ = int_11
+                _Int_ = int_11
+                _Int64_ = bigint_20
+                _Bool_ = tinyint_1_unsigned
+                _Float_ = [double]
+                _Date_ = [date]
+                _DateTime_ = datetime
+                _TimeStamp_ = timestamp
+                BIGBINARY = mediumblob
+                BLOBTEXT = text
+                bool_ = tinyint_1_unsigned
+                [BOOLEAN] = tinyint_1_unsigned
+                [CHAR] = varchar_40
+                CharGUID = varchar_40
+                DATETIME_P = datetime
+                double_ = [double]
+                EnumInt = int_11
+                EnumInt64 = bigint_20
+                GUID = varchar_40
+                Int = int_11
+                Int64 = bigint_20
+                INT_P = int_11
+                INT_UNSIGNED_P = int_10_unsigned
+                [INTEGER] = int_11
+                KOMMAZAHL = [double]
+                LONG_UNSIGNED = int_10_unsigned
+                LongInt = int_11
+                MediumInt = int_11
+                number8 = varchar_40
+                number16 = int_11
+                number24 = int_11
+                number32 = int_11
+                number64 = bigint_20
+                STRING_CI = varchar_255
+                STRING_P = varchar_255
+                STRING_UNICODE = varchar_255
+                TEXT_UNICODE = text
+                unsigned32 = int_10_unsigned
+                UnsignedInt = int_10_unsigned
+                VarChar128 = varchar_255
+                VarChar255 = varchar_255
 
             End Enum
 
@@ -1108,11 +1160,14 @@ Public Class SQL2
                             pMySqlServerVersion.PatchVersion = ar2(2)
                         End If
 
-                        If ar1.Length > 2 Then
-                            If ar1(2) > "" AndAlso ar1(2).ToLower = "mariadb" Then
+                        ' MariaDB reports "5.5.5-10.3.x-MariaDB-..." or, without that prefix, "10.11.x-MariaDB-...":
+                        ' its own version is the part before "MariaDB".
+                        Dim iMariaDB As Integer = Array.FindIndex(ar1, Function(x) x.ToLower = "mariadb")
+                        If iMariaDB > 0 Then
+                            If ar1(iMariaDB - 1) > "" Then
                                 pMySqlServerVersion.IsMariaDB = True
 
-                                Dim ar3 As String() = Split(ar1(1), ".")
+                                Dim ar3 As String() = Split(ar1(iMariaDB - 1), ".")
 
                                 If IsNumeric(ar3(0)) Then
                                     pMySqlServerVersion.MariaDbMajorVersion = ar3(0)
@@ -1161,7 +1216,7 @@ Public Class SQL2
 
             Private Shared Function GetFieldType(fieldType As FieldType) As String
 
-                Dim ts As String() = Split([Enum].GetName(GetType(FieldType), fieldType), "_")
+                Dim ts As String() = Split(FirstEnumName(GetType(FieldType), fieldType), "_")
                 Dim tip As String = ""
                 Dim dim1 As String = ""
                 Dim dim2 As String = ""
@@ -1738,7 +1793,7 @@ Public Class SQL2
                 Public defaultValue As String
                 Public isPrimaryKey As Boolean
 
-                Public Sub New(inFieldName As String, inFieldType As FieldType, inDefaultValue As String, Optional inIsPrimaryKey As Boolean = False)
+                Public Sub New(inFieldName As String, inFieldType As FieldType, Optional inDefaultValue As String = "", Optional inIsPrimaryKey As Boolean = False)
                     Me.fieldName = inFieldName
                     Me.fieldType = inFieldType
                     Me.defaultValue = inDefaultValue
@@ -1766,6 +1821,34 @@ Public Class SQL2
                 datetime
                 memo
                 OLEObject
+
+                ' The names 003's table lists use, each the type of what its columns hold.
+                AUTOINC = nvarchar_255
+                boolDBboolean = [byte]
+                dateDBTimestamp = datetime
+                DBTIMESTAMP = datetime
+                ftBoolean = [byte]
+                ftCharacter = nvarchar_255
+                ftDate = datetime
+                ftDecimal = [int]
+                ftInt = [int]
+                ftLong = [int]
+                ftMemo = memo
+                ftNumeric = [int]
+                ftString = nvarchar_255
+                ftVarBinary = OLEObject
+                ftVarchar255 = memo
+                guidDBGUID = nvarchar_40
+                intDBinteger = [int]
+                [LONG] = [int]
+                LONGVARCHAR = memo
+                [SHORT] = smallint
+                textDBstringFirstEntry = nvarchar_255
+                textDBstringLong = memo
+                textDBstringLongBinary = OLEObject
+                TEXTKEY = nvarchar_255
+                VARCHAR = nvarchar_255
+                YESNO = [byte]
             End Enum
 
             Public Shared Sub CheckTable(tableName As String, tableFields As ArrayList)
@@ -1888,7 +1971,7 @@ Public Class SQL2
                 Public isPrimaryKey As Boolean
                 Public isAutoIncrement As Boolean
 
-                Public Sub New(inFieldName As String, inFieldType As FieldType, inDefaultValue As String, Optional inIsPrimaryKey As Boolean = False, Optional inIsAutoIncrement As Boolean = False)
+                Public Sub New(inFieldName As String, inFieldType As FieldType, Optional inDefaultValue As String = "", Optional inIsPrimaryKey As Boolean = False, Optional inIsAutoIncrement As Boolean = False)
                     Me.fieldName = inFieldName
                     Me.fieldType = inFieldType
                     Me.defaultValue = inDefaultValue
@@ -1904,6 +1987,17 @@ Public Class SQL2
                 FLOAT
                 TEXT
                 BLOB
+
+                ' The names 003's table lists use, each the type of what its columns hold (dates are
+                ' Julian day numbers here, as SQLiteDate writes them).
+                INT = INTEGER_
+                Number = INTEGER_
+                TypeInt = INTEGER_
+                VARCHAR = TEXT
+                TypeString = TEXT
+                [DATE] = FLOAT
+                DATETIME = FLOAT
+                TypeDate = FLOAT
             End Enum
 
             Public Shared Sub CheckTable(tableName As String, tableFields As ArrayList)
@@ -1929,7 +2023,7 @@ Public Class SQL2
             End Sub
             Private Shared Function GetFieldType(fieldType As FieldType) As String
 
-                Dim fType As String = [Enum].GetName(GetType(FieldType), fieldType)
+                Dim fType As String = FirstEnumName(GetType(FieldType), fieldType)
                 fType = Replace(fType, "_", "")
 
                 Return fType
@@ -2207,14 +2301,35 @@ Public Class SQL2
         NotSet
         ASC
         DESC
+        _empty = NotSet
     End Enum
 
+    ''' <summary>
+    ''' Callers spell the types three ways: MySQL/OleDB/SQLite, TypeMySQL/TypeOLEDB/TypeSQLite (003) and
+    ''' sqlServer/ole/sqlite (001's C#). SQLite is declared as sqlite: VB ignores case, C# does not.
+    ''' </summary>
     Public Enum dbTypes
         NotSet = -1
         MySQL = 0
         OleDB = 1
-        SQLite = 2
+        sqlite = 2
         MSSQL = 3
+        TypeMySQL = MySQL
+        TypeOLEDB = OleDB
+        TypeSQLite = sqlite
+        sqlServer = MySQL
+        ole = OleDB
     End Enum
+
+    ''' <summary>
+    ''' The first declared name of an enum value. The aliases declared after a member share its value,
+    ''' and [Enum].GetName may answer with any of them.
+    ''' </summary>
+    Friend Shared Function FirstEnumName(enumType As Type, value As Object) As String
+        For Each f As Reflection.FieldInfo In enumType.GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If f.GetValue(Nothing).Equals(value) Then Return f.Name
+        Next
+        Return ""
+    End Function
 
 End Class

@@ -47,4 +47,23 @@ Public Class NinjaComTools
         Transform(inBuff, salt).CopyTo(outBuff, 0)
     End Sub
 
+    ''' <summary>
+    ''' Key buffer (APR file) from a template file and params ("name=value" entries separated by "|"
+    ''' or line breaks): the template's bytes followed by the params, one per CR LF line, the params
+    ''' part encrypted with the salt. A missing template throws, as the COM object does.
+    ''' </summary>
+    Public Function CreateBufferBase64(templateFileName As String, allParams As String, ByRef paramsWritten As Integer, salt As String) As String
+        Dim template As Byte() = IO.File.ReadAllBytes(templateFileName)
+        Dim lines As New List(Of String)
+        For Each entry As String In If(allParams, "").Split(New String() {"|", vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            If entry.IndexOf("=") > 0 Then lines.Add(entry)
+        Next
+        paramsWritten = lines.Count
+        Dim paramsPart As Byte() = Transform(Encoding.UTF8.GetBytes(String.Join(vbCrLf, lines)), salt)
+        Dim buffer(template.Length + paramsPart.Length - 1) As Byte
+        template.CopyTo(buffer, 0)
+        paramsPart.CopyTo(buffer, template.Length)
+        Return Convert.ToBase64String(buffer)
+    End Function
+
 End Class

@@ -187,7 +187,7 @@ Public Class KeysLicense
           PhoneIDs.Add(New JugglerKeyPhoneID With {.GUID = dr.Item("GUID"), .LicenseKey = dr.Item("LicenseKey"), .PhoneID = dr.Item("PhoneId"), .PhoneStatus = dr.Item("PhoneStatus"), .CreatedDate = dr.Item("CreatedDate")})
         Next
 
-        Params = AutoprovLibs.v2.Helpers.StringToAprParams(_params, False)
+        Params = HelpersAutoprov.PhoneParams.StringToAprParams(_params, False)
       End Sub
 
       ' MAIN DATA
@@ -223,7 +223,7 @@ Public Class KeysLicense
       Public Property PhoneIDs As New List(Of JugglerKeyPhoneID)
 
       ' PARAMS
-      Public Property Params As New List(Of AutoprovLibs.v2.Helpers.AprParam)
+      Public Property Params As New List(Of HelpersAutoprov.PhoneParams.AprParam)
 
       ''' <summary>
       ''' This is the value returned when no row matches: LicenseCounter 0, IsActive False, and all
@@ -247,7 +247,7 @@ Public Class KeysLicense
         ValidUntil = New Date(1899, 12, 31)
         CreatedDate = New Date(1899, 12, 31)
         PhoneIDs = New List(Of JugglerKeyPhoneID)
-        Params = New List(Of AutoprovLibs.v2.Helpers.AprParam)
+        Params = New List(Of HelpersAutoprov.PhoneParams.AprParam)
       End Sub
     End Class
 

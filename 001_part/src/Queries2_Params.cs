@@ -57,5 +57,15 @@ public partial class Queries2
             DataTable dTable = getParams_DT(schemeGUID, paramsType, false);
             return dTable.Rows.Count > 0 ? Convert.ToString(dTable.Rows[0]["params"]) : "";
         }
+
+        /// <summary>
+        /// The value of one param (for example \CompilerValue\Dir) in the scheme's firmware params,
+        /// or "" when it is not set.
+        /// </summary>
+        public static string getParamValue(string schemeGUID, string paramName, bool isGroupParams)
+        {
+            string cleanParams = HelpersAutoprov.Params.GetCleanParams(getParams(schemeGUID, ParamsTypes.Firmware), isGroupParams);
+            return HelpersAutoprov.Params.GetParamValue(cleanParams, paramName, HelpersAutoprov.Params.paramsListDelimiter.ParamsSeparator);
+        }
     }
 }

@@ -128,7 +128,7 @@ Partial Public Class Queries
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("pollTimer", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number32, "priorPoll"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("pollIndex", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number16, "pollTimer"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("brandId", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number64, "pollIndex"))
-                fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("setupTemplate", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number8, "brandId"))
+                fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("setupTemplate", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.varchar_512, "brandId"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("ACSActive", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.bool_, "setupTemplate"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("ACSServer", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.longtext, "ACSActive"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("maxLicences", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number64, "ACSServer"))

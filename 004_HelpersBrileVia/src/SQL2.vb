@@ -363,6 +363,12 @@ Public Class SQL2
     Public Shared Function SELECT_FROM_TABLE(tableName As String, Optional condition As String = "", Optional limit As Integer = 0) As DataTable
         Return GetDataTable(QUERY_SELECT_FROM_TABLE(tableName, condition, limit))
     End Function
+    ''' <summary>
+    ''' The form the C# queries call with a dbTypes: the connection's own type builds the query.
+    ''' </summary>
+    Public Shared Function SELECT_FROM_TABLE(tableName As String, condition As String, dbType As dbTypes) As DataTable
+        Return GetDataTable(QUERY_SELECT_FROM_TABLE(tableName, condition))
+    End Function
     Public Shared Function SELECT_FROM_TABLE(tableName As String, columns As String, orderByColumn As String, orderBy As OrderBY, Optional condition As String = "", Optional limit As Integer = 0) As DataTable
         Return GetDataTable(QUERY_SELECT_FROM_TABLE(tableName, columns, orderByColumn, orderBy, condition, limit))
     End Function

@@ -174,6 +174,8 @@ Public Class Enums
         Exists = 3
         NoExists = 4
         DefaultValue = 5
+        ' 005 writes and reads this value as NOTEXISTS.
+        NOTEXISTS = NoExists
     End Enum
 
 End Class

@@ -20,9 +20,10 @@ Public Class HelpersNinjaTools
 
         If ntool Is Nothing Then
             Dim CLSID_NinjaComTools As New Guid("019C2D47-7B0B-4BBD-8EFB-A2A2B021215B")
-            ' Creation by CLSID requires the component to be registered. A failure here is not
+            ' The managed NinjaComTools carries this CLSID and is created directly; any other
+            ' creation by CLSID requires the component to be registered. A failure here is not
             ' caught.
-            ntool = CType(System.Activator.CreateInstance(Marshal.GetTypeFromCLSID(CLSID_NinjaComTools)), NinjaTools.NinjaComTools)
+            ntool = CType(System.Activator.CreateInstance(If(GetType(NinjaTools.NinjaComTools).GUID = CLSID_NinjaComTools, GetType(NinjaTools.NinjaComTools), Marshal.GetTypeFromCLSID(CLSID_NinjaComTools))), NinjaTools.NinjaComTools)
 
             Try
                 System.Web.HttpContext.Current.Application("Application_NinjaToolsHelper") = ntool

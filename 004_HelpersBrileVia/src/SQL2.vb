@@ -1082,7 +1082,6 @@ Public Class SQL2
                 blob
                 mediumblob
                 largeblob
-                varchar_512
                 longtext
 
                 ' The names 003's table lists use, each the type of what its columns hold.
@@ -1132,6 +1131,7 @@ Public Class SQL2
                 UnsignedInt = int_10_unsigned
                 VarChar128 = varchar_255
                 VarChar255 = varchar_255
+                varchar_512 = varchar_255
 
             End Enum
 

@@ -2,10 +2,11 @@ Namespace Global.AutoprovLibs.v2.Structures
 
     ''' <summary>
     ''' The config file (XML, root NinjaAutoprov) as Config.GetConfig reads and SaveConfig writes it.
+    ''' A file without AppCheckDB checks the DB, as a new config does.
     ''' </summary>
     Public Class Config
         Public Property AppInit As Boolean
-        Public Property AppCheckDB As Boolean
+        Public Property AppCheckDB As Boolean = True
         Public Property dbConnections As New List(Of dbConnection)
         Public Property AutoBackup As Boolean
         Public Property AutoBackupTimer As Integer

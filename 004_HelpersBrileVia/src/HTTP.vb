@@ -51,6 +51,8 @@ Public Class HTTP
             If type <> ResponseType.attachment AndAlso Not fileName.EndsWith(".zip", StringComparison.OrdinalIgnoreCase) Then fileName &= ".zip"
             response.AddHeader("Content-Disposition", "attachment; filename=""" & Path.GetFileName(fileName) & """")
         End If
+        ' Sent before the flush, so the answer has a length (a peer's dbSync reads exactly that many bytes).
+        response.AddHeader("Content-Length", data.Length.ToString)
         response.BinaryWrite(data)
         response.Flush()
         HttpContext.Current.ApplicationInstance.CompleteRequest()

@@ -448,9 +448,30 @@ Public Class UniCommandBuilder
         _adapter = adapter
         If TypeOf adapter.Inner Is MySqlConnector.MySqlDataAdapter Then
             _inner = New MySqlConnector.MySqlCommandBuilder(CType(adapter.Inner, MySqlConnector.MySqlDataAdapter))
+            AddHandler CType(adapter.Inner, MySqlConnector.MySqlDataAdapter).RowUpdating, AddressOf OmitNullColumns
         Else
             _inner = New Mono.Data.Sqlite.SqliteCommandBuilder(CType(adapter.Inner, Mono.Data.Sqlite.SqliteDataAdapter))
         End If
+    End Sub
+
+    ''' <summary>
+    ''' An INSERT leaves out the columns the new row holds no value for (DBNull), so MySQL fills them: a
+    ''' TIMESTAMP column (RoboTimeStamp) with the current time, an AUTO_INCREMENT key with the next
+    ''' number. MySqlConnector's builder would write NULL there.
+    ''' </summary>
+    Private Shared Sub OmitNullColumns(sender As Object, e As MySqlConnector.MySqlRowUpdatingEventArgs)
+        If e.StatementType <> StatementType.Insert Then Return
+        Dim insert As MySqlConnector.MySqlCommand = CType(CType(e, RowUpdatingEventArgs).Command, MySqlConnector.MySqlCommand)
+        Dim kept As List(Of MySqlConnector.MySqlParameter) = insert.Parameters.Cast(Of MySqlConnector.MySqlParameter).Where(Function(p) Not IsDBNull(e.Row(p.SourceColumn))).ToList
+        If kept.Count = insert.Parameters.Count Then Return
+        ' "INSERT INTO `db`.`table` (`a`, `b`) VALUES (@p1, @p2)"
+        Dim command As New MySqlConnector.MySqlCommand(String.Format("{0} ({1}) VALUES ({2})", insert.CommandText.Substring(0, insert.CommandText.IndexOf(" (")),
+                                                                     String.Join(", ", kept.Select(Function(p) "`" & p.SourceColumn & "`")),
+                                                                     String.Join(", ", kept.Select(Function(p) p.ParameterName))), insert.Connection, insert.Transaction)
+        For Each p As MySqlConnector.MySqlParameter In kept
+            command.Parameters.AddWithValue(p.ParameterName, e.Row(p.SourceColumn))
+        Next
+        CType(e, RowUpdatingEventArgs).Command = command
     End Sub
 
     ''' <summary>False: an UPDATE sets the changed columns only.</summary>

@@ -1,0 +1,61 @@
+Imports System.IO
+Imports System.Web
+Imports AutoprovLibs.v1
+Imports AutoprovLibs.v2.Structures
+Imports HelpersBrileVia
+
+''' <summary>The licence sync between a primary and its fallback, each behind its own licence.</summary>
+Public Class SyncTests
+
+    <Fact>
+    Public Sub Fallback_FetchesThePrimarysLicenceRows_OverHttp()
+        Dim port As Integer = New Random().Next(20000, 30000)
+        Dim primaryURL As String = String.Format("http://127.0.0.1:{0}/", port)
+        Dim domain As AppDomain = AppDomain.CreateDomain("primary", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Dim primary As SyncSites.PeerSite = SyncSites.PeerSite.Create(domain)
+            primary.Start(primaryURL, SyncSites.PrimaryDb, "")
+            Dim key As String = primary.SaveKeyWithPhone("555-0007")
+
+            SyncSites.StartSite(SyncSites.FallbackDb, SyncSites.FallbackLicense(primaryURL))
+            Dim config As Config = AutoprovLibs.v2.Config.GetConfig(True)
+            config.ServerSyncs.Add(New Config.ServerSync With {.Enabled = True, .Type = Sync.SyncType.PhoneLicenses, .TimeStamp = #12/31/1899#})
+            AutoprovLibs.v2.Config.SaveConfig(config)
+            SQL2.SaveRow("ninja_keys_license_codes_phoneids", New ArrayList From {New SQL2.FieldValue("LicenseKey", key), New SQL2.FieldValue("PhoneId", "gone")}, "GUID", "G0000000000000000000000000000001", False)
+
+            Dim result As Sync.SyncResult = dbSync.PhoneLicensing.SyncLicenses().Single
+
+            Assert.Empty(result.Errors)
+            Assert.Equal(SyncSites.PrimaryGUID, result.TargetServer.GUID)
+            Assert.Equal(New Integer() {1, 1, 1, 1, 0}, {result.CountLicenseCodes, result.CountLicenseCodesParams, result.CountLicenseCodesPhoneIDs, result.CountLicenseCodesPhoneIDsDeletes, result.CountUpdateErrors})
+            Dim keys As New KeysLicense(0, "", "ninja_keys_license_codes", "ninja_keys_license_codes_phoneids", "ninja_keys_license_codes_params")
+            Dim jk As KeysLicense.Autoprovisioning.JugglerKey = New KeysLicense.Autoprovisioning().GetJugglerKey(key)
+            Assert.True(jk.IsActive)
+            Assert.Equal("555-0007", jk.PhoneIDs.Single.PhoneID)
+            Assert.Equal(HelpersAutoprov.Enums.PhoneStatus.Unregistered, jk.PhoneIDs.Single.PhoneStatus)
+            Assert.Equal(result.TimeStampUpdatedTo, AutoprovLibs.v2.Config.GetConfig(True).ServerSyncs.Single.TimeStamp)
+            primary.Stop()
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SyncRequest_ForAnotherServer_OrOfAnotherType_OrToAnUnlicensedSite_IsRefused()
+        SyncSites.StartSite(SyncSites.PrimaryDb, SyncSites.PrimaryLicense(""))
+        Dim refused = Function(target As String, requester As String, type As HelpersAutoprov.Enums.Sync.RequestType)
+                          Dim request As New Sync.SyncRequest With {.RequestType = type, .TargetServer = target, .RequestServer = requester, .TimeStamp = #12/31/1899#}
+                          Dim bytes As Byte() = Data.SerializeObject(request, True, SyncSites.SaltKey)
+                          Return dbSync.PhoneLicensing.ReceiveSyncRequest(New MemoryStream(bytes), bytes.Length).Errors.Select(Function(x) x.ErrorType).ToArray
+                      End Function
+        Const send As HelpersAutoprov.Enums.Sync.RequestType = HelpersAutoprov.Enums.Sync.RequestType.SendLicensesSyncRequest
+
+        Assert.Empty(refused(SyncSites.PrimaryGUID, SyncSites.FallbackGUID, send))
+        Assert.Equal({Sync.ErrorType.Target_server_does_not_match}, refused(SyncSites.FallbackGUID, SyncSites.FallbackGUID, send))
+        Assert.Equal({Sync.ErrorType.Request_server_does_not_match}, refused(SyncSites.PrimaryGUID, "other", send))
+        Assert.Equal({Sync.ErrorType.Wrong_request_type}, refused(SyncSites.PrimaryGUID, SyncSites.FallbackGUID, HelpersAutoprov.Enums.Sync.RequestType.ReceiveLicensesSyncRequest))
+        HttpContext.Current.Application("Application_License") = New HelpersAutoprov.XLicense.Lic(False, True, "")
+        Assert.Equal({Sync.ErrorType.Could_not_convert_incoming_data_to_SyncRequest_object}, refused(SyncSites.PrimaryGUID, SyncSites.FallbackGUID, send))
+    End Sub
+
+End Class

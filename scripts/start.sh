@@ -42,6 +42,23 @@ grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/'
 done
 # the code's data files, if the repository ships any (kept when already there)
 if [ -d "$ROOT/data" ]; then cp -rn "$ROOT/data/." "$RUN/"; fi
+# the site's config file (read at its start) with its connection to the local MariaDB, written once
+CONFIG='C:\NinjaAutoprovAppData\config.ini'
+if [ ! -f "$RUN/$CONFIG" ]; then
+    cat > "$RUN/$CONFIG" <<XML
+<?xml version="1.0" encoding="utf-8"?>
+<NinjaAutoprov>
+  <dbConnections>
+    <dbConnection>
+      <Index>0</Index>
+      <ID>site</ID>
+      <Type>0</Type>
+      <ConnectionString>provider=MySQL; Host=127.0.0.1; Port=3306; Database=$AUTOPROV_DB; User=autoprov; Pwd=autoprov; Connect Timeout=15; Pooling=false; Unicode=true</ConnectionString>
+    </dbConnection>
+  </dbConnections>
+</NinjaAutoprov>
+XML
+fi
 
 echo "== browser scripts (npm)"
 NPM=$RUN/npm/node_modules

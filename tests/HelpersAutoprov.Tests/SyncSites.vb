@@ -4,9 +4,6 @@ Imports System.Threading
 Imports System.Web
 Imports HelpersBrileVia
 
-' The tests share the one application state Mono's System.Web keeps per application domain.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Licensed sites for the licence jobs: a primary and its fallback, each with its own database and
 ''' the licence the test builds for it (no code of the project makes one).

@@ -7,9 +7,6 @@ using HelpersAutoprov;
 using HelpersBrileVia;
 using Xunit;
 
-// The tests share one HttpContext, the autoprov_test tables and the templates folder.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 /// <summary>
 /// Joins the test to MariaDB as the site does: the DB connections in the application state and
 /// the tables made by 003's CheckDB. Each test class derives from it, so each test joins first.

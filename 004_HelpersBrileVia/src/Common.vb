@@ -108,7 +108,7 @@ Public Class Common
         Dim pattern As String
         Select Case inputType
             Case Enums.CheckInputType.numeric : pattern = "^[0-9]+([.,][0-9]+)?$"
-            Case Enums.CheckInputType.intNumber, Enums.CheckInputType.licid : pattern = "^[0-9]+$"
+            Case Enums.CheckInputType.intNumber, Enums.CheckInputType.licid : pattern = "^[0-9]+(-[0-9]+)*$" ' phone ids: 123 or 123-0007
             Case Enums.CheckInputType.alphaNumeric : pattern = "^[a-zA-Z0-9]+$"
             Case Enums.CheckInputType.lowerAlphaNumeric : pattern = "^[a-z0-9]+$"
             Case Enums.CheckInputType.upperAlphaNumeric : pattern = "^[A-Z0-9]+$"

@@ -172,7 +172,7 @@ Public Class Enums
         Always = 1
         Never = 2
         Exists = 3
-        NoExists = 4
+        NotExists = 4
         DefaultValue = 5
     End Enum
 

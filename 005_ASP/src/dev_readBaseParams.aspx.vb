@@ -799,7 +799,7 @@ Public Class dev_readBaseParams
             ' The account tabs depend on MaxProxies, so the stored data is re-read and the tabs
             ' rebuilt. ReadBaseParams starts from the XML again because the group list was changed
             ' in place.
-            If aprParams.GetParamValue("\System\MaxProxies") <> pMaxProxies Then
+            If aprParams.GetParamValue("\System\MaxProxies") <> pDBPhoneParams.GetParamValue("\System\MaxProxies") Then
                 GetDbParams()
                 ReadBaseParams()
                 LoadParams()

@@ -479,6 +479,9 @@ Public Class dev_readBaseParams
                                     .GroupName = r
                                     .Checked = ch
                                     .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), skporParam.Type).ToUpper()
+                                    ' Mono renders, posts back and validates the value it keeps itself (the ID unless set)
+                                    ' ahead of the value attribute, so that value is set to the same.
+                                    GetType(RadioButton).GetProperty("ValueAttribute", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetSetMethod(True)?.Invoke(rbox, { .Attributes("value")})
                                 End With
 
                                 tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}

@@ -7,8 +7,8 @@ Namespace Consts
     Public Class URLs
 
         Public Class CSS
-            Public Const kendoCommon As String = "../../css/kendo.common.min.css"
-            Public Const kendoSilver As String = "../../css/kendo.silver.min.css"
+            Public Const kendoCommon As String = "../../styles/kendo.common.min.css"
+            Public Const kendoSilver As String = "../../styles/kendo.silver.min.css"
         End Class
 
         ''' <summary>Icons are named ico{size}_{name}.png; a name ending in "_" is the greyed (disabled) one.</summary>
@@ -63,9 +63,9 @@ Namespace Consts
     End Class
 
     Public Class Filter
-        ''' <summary>Which accounts a list of accounts holds.</summary>
+        ''' <summary>The accounts field (column) that an A-Z index filters on.</summary>
         Public Enum Accounts
-            All = 0
+            description = 0
         End Enum
     End Class
 

@@ -172,7 +172,7 @@ Public Class Enums
         Always = 1
         Never = 2
         Exists = 3
-        NotExists = 4
+        NoExists = 4
         DefaultValue = 5
         ' 005 writes and reads this value as NOTEXISTS.
         NOTEXISTS = NoExists

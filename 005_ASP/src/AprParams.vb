@@ -1,5 +1,5 @@
 Imports HelpersBrileVia
-Imports HelpersAutoprov
+Imports Enums = HelpersAutoprov.Enums
 
 ''' <summary>
 ''' Holds name/value settings plus skip rules. Params and Skips must be assigned before any lookup,
@@ -88,7 +88,7 @@ Public Class PhoneParams
 
         Public Property Name As String
         Public Property SkipValueString As String
-        Public Property SkipValueType As HelpersAutoprov.Enums.SkipListValue
+        Public Property SkipValueType As Enums.SkipListValue
 
         Public Sub New(dbParamSkipLine As String)
 
@@ -101,7 +101,7 @@ Public Class PhoneParams
                     ' in upper case. A failed parse leaves SkipValueType at its default and
                     ' SkipValueString Nothing.
                     If [Enum].TryParse(skipValue, True, SkipValueType) Then
-                        SkipValueString = [Enum].GetName(GetType(HelpersAutoprov.Enums.SkipListValue), SkipValueType).ToUpper()
+                        SkipValueString = [Enum].GetName(GetType(Enums.SkipListValue), SkipValueType).ToUpper()
                     End If
                 End If
             End If

@@ -37,7 +37,8 @@ Public Class Site
         NewContext(Nothing, TextWriter.Null)
         Dim cs As String = SQL2.BuildConnectionString_MYSQL(host, 3306, "autoprov_test", "autoprov", "autoprov", 15, False, True)
         HttpContext.Current.Application(SQL2.appVars_dbConnections) = New List(Of SQL2.DB_Connection) From {New SQL2.DB_Connection(0, "test", SQL2.dbTypes.MySQL, cs)}
-        HelpersAutoprov.Queries.CheckDB()
+        Dim license As New HelpersAutoprov.XLicense.Lic(False, True, "")
+        HelpersAutoprov.Queries.CheckDB.CheckDbTables(license.serverType, license.Licensing.Enabled, license.Licensing.UseInternRequest)
     End Sub
 
     ''' <summary>Runs one request through the page class; body Nothing is a GET. Returns the HTML or the error.</summary>
@@ -45,7 +46,8 @@ Public Class Site
         Dim sw As New StringWriter()
         Dim ctx = NewContext(body, sw)
         Try
-            CType(New ASP.temp_dev_readbaseparams_aspx(), IHttpHandler).ProcessRequest(ctx)
+            ctx.Handler = New ASP.temp_dev_readbaseparams_aspx()
+            ctx.Handler.ProcessRequest(ctx)
             ctx.Response.Flush()
         Catch ex As Exception
             Return ex.ToString()
@@ -134,7 +136,9 @@ Public Class Form
                 Fields.Add(New KeyValuePair(Of String, String)(name, HttpUtility.HtmlDecode(m.Groups(3).Value).TrimStart(ControlChars.Cr, ControlChars.Lf)))
             ElseIf type = "submit" Then
                 Continue For
-            ElseIf (type <> "checkbox" AndAlso type <> "radio") OrElse Attr(attrs, "checked") IsNot Nothing Then
+            ElseIf type = "radio" AndAlso Attr(attrs, "checked") IsNot Nothing Then
+                SetField(name, Attr(attrs, "value")) ' of radios marked checked in one group, the browser keeps the last
+            ElseIf type <> "radio" AndAlso (type <> "checkbox" OrElse Attr(attrs, "checked") IsNot Nothing) Then
                 Fields.Add(New KeyValuePair(Of String, String)(name, If(Attr(attrs, "value"), "on")))
             End If
         Next

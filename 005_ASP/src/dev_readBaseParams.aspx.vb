@@ -62,6 +62,14 @@ Public Class dev_readBaseParams
 #Region "Page"
 
     ''' <summary>
+    ''' Mono writes its indentation after the line break that opens a text area, and the browser keeps it
+    ''' as text, so the writer indents with nothing.
+    ''' </summary>
+    Protected Overrides Function CreateHtmlTextWriter(tw As TextWriter) As HtmlTextWriter
+        Return New HtmlTextWriter(tw, "")
+    End Function
+
+    ''' <summary>
     ''' Controls are rebuilt here on every request, before postback data is loaded. This lets posted
     ''' fields find controls with the same IDs, and lets the save handler see the same group list as
     ''' the rendered page.
@@ -731,7 +739,7 @@ Public Class dev_readBaseParams
                                 ' Check boxes are stored as 1 or 0.
                                 param_value = IIf(param_value = "on", 1, 0)
                             ElseIf param.Type = BaseParams.Enums.xwcg_param_type.TextArea Then
-                                param_value = Replace(param_value, Environment.NewLine, "::")
+                                param_value = Replace(param_value, vbCrLf, "::") ' browsers post a text area's line breaks as CR LF
                             End If
                         End If
 

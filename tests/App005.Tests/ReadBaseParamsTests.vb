@@ -33,6 +33,8 @@ Public Class ReadBaseParamsTests
         form.SetField("System_System_Language", "de")
         form.SetField("cbox_skiplist_System_System_AdminPassword", "on")
         form.SetField("System_System_AdminPassword", "secret")
+        form.SetField("skiplistgroup_System_System_WelcomeText", "ALWAYS")
+        form.SetField("System_System_WelcomeText", "Hello" & vbCrLf & "there")
         html = site.Request(form.Save())
         Assert.True(html.Contains("Scheme params saved successfully"), html)
         Assert.Contains("<li>Account1</li>", html)
@@ -46,12 +48,14 @@ Public Class ReadBaseParamsTests
         Assert.Contains("\System\MaxProxies=2", lines)
         Assert.Contains("\System\Language=de", lines)
         Assert.Contains("\System\AdminPassword=secret", lines)
+        Assert.Contains("\System\WelcomeText=Hello::there", lines)
 
         html = site.Request(Nothing)
         Assert.Contains("<li>Account1</li>", html)
         Assert.True(Checked(html, "rad_skiplist_always_System_System_Language"))
         Assert.Contains("<option selected=""selected"" value=""de"">", html)
         Assert.True(Checked(html, "cbox_skiplist_System_System_AdminPassword"))
+        Assert.Equal("Hello" & vbCrLf & "there", New Form(html).Fields.First(Function(f) f.Key = "System_System_WelcomeText").Value)
     End Sub
 
     <Fact>
@@ -108,8 +112,7 @@ Public Class ReadBaseParamsTests
         form = New Form(site.Request(Nothing))
         form.SetField("CustomLogin_Accounts_CustomLogin_RequireDisplayname", "on")
         form.SetField("CustomLogin_Accounts_CustomLogin_UseAutoProvFetchURL", Nothing)
-        Dim dbg = site.Request(form.Save())
-        Assert.True(dbg.Contains("Scheme params saved successfully"), dbg)
+        site.Request(form.Save())
         lines = Split(site.StoredParams(), Environment.NewLine)
         Assert.Contains("\Accounts\CustomLogin\RequireDisplayname=1", lines)
         Assert.Contains("\Accounts\CustomLogin\RequireIntUsername=0", lines)

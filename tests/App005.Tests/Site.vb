@@ -133,7 +133,9 @@ Public Class Form
                 If Not opt.Success Then opt = Regex.Match(m.Groups(3).Value, "<option value=""([^""]*)""")
                 Fields.Add(New KeyValuePair(Of String, String)(name, HttpUtility.HtmlDecode(opt.Groups(1).Value)))
             ElseIf tag = "textarea" Then
-                Fields.Add(New KeyValuePair(Of String, String)(name, HttpUtility.HtmlDecode(m.Groups(3).Value).TrimStart(ControlChars.Cr, ControlChars.Lf)))
+                ' posted with its line breaks as CR LF, less the one that opens it
+                Dim text = Regex.Replace(HttpUtility.HtmlDecode(m.Groups(3).Value), "\r\n|\r|\n", vbCrLf)
+                Fields.Add(New KeyValuePair(Of String, String)(name, If(text.StartsWith(vbCrLf), text.Substring(2), text)))
             ElseIf type = "submit" Then
                 Continue For
             ElseIf type = "radio" AndAlso Attr(attrs, "checked") IsNot Nothing Then

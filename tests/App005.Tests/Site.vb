@@ -14,7 +14,7 @@ Public Class Site
     Inherits MarshalByRefObject
 
     Public Shared Function Start() As Site
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "app005_site")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "app005_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "bin"))
         For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
             File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)), True)

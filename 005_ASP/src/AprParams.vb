@@ -1,5 +1,5 @@
 Imports HelpersBrileVia
-Imports HelpersAutoprov
+Imports Enums = HelpersAutoprov.Enums
 
 ''' <summary>
 ''' Holds name/value settings plus skip rules. Params and Skips must be assigned before any lookup,

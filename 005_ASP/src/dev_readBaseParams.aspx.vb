@@ -62,6 +62,14 @@ Public Class dev_readBaseParams
 #Region "Page"
 
     ''' <summary>
+    ''' Mono writes its indentation after the line break that opens a text area, and the browser keeps it
+    ''' as text, so the writer indents with nothing.
+    ''' </summary>
+    Protected Overrides Function CreateHtmlTextWriter(tw As TextWriter) As HtmlTextWriter
+        Return New HtmlTextWriter(tw, "")
+    End Function
+
+    ''' <summary>
     ''' Controls are rebuilt here on every request, before postback data is loaded. This lets posted
     ''' fields find controls with the same IDs, and lets the save handler see the same group list as
     ''' the rendered page.
@@ -479,6 +487,9 @@ Public Class dev_readBaseParams
                                     .GroupName = r
                                     .Checked = ch
                                     .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), skporParam.Type).ToUpper()
+                                    ' Mono renders, posts back and validates the value it keeps itself (the ID unless set)
+                                    ' ahead of the value attribute, so that value is set to the same.
+                                    GetType(RadioButton).GetProperty("ValueAttribute", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetSetMethod(True)?.Invoke(rbox, { .Attributes("value")})
                                 End With
 
                                 tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
@@ -728,7 +739,7 @@ Public Class dev_readBaseParams
                                 ' Check boxes are stored as 1 or 0.
                                 param_value = IIf(param_value = "on", 1, 0)
                             ElseIf param.Type = BaseParams.Enums.xwcg_param_type.TextArea Then
-                                param_value = Replace(param_value, Environment.NewLine, "::")
+                                param_value = Replace(param_value, vbCrLf, "::") ' browsers post a text area's line breaks as CR LF
                             End If
                         End If
 
@@ -799,7 +810,7 @@ Public Class dev_readBaseParams
             ' The account tabs depend on MaxProxies, so the stored data is re-read and the tabs
             ' rebuilt. ReadBaseParams starts from the XML again because the group list was changed
             ' in place.
-            If aprParams.GetParamValue("\System\MaxProxies") <> pMaxProxies Then
+            If aprParams.GetParamValue("\System\MaxProxies") <> pDBPhoneParams.GetParamValue("\System\MaxProxies") Then
                 GetDbParams()
                 ReadBaseParams()
                 LoadParams()

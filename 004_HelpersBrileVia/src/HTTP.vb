@@ -42,7 +42,7 @@ Public Class HTTP
         ResponseBYTE(data, "", ResponseType.attachment, Nothing)
     End Sub
 
-    ''' <summary>Writes the bytes as the whole response; with a file name, as a download of that name.</summary>
+    ''' <summary>Writes the bytes as the whole response (ending it, so a page renders nothing after them); with a file name, as a download of that name.</summary>
     Public Shared Sub ResponseBYTE(data As Byte(), fileName As String, type As ResponseType, Optional contentType As String = Nothing)
         Dim response As HttpResponse = HttpContext.Current.Response
         response.Clear()
@@ -52,8 +52,7 @@ Public Class HTTP
             response.AddHeader("Content-Disposition", "attachment; filename=""" & Path.GetFileName(fileName) & """")
         End If
         response.BinaryWrite(data)
-        response.Flush()
-        HttpContext.Current.ApplicationInstance.CompleteRequest()
+        response.End()
     End Sub
 
     ''' <summary>The first IPv4 address of this machine (the loopback address when it has no other).</summary>

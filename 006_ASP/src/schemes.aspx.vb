@@ -209,7 +209,7 @@ Partial Class editor_phone_params_schemes
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
         If Not vars Is Nothing Then
-            Session("Variables") = vars
+            Session("SessionVariables") = vars
         End If
     End Sub
 
@@ -1044,6 +1044,7 @@ Partial Class editor_phone_params_schemes
             rcValidUntil.SelectedDate = Request.Form(gItem.UniqueID & "$tBox_validUntil")
             validUntil = rcValidUntil.SelectedDate
         Catch
+            If Request.Form(gItem.UniqueID & "$tBox_validUntil") > "" Then errors.Add(_e_invalidDate)
         End Try
 
         If phoneId = "" Then errors.Add(_e_emptyPhoneID)

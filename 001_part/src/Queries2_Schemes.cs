@@ -124,6 +124,9 @@ public partial class Queries2
             foreach (XLicense.LicBrand brand in licenceBrands)
                 if (brand.Enabled)
                     dBrands.Rows.Add(brand.BrandID, brand.BrandName);
+            // With no licensed brand the list offers "no brand" (0): the grid's editor reads a brand from it.
+            if (dBrands.Rows.Count == 0)
+                dBrands.Rows.Add(0, "");
             // The poll timer list offers the licence's timer and its multiples; 0 (no timer of its
             // own) shows empty and the page writes the licence's timer there.
             DataTable dPollTimer = new DataTable("PollTimer");

@@ -215,10 +215,6 @@ End Class
 
 Public Class GridColumnCollection
     Inherits ObjectModel.Collection(Of GridColumn)
-
-    Public Function FindByUniqueNameSafe(uniqueName As String) As GridColumn
-        Return Me.FirstOrDefault(Function(c) String.Equals(c.UniqueName, uniqueName, StringComparison.OrdinalIgnoreCase))
-    End Function
 End Class
 
 Public Class GridTableView

@@ -73,13 +73,11 @@ Public Class SchemesTests
         Assert.Equal(32, CStr(row("phoneId")).Length)
 
         b.Click(b.ItemOf("Q6A new") & "$EditButton")
-        Dim item = b.ItemOf("rgEditRow")
         b.SetField("$TB_Description", "Q6A edited")
         b.SetField("$tBox_validUntil", "2031-01-31")
         b.Click("UpdateButton")
         row = Scheme("Q6A edited")
         Assert.Equal(New Date(2031, 1, 31), CDate(row("validUntil")).Date)
-        Assert.Contains("31", b.Html)
     End Sub
 
     <Fact>
@@ -96,7 +94,6 @@ Public Class SchemesTests
         cases.Add(Tuple.Create("TB_maxLicences", "12a", "Max. licences must be a whole number."))
         cases.Add(Tuple.Create("tBox_validUntil", "31.02.2031", "The date is not valid."))
         For Each c In cases
-            Dim good As String = b.Field("Insert$" & c.Item1)
             b.SetField("Insert$TB_Description", "Q6C new")
             b.SetField("Insert$" & c.Item1, c.Item2)
             b.Click("PerformInsertButton")

@@ -242,7 +242,6 @@ End Class
 Public Class Browser
     Private _cookie As String = ""
     Public Html As String = ""
-    Public Last As Response
     Private _path As String = ""
     Private _query As String = ""
     Private ReadOnly _fields As New List(Of KeyValuePair(Of String, String))
@@ -297,12 +296,6 @@ Public Class Browser
         If value IsNot Nothing Then _fields.Add(New KeyValuePair(Of String, String)(full, value))
     End Sub
 
-    ''' <summary>The value the form posts for the field whose name ends with suffix.</summary>
-    Public Function Field(suffix As String) As String
-        Dim full As String = Name(suffix)
-        Return _fields.FirstOrDefault(Function(f) f.Key = full).Value
-    End Function
-
     ''' <summary>The item ID (Item3, Insert) of the grid row that shows the text.</summary>
     Public Function ItemOf(text As String) As String
         For Each row As Match In Regex.Matches(Html, "<tr id=""[^""]*_(Item\d+|Insert)""[^>]*>(.*?)</tr>", RegexOptions.Singleline)
@@ -312,7 +305,6 @@ Public Class Browser
     End Function
 
     Private Function Keep(r As Response) As Response
-        Last = r
         If r.Status = 500 Then IO.File.WriteAllText("/tmp/g6err_" & Now.Ticks & ".html", r.Html) 'DEBUG
         IO.File.WriteAllText("/tmp/g6req_" & Now.Ticks & ".html", r.Status & vbLf & _path & vbLf & String.Join(vbLf, _fields.Select(Function(f) f.Key & "=" & Left(f.Value, 60))) & vbLf & r.Html) 'DEBUG
         Dim setCookie As String = Nothing

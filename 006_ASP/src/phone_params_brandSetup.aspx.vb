@@ -105,25 +105,25 @@ Public Class editor_phone_params_brandSetup
 
     Private Sub LoadLabels()
       Dim pageTitle As String
-      Dim resMan As System.Resources.ResourceManager = Resources.GetResourceManager(Me.vars.Language)
+      Dim resMan As System.Resources.ResourceManager = HelpersBrileVia.Resources.GetResourceManager(Me.vars.Language)
       Dim resSourceFile As String = "editor_builder_phone_params_brandSetup"
       Dim resKey As String = ""
 
-      pageTitle = Resources.GetString(resMan, resSourceFile, resKey, 1, False)
-      Resources.GetControlString(resMan, resSourceFile, resKey, True, lbl_buildSetup)
-      Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateLink)
-      Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateSoftware)
-      Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateGPO)
-      Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateSoftwareZip)
+      pageTitle = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 1, False)
+      HelpersBrileVia.Resources.GetControlString(resMan, resSourceFile, resKey, True, lbl_buildSetup)
+      HelpersBrileVia.Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateLink)
+      HelpersBrileVia.Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateSoftware)
+      HelpersBrileVia.Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateGPO)
+      HelpersBrileVia.Resources.GetControlString(resMan, resSourceFile, resKey, True, lnk_GenerateSoftwareZip)
 
-      _t_copyToClipboard = Resources.GetString(resMan, resSourceFile, resKey, 11, False)
-      _t_link = Resources.GetString(resMan, resSourceFile, resKey, 12, False)
-      _t_versionInfo = Resources.GetString(resMan, resSourceFile, resKey, 13, False)
+      _t_copyToClipboard = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 11, False)
+      _t_link = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 12, False)
+      _t_versionInfo = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 13, False)
 
-      _t_infoTextZIP = Resources.GetString(resMan, resSourceFile, resKey, 14, False)
+      _t_infoTextZIP = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 14, False)
 
-      pt_generateSoftware = Resources.GetString(resMan, resSourceFile, resKey, 31, False)
-      pt_generateGPO = Resources.GetString(resMan, resSourceFile, resKey, 32, False)
+      pt_generateSoftware = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 31, False)
+      pt_generateGPO = HelpersBrileVia.Resources.GetString(resMan, resSourceFile, resKey, 32, False)
 
       ' Alternate text is plain text, so line breaks and non-breaking space entities from the link
       ' captions are stripped out.

@@ -42,6 +42,12 @@ grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/'
 done
 # the code's data files, if the repository ships any (kept when already there)
 if [ -d "$ROOT/data" ]; then cp -rn "$ROOT/data/." "$RUN/"; fi
+# the setup builder's outside programs (stand-ins) where web.config's SetupCompiler/CodeSign name them, a setup
+# template carrying a version resource (made by the compiler's stand-in) and the APR template
+mkdir -p "$RUN/tools" "$RUN/C:\\NinjaAutoprovAppData\\Templates\\"
+cp stubs/SetupCompiler/bin/Debug/SetupCompiler.exe stubs/CodeSign/bin/Debug/CodeSign.exe "$RUN/tools/"
+mono "$RUN/tools/SetupCompiler.exe" /template "$RUN/C:\\NinjaAutoprovAppData\\Templates\\/Autoprov_Setup.exe" 6.5.3 6.5.3.1
+[ -f "$RUN/c:\\xwcg\\xwcg_template.apr" ] || printf '[APR]\r\n' > "$RUN/c:\\xwcg\\xwcg_template.apr"
 
 echo "== browser scripts (npm)"
 NPM=$RUN/npm/node_modules

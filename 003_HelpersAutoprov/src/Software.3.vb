@@ -63,7 +63,7 @@ Partial Public Class Software
             If Not RunTool(err, SetupCompilerSetting, String.Format("""{0}""", scriptPath)) Then Return False
             If signSoftware AndAlso Not RunTool(err, CodeSignSetting, String.Format("sign ""{0}""", setupPath)) Then Return False
 
-            Dim buildFolder As String = Path.Combine(Path.Combine(workFolder, "Setups\"), schemeGUID)
+            Dim buildFolder As String = Path.Combine(Path.Combine(workFolder, "Setups"), schemeGUID)
             Directory.CreateDirectory(buildFolder)
             File.Copy(setupPath, Path.Combine(buildFolder, archiveName & ".exe"), True)
 

@@ -53,6 +53,8 @@ Public Class HTTP
         End If
         response.BinaryWrite(data)
         response.Flush()
+        ' What the handler writes after this (e.g. the page's own HTML) is not sent.
+        response.SuppressContent = True
         HttpContext.Current.ApplicationInstance.CompleteRequest()
     End Sub
 

@@ -79,7 +79,7 @@ Namespace Helpers
         Public Shared Property LastBuildPath As String = ""
 
         Public Shared Function BuildFolder(softwareFolderPath As String, schemeGUID As String) As String
-            Return Path.Combine(Path.Combine(softwareFolderPath, "Setups\"), schemeGUID)
+            Return Path.Combine(Path.Combine(softwareFolderPath, "Setups"), schemeGUID)
         End Function
 
         ''' <summary>The version text of the scheme's last build (dateOnly: its date without the time); sets LastBuildPath.</summary>

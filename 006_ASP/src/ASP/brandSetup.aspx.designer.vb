@@ -2,6 +2,7 @@ Namespace ASP
 <System.Runtime.CompilerServices.CompilerGlobalScope()> _
 Public Class editor_phone_params_brandsetup_aspx
     Inherits Global.editor_phone_params_brandSetup
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Private Shared __initialized As Boolean
 

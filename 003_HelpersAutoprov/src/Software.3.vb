@@ -85,13 +85,15 @@ Partial Public Class Software
     ''' when it fails.
     ''' </summary>
     Public Shared Function GenerateNinjaEnterpriseZip(ByRef err As String, ByVal brandPrefix As String, ByVal apr As Byte()) As Boolean
+        Dim softwareZip As Byte()
         Try
-            HelpersBrileVia.HTTP.ResponseBYTE(Zip(New Dictionary(Of String, Byte()) From {{brandPrefix & ".apr", apr}}), brandPrefix & ".zip", HelpersBrileVia.HTTP.ResponseType.application_ZIP)
-            Return True
+            softwareZip = Zip(New Dictionary(Of String, Byte()) From {{brandPrefix & ".apr", apr}})
         Catch ex As Exception
             err = ex.Message
             Return False
         End Try
+        HelpersBrileVia.HTTP.ResponseBYTE(softwareZip, brandPrefix & ".zip", HelpersBrileVia.HTTP.ResponseType.application_ZIP)
+        Return True
     End Function
 
     ''' <summary>

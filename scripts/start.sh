@@ -34,8 +34,8 @@ echo "== run directory $RUN"
 rm -rf "$SITE"
 mkdir -p "$SITE/bin" "$SITE/js" "$SITE/styles" "$RUN/logs" "$RUN/nginx"
 cp -r "$ROOT/site/." "$SITE/"
-# every assembly the site's projects build, with their dependencies (tests left out)
-grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/' | while read -r proj; do
+# every assembly the site's projects build, with their dependencies (tests and the setup builder's tools left out)
+grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/\|^stubs/SetupCompiler/\|^stubs/CodeSign/' | while read -r proj; do
     out=$(dirname "$proj")/bin/Debug
     cp "$out"/*.dll "$SITE/bin/"
     cp "$out"/*.pdb "$SITE/bin/" 2>/dev/null || true

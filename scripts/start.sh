@@ -34,8 +34,8 @@ echo "== run directory $RUN"
 rm -rf "$SITE"
 mkdir -p "$SITE/bin" "$SITE/js" "$SITE/styles" "$RUN/logs" "$RUN/nginx"
 cp -r "$ROOT/site/." "$SITE/"
-# every assembly the site's projects build, with their dependencies (tests left out)
-grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/' | while read -r proj; do
+# every assembly the site's projects build, with their dependencies (tests and the setup builder's tools left out)
+grep -o 'Project Path="[^"]*"' Autoprov.slnx | cut -d'"' -f2 | grep -v '^tests/\|^stubs/SetupCompiler/\|^stubs/CodeSign/' | while read -r proj; do
     out=$(dirname "$proj")/bin/Debug
     cp "$out"/*.dll "$SITE/bin/"
     cp "$out"/*.pdb "$SITE/bin/" 2>/dev/null || true
@@ -59,6 +59,12 @@ if [ ! -f "$RUN/$CONFIG" ]; then
 </NinjaAutoprov>
 XML
 fi
+# the setup builder's outside programs (stand-ins) where web.config's SetupCompiler/CodeSign name them, a setup
+# template carrying a version resource (made by the compiler's stand-in) and the APR template
+mkdir -p "$RUN/tools" "$RUN/C:\\NinjaAutoprovAppData\\Templates\\"
+cp stubs/SetupCompiler/bin/Debug/SetupCompiler.exe stubs/CodeSign/bin/Debug/CodeSign.exe "$RUN/tools/"
+mono "$RUN/tools/SetupCompiler.exe" /template "$RUN/C:\\NinjaAutoprovAppData\\Templates\\/Autoprov_Setup.exe" 6.5.3 6.5.3.1
+[ -f "$RUN/c:\\xwcg\\xwcg_template.apr" ] || printf '[APR]\r\n' > "$RUN/c:\\xwcg\\xwcg_template.apr"
 
 echo "== browser scripts (npm)"
 NPM=$RUN/npm/node_modules

@@ -12,7 +12,7 @@ Imports HelpersBrileVia
 ''' licence in application state, and requests going through ASP.NET's whole pipeline (sessions, the
 ''' sign-in, the page compiled from its markup).
 ''' </summary>
-Public Class Site
+Partial Public Class Site
     Inherits MarshalByRefObject
 
     Private Shared _current As Site

@@ -43,7 +43,9 @@ Public Class BrandSetupTests
     Private Shared Function ProductVersion(exe As Byte()) As String
         Dim f As String = Path.GetTempFileName()
         File.WriteAllBytes(f, exe)
-        Return FileVersionInfo.GetVersionInfo(f).ProductVersion
+        Dim version As String = FileVersionInfo.GetVersionInfo(f).ProductVersion
+        File.Delete(f)
+        Return version
     End Function
 
     <Fact>

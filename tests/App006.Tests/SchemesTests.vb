@@ -12,8 +12,9 @@ Public Class SchemesTests
                                                                              {"LoginName", "g006"}, {"LoginPsw", "pw006"}, {"Firstname", "G"}, {"Lastname", "Six"}, {"Email", ""}, {"Deleted", 0}})
     End Sub
 
-    ''' <summary>A signed-in browser on the page, showing the schemes whose description starts with prefix (none left from before).</summary>
+    ''' <summary>A signed-in browser on the page, showing the schemes whose description starts with prefix (none left from before), the site unlicensed.</summary>
     Private Shared Function Open(prefix As String) As Browser
+        Db.UseLicence(Nothing)
         Db.Execute(String.Format("DELETE FROM ninja_schemes WHERE Description LIKE '{0}%'", prefix))
         Dim b As New Browser
         b.SignIn("g006", "pw006")

@@ -25,7 +25,8 @@ Partial Public Class Site
     End Property
 
     Private Shared Function Start() As Site
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "app006_site")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "app006_" & Guid.NewGuid.ToString("N"))
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Directory.Delete(dir, True)
         Directory.CreateDirectory(Path.Combine(dir, "bin"))
         For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
             File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)), True)
@@ -305,8 +306,6 @@ Public Class Browser
     End Function
 
     Private Function Keep(r As Response) As Response
-        If r.Status = 500 Then IO.File.WriteAllText("/tmp/g6err_" & Now.Ticks & ".html", r.Html) 'DEBUG
-        IO.File.WriteAllText("/tmp/g6req_" & Now.Ticks & ".html", r.Status & vbLf & _path & vbLf & String.Join(vbLf, _fields.Select(Function(f) f.Key & "=" & Left(f.Value, 60))) & vbLf & r.Html) 'DEBUG
         Dim setCookie As String = Nothing
         If r.Headers.TryGetValue("Set-Cookie", setCookie) Then _cookie = setCookie.Split(";"c)(0)
         If r.Headers.ContainsKey("Content-Disposition") Then Return r

@@ -71,15 +71,16 @@ public partial class Queries2
         public static DataSet getAccounts(string schemeGUID, string groupGUID, bool addEmptyRow, bool deletedAccounts,
             string alphaIndex, Consts.Filter.Accounts filter)
         {
+            ArrayList values = new ArrayList();
             StringBuilder sbFilter = new StringBuilder();
-            sbFilter.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID='{1}'", tableNameAccounts, EscapeSqlValue(schemeGUID));
+            sbFilter.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID={1}", tableNameAccounts, SqlParam(values, schemeGUID));
             if (groupGUID != "")
-                sbFilter.AppendFormat(" AND GroupGUID='{0}'", EscapeSqlValue(groupGUID));
+                sbFilter.AppendFormat(" AND GroupGUID={0}", SqlParam(values, groupGUID));
             if (deletedAccounts)
                 sbFilter.Append(" AND Deleted=0");
-            sbFilter.Append(AlphaIndexFilter(filter.ToString(), alphaIndex));
+            sbFilter.Append(AlphaIndexFilter(filter.ToString(), alphaIndex, values));
             sbFilter.Append(" ORDER BY description");
-            DataTable dAccounts = SQL2.GetDataTable(sbFilter.ToString());
+            DataTable dAccounts = SqlTable(sbFilter.ToString(), values.ToArray());
             dAccounts.Columns.Add(new DataColumn("boolActive", typeof(bool)));
             foreach (DataRow row in dAccounts.Rows)
                 row["boolActive"] = System.Convert.ToBoolean(row["active"]);
@@ -103,8 +104,9 @@ public partial class Queries2
         public static bool DuplicateCredentials(ArrayList oldAccountGUIDs, ArrayList newAccountGUIDs)
         {
             ArrayList aCredentials = new ArrayList();
-            string filter = string.Format("AccountGUID IN ({0})", InList(oldAccountGUIDs));
-            foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableNameCredentials, filter).Rows)
+            ArrayList values = new ArrayList();
+            string sql = string.Format("SELECT * FROM {0} WHERE AccountGUID IN ({1})", tableNameCredentials, InList(oldAccountGUIDs, values));
+            foreach (DataRow row in SqlTable(sql, values.ToArray()).Rows)
             {
                 ArrayList aParams = new ArrayList();
                 aParams.Add(new SQL2.FieldValue("AccountGUID", newAccountGUIDs[oldAccountGUIDs.IndexOf(row["AccountGUID"])]));
@@ -135,9 +137,8 @@ public partial class Queries2
         private static bool RemoveAccounts(string callerFunction, string field, string value)
         {
             SQL2.CallerFunction = callerFunction;
-            StringBuilder sbFilter = new StringBuilder();
-            sbFilter.AppendFormat("AccountGUID IN (SELECT GUID FROM {0} WHERE {1}='{2}')", tableNameAccounts, field, EscapeSqlValue(value));
-            SQL2.DELETE_FROM_TABLE(tableNameCredentials, sbFilter);
+            RunSql(command => command.ExecuteNonQuery(), string.Format("DELETE FROM {0} WHERE AccountGUID IN (SELECT GUID FROM {1} WHERE {2}=@p0)",
+                tableNameCredentials, tableNameAccounts, field), value);
             return Common.DELETE_FROM_TABLE(callerFunction, dbTables.Accounts, value, field);
         }
     }

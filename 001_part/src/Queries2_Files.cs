@@ -14,8 +14,8 @@ public partial class Queries2
         public static DataTable GetFiles(string schemeGUID, bool withFileBytes)
         {
             string columns = withFileBytes ? "*" : "GUID, SchemeGUID, FileName, FileSize, CreatedDate";
-            return SQL2.SELECT_FROM_TABLE(DB.GetTableName(dbTables.Files), columns, "FileName", SQL2.OrderBY.ASC,
-                string.Format("SchemeGUID='{0}'", EscapeSqlValue(schemeGUID)));
+            return SqlTable(string.Format("SELECT {0} FROM {1} WHERE SchemeGUID=@p0 ORDER BY FileName ASC", columns, DB.GetTableName(dbTables.Files)),
+                schemeGUID);
         }
     }
 }

@@ -13,21 +13,20 @@ public partial class Queries2
         /// </summary>
         public static bool ExportSchemes(ref DataSet ds, string schemeGUID)
         {
-            string guid = EscapeSqlValue(schemeGUID);
-            string bySchemeGUID = string.Format("SchemeGUID='{0}'", guid);
-            AddTable(ds, dbTables.Schemes, string.Format("GUID='{0}'", guid));
-            AddTable(ds, dbTables.Params, bySchemeGUID);
-            AddTable(ds, dbTables.Files, bySchemeGUID);
-            AddTable(ds, dbTables.Groups, bySchemeGUID);
-            AddTable(ds, dbTables.Accounts, bySchemeGUID);
+            string bySchemeGUID = "SchemeGUID=@p0";
+            AddTable(ds, dbTables.Schemes, "GUID=@p0", schemeGUID);
+            AddTable(ds, dbTables.Params, bySchemeGUID, schemeGUID);
+            AddTable(ds, dbTables.Files, bySchemeGUID, schemeGUID);
+            AddTable(ds, dbTables.Groups, bySchemeGUID, schemeGUID);
+            AddTable(ds, dbTables.Accounts, bySchemeGUID, schemeGUID);
             AddTable(ds, dbTables.Credentials, string.Format("AccountGUID IN (SELECT GUID FROM {0} WHERE {1})",
-                DB.GetTableName(dbTables.Accounts), bySchemeGUID));
+                DB.GetTableName(dbTables.Accounts), bySchemeGUID), schemeGUID);
             return ds.Tables[DB.GetTableName(dbTables.Schemes)].Rows.Count > 0;
         }
 
-        private static void AddTable(DataSet ds, dbTables dbTable, string condition)
+        private static void AddTable(DataSet ds, dbTables dbTable, string condition, string schemeGUID)
         {
-            DataTable dTable = SQL2.SELECT_FROM_TABLE(DB.GetTableName(dbTable), condition);
+            DataTable dTable = SqlTable(string.Format("SELECT * FROM {0} WHERE {1}", DB.GetTableName(dbTable), condition), schemeGUID);
             dTable.TableName = DB.GetTableName(dbTable);
             ds.Tables.Add(dTable);
         }

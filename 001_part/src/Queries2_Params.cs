@@ -35,9 +35,9 @@ public partial class Queries2
         /// </summary>
         public static DataTable getParams_DT(string schemeGUID, ParamsTypes paramsType, bool addEmptyRow)
         {
-            string sql = string.Format("SELECT * FROM {0} WHERE SchemeGUID='{1}' AND paramsType={2} AND Deleted=0",
-                DB.GetTableName(dbTables.Params), EscapeSqlValue(schemeGUID), (int)paramsType);
-            DataTable dTable = SQL2.GetDataTable(sql);
+            string sql = string.Format("SELECT * FROM {0} WHERE SchemeGUID=@p0 AND paramsType=@p1 AND Deleted=0",
+                DB.GetTableName(dbTables.Params));
+            DataTable dTable = SqlTable(sql, schemeGUID, (int)paramsType);
             if (addEmptyRow)
             {
                 DataRow newRow = dTable.NewRow();

@@ -88,20 +88,22 @@ public partial class Queries2
         public static DataSet getSchemes(bool viewAll, ArrayList agentSchemes, string agentGUID, bool brands,
             bool deletedSchemes, string alphaIndex, int pollTimer, List<XLicense.LicBrand> licenceBrands, string setupsPath)
         {
+            ArrayList values = new ArrayList();
             StringBuilder sbFilter = new StringBuilder();
-            sbFilter.AppendFormat("isBrand={0}", brands ? 1 : 0);
+            sbFilter.AppendFormat("SELECT * FROM {0} WHERE isBrand={1}", dbTable, SqlParam(values, brands ? 1 : 0));
             if (deletedSchemes)
                 sbFilter.Append(" AND Deleted=0");
-            sbFilter.Append(AlphaIndexFilter("Description", alphaIndex));
+            sbFilter.Append(AlphaIndexFilter("Description", alphaIndex, values));
             if (!viewAll)
-                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(agentSchemes));
+                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(agentSchemes, values));
             else if (!string.IsNullOrEmpty(agentGUID))
             {
-                string schemes = Convert.ToString(SQL2.SELECT_SCALAR_FROM_TABLE(DB.GetTableName(dbTables.ninja_agents), "Schemes",
-                    string.Format("GUID='{0}'", EscapeSqlValue(agentGUID)), typeof(string)));
-                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(HelpersBrileVia.Common.StringToArrayList(schemes, ";", typeof(string))));
+                string schemes = Convert.ToString(RunSql(command => command.ExecuteScalar(),
+                    string.Format("SELECT Schemes FROM {0} WHERE GUID=@p0", DB.GetTableName(dbTables.ninja_agents)), agentGUID));
+                sbFilter.AppendFormat(" AND GUID IN ({0})", InList(HelpersBrileVia.Common.StringToArrayList(schemes, ";", typeof(string)), values));
             }
-            DataTable dSchemes = SQL2.SELECT_FROM_TABLE(dbTable, "*", "Description", SQL2.OrderBY.ASC, sbFilter.ToString());
+            sbFilter.Append(" ORDER BY Description ASC");
+            DataTable dSchemes = SqlTable(sbFilter.ToString(), values.ToArray());
             foreach (string column in gridTextColumns)
                 dSchemes.Columns.Add(new DataColumn(column, typeof(string)));
             foreach (string column in gridBoolColumns)

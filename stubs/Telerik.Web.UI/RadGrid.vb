@@ -595,7 +595,8 @@ Public MustInherit Class GridColumn
     End Function
 End Class
 
-Public Class GridBoundColumn
+''' <summary>A column bound to a field of the data: DataField, or its UniqueName when that is empty.</summary>
+Public MustInherit Class GridEditableColumn
     Inherits GridColumn
 
     Public Property DataField As String = ""
@@ -605,6 +606,10 @@ Public Class GridBoundColumn
             Return If(DataField > "", DataField, UniqueName)
         End Get
     End Property
+End Class
+
+Public Class GridBoundColumn
+    Inherits GridEditableColumn
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridDataItem)
         MyBase.InitializeCell(cell, item)
@@ -626,15 +631,7 @@ Public Class GridBoundColumn
 End Class
 
 Public Class GridCheckBoxColumn
-    Inherits GridColumn
-
-    Public Property DataField As String = ""
-
-    Friend Overrides ReadOnly Property DataFieldName As String
-        Get
-            Return If(DataField > "", DataField, UniqueName)
-        End Get
-    End Property
+    Inherits GridEditableColumn
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridDataItem)
         MyBase.InitializeCell(cell, item)
@@ -652,19 +649,12 @@ Public Class GridCheckBoxColumn
 End Class
 
 Public Class GridDropDownColumn
-    Inherits GridColumn
+    Inherits GridEditableColumn
 
-    Public Property DataField As String = ""
     ''' <summary>The table of the grid's DataSet that holds the list.</summary>
     Public Property ListDataMember As String = ""
     Public Property ListValueField As String = ""
     Public Property ListTextField As String = ""
-
-    Friend Overrides ReadOnly Property DataFieldName As String
-        Get
-            Return If(DataField > "", DataField, UniqueName)
-        End Get
-    End Property
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridDataItem)
         MyBase.InitializeCell(cell, item)

@@ -68,19 +68,19 @@ mono "$RUN/tools/SetupCompiler.exe" /template "$RUN/C:\\NinjaAutoprovAppData\\Te
 
 echo "== browser scripts (npm)"
 NPM=$RUN/npm/node_modules
-if [ ! -d "$NPM/kendo-ui-core" ]; then
+if [ ! -f "$NPM/kendo-ui-core/umd/kendo.ui.core.min.js" ]; then
     npm install --prefix "$RUN/npm" --no-save --no-package-lock --no-audit --no-fund --loglevel=error \
-        jquery@3.6.4 jquery-ui@1.14.2 tablednd@1.0.5 kendo-ui-core@2022.2.621 \
+        jquery@3.6.4 jquery-ui@1.14.2 tablednd@1.0.5 kendo-ui-core@2023.1.117 \
         || echo "npm install failed: the pages run without their browser scripts"
 fi
-if [ -d "$NPM/kendo-ui-core" ]; then
+if [ -f "$NPM/kendo-ui-core/umd/kendo.ui.core.min.js" ]; then
     cp "$NPM/jquery/dist/jquery.js" "$NPM/jquery/dist/jquery.min.js" "$SITE/js/"
     cp "$NPM/tablednd/dist/jquery.tablednd.js" "$SITE/js/"
     cp "$NPM/tablednd/dist/jquery.tablednd.js" "$SITE/js/tablednd.js"
     cp "$NPM/jquery-ui/dist/jquery-ui.js" "$NPM/jquery-ui/dist/jquery-ui.min.js" "$SITE/js/"
     cp -r "$NPM/jquery-ui/dist/themes/base" "$SITE/styles/jquery-ui"
-    cp "$NPM/kendo-ui-core/js/kendo.ui.core.min.js" "$SITE/js/kendo.all.min.js"
-    cp -r "$NPM/kendo-ui-core/js/cultures" "$NPM/kendo-ui-core/js/messages" "$SITE/js/" 2>/dev/null || true
+    # the browser (UMD) build of Kendo UI Core; its js/ folder holds modules for bundlers
+    cp "$NPM/kendo-ui-core/umd/kendo.ui.core.min.js" "$SITE/js/kendo.all.min.js"
     cp -r "$NPM/kendo-ui-core/css/web/." "$SITE/styles/"
 fi
 

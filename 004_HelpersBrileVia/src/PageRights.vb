@@ -45,10 +45,11 @@ Public Class PageRights
     'CLEAR HTML Body
     Public Shared Sub ClearPageControls(ByVal noRightText As String)
         ' Only top-level controls are hidden (on a page with a master page, those of the form, so
-        ' the form still renders the page's start-up scripts, e.g. a dialog). A hidden control does
-        ' not render its children.
+        ' the form still renders the page's start-up scripts, e.g. a dialog; before the form's own
+        ' Init, as from a control's Init, there is no Page.Form yet and the whole page is hidden).
+        ' A hidden control does not render its children.
         Dim aPage As System.Web.UI.Page = System.Web.HttpContext.Current.Handler
-        For Each control As System.Web.UI.Control In If(aPage.Master Is Nothing, aPage.Controls, aPage.Form.Controls)
+        For Each control As System.Web.UI.Control In If(aPage.Master Is Nothing OrElse aPage.Form Is Nothing, aPage.Controls, aPage.Form.Controls)
             control.Visible = False
         Next 'control
         ' In VB, Nothing compares equal to "", so a missing text writes nothing. The text is

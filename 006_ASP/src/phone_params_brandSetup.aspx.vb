@@ -75,7 +75,7 @@ Public Class editor_phone_params_brandSetup
       If Me.vars Is Nothing OrElse Me.vars.agent.GUID = "" Then
         Response.Redirect("../../editor/builder/error.aspx")
       End If
-      PageRights.HasPageRights(Me.vars.agent, 81, 82, "You are not allowed to see this page!")
+      PageRights.HasPageRights(Me.vars.agent, PageRights.HasRight(Me.vars.agent, 81), PageRights.HasRight(Me.vars.agent, 82), "You are not allowed to see this page!")
       gScheme = AutoprovLibs.v2.Queries.Scheme.GetScheme(Request.QueryString("sid"))
       ' With no matching scheme, labels, values and scripts are never loaded.
       If gScheme.GUID = "" Then

@@ -56,6 +56,16 @@ Public Class BrandSetupTests
     End Sub
 
     <Fact>
+    Public Sub AgentWithoutTheSetupRights_SeesTheNoRightsText_WithTheRightsThePage()
+        Open()
+        For Each rights In {"", "81"}
+            Dim html As String = Browser.SignInAgent("a006a006a006a006a006a006a006a5e8", "s006n", rights).Get(PagePath, "sid=" & Sid).Html
+            Assert.Equal(rights = "", html.Contains("You are not allowed to see this page!"))
+            Assert.Equal(rights <> "", html.Contains("id=""ctl00_cph_01_btn_GenerateSoftware"""))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SchemeNotInDb_ShowsItsMessage()
         Dim b = Open()
         Assert.Contains("akDialogShow('Can not find scheme in the DB!', false, 0)", b.Get(PagePath, "sid=00000000000000000000000000000000").Html)

@@ -35,6 +35,16 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
+    Public Sub AgentWithoutTheSchemesRights_SeesTheNoRightsText_WithTheRightsThePage()
+        For Each rights In {"", "1"}
+            Dim r = Browser.SignInAgent("a006a006a006a006a006a006a006a009", "g006n", rights).Get(PagePath)
+            Assert.Equal(200, r.Status)
+            Assert.Equal(rights = "", r.Html.Contains("You are not allowed to see this page!"))
+            Assert.Equal(rights <> "", r.Html.Contains("id=""ctl00_cph_01_rGrid"""))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Job1_ListsPagesAndFiltersByIndexAndAgent()
         Dim b = Open("Q6L")
         Dim guids = Enumerable.Range(1, 25).Select(Function(i) Db.AddScheme(String.Format("Q6L {0:00}", i), "q6lphone" & i)).ToList
@@ -201,10 +211,7 @@ Public Class SchemesTests
             Assert.DoesNotContain("Q6B one", b.Html)
 
             ' the view toggle is a distributor's: an agent with the schemes rights, as a distributor
-            Db.SaveRow("ninja_agents", New Dictionary(Of String, Object) From {{"GUID", "a006a006a006a006a006a006a006a008"}, {"Active", 1}, {"IsSuperAdmin", 0}, {"Rights", "1;2"}, {"Schemes", ""},
-                                                                               {"LoginName", "g006d"}, {"LoginPsw", "pw006d"}, {"Firstname", "D"}, {"Lastname", "Six"}, {"Email", ""}, {"Deleted", 0}})
-            Dim d As New Browser
-            d.SignIn("g006d", "pw006d")
+            Dim d = Browser.SignInAgent("a006a006a006a006a006a006a006a008", "g006d", "1;2")
             d.Get("agent_type.axd", "type=" & CInt(HelpersBrileVia.Enums.AgentType.distributor))
             d.Get(PagePath, "alphaIndex=Q6B")
             Assert.DoesNotContain("Q6B one", d.Html)

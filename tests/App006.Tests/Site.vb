@@ -253,6 +253,16 @@ Public Class Browser
         Return Keep(Site.Current.Send(path, query, Nothing, _cookie))
     End Function
 
+    ''' <summary>A browser signed in as a new agent (no super admin) of that GUID and login, with the rights given (e.g. "1;2").</summary>
+    Public Shared Function SignInAgent(guid As String, login As String, rights As String) As Browser
+        Site.Current.Execute("DELETE FROM ninja_agents WHERE LoginName='" & login & "'")
+        Site.Current.SaveRow("ninja_agents", New Dictionary(Of String, Object) From {{"GUID", guid}, {"Active", 1}, {"IsSuperAdmin", 0}, {"Rights", rights}, {"Schemes", ""},
+                                                                                 {"LoginName", login}, {"LoginPsw", "pw"}, {"Firstname", login}, {"Lastname", "Six"}, {"Email", ""}, {"Deleted", 0}})
+        Dim b As New Browser
+        b.SignIn(login, "pw")
+        Return b
+    End Function
+
     ''' <summary>Signs in through ~/signin.aspx.</summary>
     Public Function SignIn(login As String, password As String) As Response
         [Get]("signin.aspx")

@@ -68,6 +68,19 @@ Public Class Software
     End Sub
 
 
+    ''' <summary>The folder of the scheme's built setups: Setups\&lt;schemeGUID&gt;\ under workFolder.</summary>
+    Public Shared Function BuildFolder(ByVal workFolder As String, ByVal schemeGUID As String) As String
+        Return Path.Combine(Path.Combine(workFolder, "Setups"), schemeGUID)
+    End Function
+
+    ''' <summary>The scheme's last built setup: the newest .exe in its BuildFolder; Nothing when there is none.</summary>
+    Public Shared Function LastBuild(ByVal workFolder As String, ByVal schemeGUID As String) As FileInfo
+        If schemeGUID = "" Then Return Nothing
+        Dim folder As New DirectoryInfo(BuildFolder(workFolder, schemeGUID))
+        If Not folder.Exists Then Return Nothing
+        Return folder.GetFiles("*.exe").OrderByDescending(Function(f) f.LastWriteTime).FirstOrDefault
+    End Function
+
     Public Const SetupCompilerSetting As String = "SetupCompiler"
     Public Const CodeSignSetting As String = "CodeSign"
 
@@ -122,7 +135,7 @@ Public Class Software
             If Not RunTool(err, SetupCompilerSetting, String.Format("""{0}""", scriptPath)) Then Return False
             If signSoftware AndAlso Not RunTool(err, CodeSignSetting, String.Format("sign ""{0}""", setupPath)) Then Return False
 
-            Dim buildFolder As String = Path.Combine(Path.Combine(workFolder, "Setups"), schemeGUID)
+            Dim buildFolder As String = Software.BuildFolder(workFolder, schemeGUID)
             Directory.CreateDirectory(buildFolder)
             File.Copy(setupPath, Path.Combine(buildFolder, archiveName & ".exe"), True)
 

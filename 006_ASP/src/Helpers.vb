@@ -78,17 +78,10 @@ Namespace Helpers
         ''' <summary>The path of the build the last getBuildVersionNumber found ("" for none).</summary>
         Public Shared Property LastBuildPath As String = ""
 
-        Public Shared Function BuildFolder(softwareFolderPath As String, schemeGUID As String) As String
-            Return Path.Combine(Path.Combine(softwareFolderPath, "Setups"), schemeGUID)
-        End Function
-
         ''' <summary>The version text of the scheme's last build (dateOnly: its date without the time); sets LastBuildPath.</summary>
         Public Shared Function getBuildVersionNumber(softwareFolderPath As String, schemeGUID As String, dateOnly As Boolean) As String
             LastBuildPath = ""
-            If schemeGUID = "" Then Return NoVersionInfoText
-            Dim folder As New DirectoryInfo(BuildFolder(softwareFolderPath, schemeGUID))
-            If Not folder.Exists Then Return NoVersionInfoText
-            Dim setup As FileInfo = folder.GetFiles("*.exe").OrderByDescending(Function(f) f.LastWriteTime).FirstOrDefault
+            Dim setup As FileInfo = HelpersAutoprov.Software.LastBuild(softwareFolderPath, schemeGUID)
             If setup Is Nothing Then Return NoVersionInfoText
             LastBuildPath = setup.FullName
             Dim versionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(setup.FullName)

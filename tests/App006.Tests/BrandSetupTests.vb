@@ -87,6 +87,19 @@ Public Class BrandSetupTests
     End Sub
 
     <Fact>
+    Public Sub BrandService_SendsTheSchemesLastBuild_ElseNotFound()
+        Dim brand = Function(schemeGUID As String) Db.Send("services.aspx", "brand=" & Convert.ToBase64String(Encoding.UTF8.GetBytes(schemeGUID)).TrimEnd("="c) & ".exe", Nothing, "")
+        Dim b = Open()
+        Assert.Equal(404, brand(Sid).Status)
+        b.Click("btn_GenerateSoftware")
+        Dim r = brand(Sid)
+        Assert.Equal(File.ReadAllBytes("C:/NinjaAutoprovAppData/Setups/" & Sid & "/NinjaSetup.exe"), r.Body)
+        Assert.Contains("filename=""NinjaSetup.exe""", r.Headers("Content-Disposition"))
+        Assert.Equal(404, brand("00000000000000000000000000000000").Status)
+        Assert.Equal(404, Db.Send("services.aspx", "brand=%25.exe", Nothing, "").Status)
+    End Sub
+
+    <Fact>
     Public Sub VersionInfo_ShowsTheLastBuild()
         Dim b = Open()
         Assert.Contains("No version data available!", b.Html)

@@ -125,8 +125,17 @@ Partial Public Class Site
         Queries2.Accounts.Save(Common.NewGUID(32), schemeGUID, group, 1, "account", AutoprovConsts.Polls.none, "user", "pwd", "", "", True, 0, True)
     End Sub
 
+    ''' <summary>The scheme GUIDs in the site's cached poll data (Application_PollData) or profiles (Application_Profiles); none when nothing is cached.</summary>
+    Public Function CachedSchemes(varName As String) As String()
+        NewContext()
+        Dim value As Object = HttpContext.Current.Application(varName)
+        If value Is Nothing Then Return {}
+        If TypeOf value Is DataSet Then Return CType(value, DataSet).Tables("PollSchemes").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("GUID"))).ToArray
+        Return CType(value, List(Of AutoprovLibs.v2.Structures.AutoprovProfile)).Select(Function(p) p.Scheme.GUID).ToArray
+    End Function
+
     ''' <summary>One request through ASP.NET (body Nothing: a GET).</summary>
-    Public Function Send(path As String, query As String, body As String, cookie As String) As Response
+    Public Function Send(path As String, query As String, body As Byte(), cookie As String) As Response
         Dim worker As New Worker(path, query, body, cookie)
         HttpRuntime.ProcessRequest(worker)
         worker.Done.WaitOne(60000)
@@ -147,11 +156,11 @@ Partial Public Class Site
         Private ReadOnly _cookie As String
         Private ReadOnly _out As New MemoryStream
 
-        Public Sub New(path As String, query As String, body As String, cookie As String)
+        Public Sub New(path As String, query As String, body As Byte(), cookie As String)
             MyBase.New(path.TrimStart("/"c), query, TextWriter.Null)
             _path = "/" & path.TrimStart("/"c)
             _cookie = cookie
-            If body IsNot Nothing Then _body = Text.Encoding.UTF8.GetBytes(body)
+            _body = body
         End Sub
 
         Public Overrides Function GetUriPath() As String
@@ -276,7 +285,7 @@ Public Class Browser
         _fields.RemoveAll(Function(f) f.Key = name)
         _fields.Add(New KeyValuePair(Of String, String)(name, value))
         Dim body = String.Join("&", _fields.Select(Function(f) HttpUtility.UrlEncode(f.Key) & "=" & HttpUtility.UrlEncode(f.Value)))
-        Return Keep(Site.Current.Send(_path, _query, body, _cookie))
+        Return Keep(Site.Current.Send(_path, _query, Text.Encoding.UTF8.GetBytes(body), _cookie))
     End Function
 
     ''' <summary>Clicks the image button whose name ends with suffix.</summary>

@@ -27,6 +27,34 @@ Namespace ASP
                                            "Application_PollData", "Application_BrandParamSalts", "Application_Profiles"}
                 HelpersAutoprov.Application.SetApplicationGlobalVariable(varName, True)
             Next
+
+            ' the licence sync in the background, as the config's PhoneLicenses entry asks for it
+            Dim sync As AutoprovLibs.v2.Structures.Config.ServerSync = AutoprovLibs.v2.Config.GetConfig(False).ServerSyncs.Find(Function(x) x.Type = AutoprovLibs.v2.Structures.Sync.SyncType.PhoneLicenses)
+            If sync IsNot Nothing AndAlso sync.Enabled AndAlso sync.IsBgTask Then
+                Dim context As HttpContext = HelpersAutoprov.Application.GetApplicationGlobalVariable("Application_Context")
+                Dim period As TimeSpan = TimeSpan.FromMinutes(sync.BgTaskTimerInMinutes)
+                _licenceSync = New Threading.Timer(Sub() SyncLicenses(context, sync), Nothing, period, period)
+            End If
+        End Sub
+
+        ''' <summary>The timer of the background licence sync (Nothing when the config does not ask for it).</summary>
+        Private Shared _licenceSync As Threading.Timer
+
+        ''' <summary>
+        ''' One run of the licence sync outside a request, in the site's own context; with SaveXmlResults, its
+        ''' results as an XML file in XmlResultsFolder. A failed run is logged, and the next one comes on time.
+        ''' </summary>
+        Private Shared Sub SyncLicenses(context As HttpContext, sync As AutoprovLibs.v2.Structures.Config.ServerSync)
+            Try
+                HttpContext.Current = context
+                Dim results As List(Of AutoprovLibs.v2.Structures.Sync.SyncResult) = HelpersAutoprov.dbSync.PhoneLicensing.SyncLicenses()
+                If sync.SaveXmlResults Then
+                    IO.Directory.CreateDirectory(sync.XmlResultsFolder)
+                    HelpersBrileVia.Data.GenericToXML(results, "SyncResults").Save(IO.Path.Combine(sync.XmlResultsFolder, String.Format("sync_lic_{0:yyyyMMdd_HHmmss}.xml", Now)))
+                End If
+            Catch ex As Exception
+                HelpersBrileVia.Log.WriteLog("SyncLicenses", ex.Message)
+            End Try
         End Sub
 
     End Class

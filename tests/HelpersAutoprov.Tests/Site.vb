@@ -49,8 +49,8 @@ Public Module Site
         Call New SiteApplication().Start()
     End Sub
 
-    ''' <summary>The config file the start command writes: one MySQL connection (dbTypes 0).</summary>
-    Public Sub WriteConfig(database As String)
+    ''' <summary>The config file the start command writes: one MySQL connection (dbTypes 0); with serverSyncs (the XML of its ServerSyncs entries), those.</summary>
+    Public Sub WriteConfig(database As String, Optional serverSyncs As String = "")
         File.WriteAllText(ConfigFileName,
             "<?xml version=""1.0""?>" & vbLf &
             "<NinjaAutoprov>" & vbLf &
@@ -58,7 +58,7 @@ Public Module Site
             "  <PollCounterTimer>120</PollCounterTimer>" & vbLf &
             "  <dbConnections><dbConnection><Index>0</Index><ID>site</ID><Type>0</Type>" & vbLf &
             "    <ConnectionString>" & MariaDb(database) & "</ConnectionString></dbConnection></dbConnections>" & vbLf &
-            "</NinjaAutoprov>")
+            serverSyncs & "</NinjaAutoprov>")
     End Sub
 
     Public Function MariaDb(database As String) As String

@@ -17,10 +17,10 @@ Public Module SyncSites
     Public Const SaltKey As String = "group-salt"
 
     ''' <summary>A site started on an empty database with this licence (its start creates the licence tables).</summary>
-    Public Sub StartSite(database As String, license As HelpersAutoprov.XLicense.Lic)
+    Public Sub StartSite(database As String, license As HelpersAutoprov.XLicense.Lic, Optional serverSyncs As String = "")
         Site.NewSite()
         Site.EmptyDatabase(database)
-        Site.WriteConfig(database)
+        Site.WriteConfig(database, serverSyncs)
         HttpContext.Current.Application("Application_License") = license
         Site.Start()
     End Sub
@@ -69,6 +69,18 @@ Public Module SyncSites
             _listener.Start()
             Call New Thread(Sub() Serve()) With {.IsBackground = True}.Start()
         End Sub
+
+        ''' <summary>A fallback of the primary at primaryURL, its config holding the ServerSyncs given.</summary>
+        Public Sub StartFallback(database As String, primaryURL As String, serverSyncs As String)
+            StartSite(database, FallbackLicense(primaryURL), serverSyncs)
+            _site = HttpContext.Current
+        End Sub
+
+        ''' <summary>The licence codes in the site's database.</summary>
+        Public Function LicenceCodes() As Integer
+            HttpContext.Current = _site
+            Return SQL2.GetDataTable("SELECT * FROM ninja_keys_license_codes").Rows.Count
+        End Function
 
         Private Sub Serve()
             While _listener.IsListening

@@ -41,6 +41,39 @@ Public Class SyncTests
     End Sub
 
     <Fact>
+    Public Sub BackgroundSync_StartedWithTheSite_WhenItsConfigEntryIsOn()
+        Dim primaryURL As String = String.Format("http://127.0.0.1:{0}/", New Random().Next(20000, 30000))
+        Dim entry = Function(enabled As Boolean) String.Format("<ServerSyncs><ServerSync><Enabled>{0}</Enabled><Type>151</Type><TimeStamp>1899-12-31T00:00:00</TimeStamp><IsBgTask>true</IsBgTask>" &
+                                                               "<BgTaskTimerInMinutes>1</BgTaskTimerInMinutes><SaveXmlResults>true</SaveXmlResults><XmlResultsFolder>SyncResults/</XmlResultsFolder></ServerSync></ServerSyncs>", enabled.ToString.ToLower)
+        Dim domains As AppDomain() = {"primary", "off", "on"}.Select(Function(name) AppDomain.CreateDomain(name, Nothing, AppDomain.CurrentDomain.SetupInformation)).ToArray
+        Try
+            Dim primary As SyncSites.PeerSite = SyncSites.PeerSite.Create(domains(0))
+            primary.Start(primaryURL, SyncSites.PrimaryDb, "")
+            primary.SaveKeyWithPhone("555-0008")
+            Dim off As SyncSites.PeerSite = SyncSites.PeerSite.Create(domains(1))
+            off.StartFallback(SyncSites.FallbackDb & "_off", primaryURL, entry(False))
+            ' started last: the working directory (config file and results folder) is this site's
+            Dim [on] As SyncSites.PeerSite = SyncSites.PeerSite.Create(domains(2))
+            [on].StartFallback(SyncSites.FallbackDb, primaryURL, entry(True))
+
+            Dim results As New DirectoryInfo("SyncResults")
+            Dim until As Date = Now.AddSeconds(90)
+            While Not (results.Exists AndAlso results.GetFiles.Length > 0) AndAlso Now < until
+                Threading.Thread.Sleep(1000)
+                results.Refresh()
+            End While
+            Assert.Equal(1, [on].LicenceCodes())
+            Assert.Contains("<CountLicenseCodes>1</CountLicenseCodes>", File.ReadAllText(results.GetFiles.Single.FullName))
+            Assert.Equal(0, off.LicenceCodes())
+            primary.Stop()
+        Finally
+            For Each domain In domains
+                AppDomain.Unload(domain)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SyncRequest_ForAnotherServer_OrOfAnotherType_OrToAnUnlicensedSite_IsRefused()
         SyncSites.StartSite(SyncSites.PrimaryDb, SyncSites.PrimaryLicense(""))
         Dim refused = Function(target As String, requester As String, type As HelpersAutoprov.Enums.Sync.RequestType)

@@ -212,6 +212,9 @@ Namespace Global.AutoprovLibs.v2.Structures
             Public Property ErrorType As ErrorType
             Public Property Message As String
 
+            Public Sub New()
+            End Sub
+
             Public Sub New(ByVal _errorType As ErrorType, ByVal _message As String)
                 ErrorType = _errorType
                 Message = _message

@@ -126,6 +126,7 @@ public partial class Queries2
                     aThisAccountParams.Add(new SQL2.FieldValue("intUsername", row["intUsername"]));
                     aThisAccountParams.Add(new SQL2.FieldValue("intPassword", row["intPassword"]));
                     aThisAccountParams.Add(new SQL2.FieldValue("pcInfo", row["pcInfo"]));
+                    aThisAccountParams.Add(new SQL2.FieldValue("CostUnit", row["CostUnit"]));
                     aAccountsParams.Add(aThisAccountParams);
                 }
                 string tableAccounts = sqlAccounts;

@@ -262,12 +262,13 @@ public partial class Queries2
                         ArrayList oldAccountGUIDs = new ArrayList();
                         ArrayList newAccountGUIDs = new ArrayList();
                         ArrayList aAccountsParams = new ArrayList();
-                        // An account whose GroupGUID is not among the copied groups makes IndexOf
-                        // return -1, and indexing newGroupGUIDs with -1 throws. This includes
-                        // accounts whose group is deleted or absent.
+                        // An account whose GroupGUID is not among the copied groups (its group is
+                        // deleted or absent) is not copied.
                         foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlAccounts, filterGroups, SQL2.dbTypes.sqlServer).Rows)
                         {
-                            string newGroupGUID = Convert.ToString(newGroupGUIDs[oldGroupGUIDs.IndexOf(row["GroupGUID"])]);
+                            int groupIndex = oldGroupGUIDs.IndexOf(row["GroupGUID"]);
+                            if (groupIndex < 0) continue;
+                            string newGroupGUID = Convert.ToString(newGroupGUIDs[groupIndex]);
                             string newAccountGUID = HelpersBrileVia.Common.NewGUID(32);
                             oldAccountGUIDs.Add(row["GUID"]);
                             newAccountGUIDs.Add(newAccountGUID);
@@ -281,6 +282,7 @@ public partial class Queries2
                             aThisAccountParams.Add(new SQL2.FieldValue("intUsername", row["intUsername"]));
                             aThisAccountParams.Add(new SQL2.FieldValue("intPassword", row["intPassword"]));
                             aThisAccountParams.Add(new SQL2.FieldValue("pcInfo", row["pcInfo"]));
+                            aThisAccountParams.Add(new SQL2.FieldValue("CostUnit", row["CostUnit"]));
                             aAccountsParams.Add(aThisAccountParams);
                         }
                         string tableAccounts = sqlAccounts;

@@ -71,8 +71,9 @@ public class AccountsAndGroupsTests : Site
         Assert.True(Queries2.Groups.duplicateGroup(sales));
         string copy = (string)SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(dbTables.Groups), "Sales (BIS)", "description", $"SchemeGUID='{scheme}'")["GUID"];
         Assert.Equal(new[] { "Anna" }, Descriptions(Queries2.Accounts.getAccounts(scheme, copy)));
-        string copiedAccount = (string)Queries2.Accounts.getAccounts(scheme, copy).Rows[0]["GUID"];
-        Assert.Equal(1, Count(dbTables.Credentials, $"AccountGUID='{copiedAccount}' AND Username='Anna'"));
+        DataRow copiedAccount = Queries2.Accounts.getAccounts(scheme, copy).Rows[0];
+        Assert.Equal("Anna", copiedAccount["CostUnit"]);
+        Assert.Equal(1, Count(dbTables.Credentials, $"AccountGUID='{copiedAccount["GUID"]}' AND Username='Anna'"));
 
         Assert.True(Queries2.Groups.RemoveGroup(sales));
         Assert.Equal(0, Count(dbTables.Groups, $"GUID='{sales}'"));

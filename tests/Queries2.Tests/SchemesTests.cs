@@ -34,6 +34,8 @@ public class SchemesTests : Site
     {
         string office = NewScheme("Q2 Office", 15);
         NewAccount(office, NewGroup(office, "Sales"), "Anna");
+        // An account whose group is deleted is not copied with the accounts.
+        NewAccount(office, NewGroup(office, "Gone", 1), "Ghost");
         Assert.True(Queries2.Params.Save("", office, 1, ParamsTypes.Scheme, "", "a=1", -1, 0, false));
         Assert.True(SQL2.SaveRow(DB.GetTableName(dbTables.Files), new ArrayList { new SQL2.FieldValue("SchemeGUID", office),
             new SQL2.FieldValue("FileName", "a.cfg"), new SQL2.FieldValue("FileBytes", new byte[] { 1 }) }, "GUID", "", false));
@@ -65,8 +67,9 @@ public class SchemesTests : Site
         }
         Assert.Equal(new[] { 0, 1, 1 }, new[] { paramsOnly, withGroups, withAccounts }.Select(s => Count(dbTables.Groups, $"SchemeGUID='{s}'")));
         Assert.Equal(new[] { 0, 0, 1 }, new[] { paramsOnly, withGroups, withAccounts }.Select(s => Count(dbTables.Accounts, $"SchemeGUID='{s}'")));
-        string copiedAccount = (string)SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(dbTables.Accounts), withAccounts, "SchemeGUID")["GUID"];
-        Assert.Equal(1, Count(dbTables.Credentials, $"AccountGUID='{copiedAccount}'"));
+        DataRow copiedAccount = SQL2.SELECT_ROW_FROM_TABLE(DB.GetTableName(dbTables.Accounts), withAccounts, "SchemeGUID");
+        Assert.Equal("Anna", copiedAccount["CostUnit"]);
+        Assert.Equal(1, Count(dbTables.Credentials, $"AccountGUID='{copiedAccount["GUID"]}'"));
 
         foreach (string scheme in new[] { office, paramsOnly, withGroups, withAccounts })
         {

@@ -46,11 +46,11 @@ public abstract class Site
         return guid;
     }
 
-    /// <summary>Saves an account with one credentials row and returns its GUID.</summary>
+    /// <summary>Saves an account (its cost unit is its description) with one credentials row and returns its GUID.</summary>
     protected static string NewAccount(string schemeGUID, string groupGUID, string description, int deleted = 0)
     {
         string guid = HelpersBrileVia.Common.NewGUID(32);
-        Assert.True(Queries2.Accounts.Save(guid, schemeGUID, groupGUID, 1, description, Polls.none, "user", "secret", "", "", true, deleted, true));
+        Assert.True(Queries2.Accounts.Save(guid, schemeGUID, groupGUID, 1, description, Polls.none, "user", "secret", "", description, true, deleted, true));
         var credentials = new System.Collections.ArrayList
         {
             new SQL2.FieldValue("AccountGUID", guid), new SQL2.FieldValue("CredentialsIndex", 0), new SQL2.FieldValue("Username", description)

@@ -56,6 +56,13 @@ Public Class ReadBaseParamsTests
         Assert.Contains("<option selected=""selected"" value=""de"">", html)
         Assert.True(Checked(html, "cbox_skiplist_System_System_AdminPassword"))
         Assert.Equal("Hello" & vbCrLf & "there", New Form(html).Fields.First(Function(f) f.Key = "System_System_WelcomeText").Value)
+
+        ' One account fewer than stored: the tabs are rebuilt without Account1.
+        form = New Form(html)
+        form.SetField("System_System_MaxProxies", "1")
+        html = site.Request(form.Save())
+        Assert.True(html.Contains("Scheme params saved successfully"), html)
+        Assert.DoesNotContain("<li>Account1</li>", html)
     End Sub
 
     <Fact>

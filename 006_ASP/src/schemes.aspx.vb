@@ -650,6 +650,7 @@ Partial Class editor_phone_params_schemes
         'set buttons with the link
         Dim sid As String = dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID)
         Dim phoneID As String = dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_phoneId)
+        dItem(_i_Description).Text = HttpUtility.HtmlEncode(dItem(_i_Description).Text)
         Dim desc As String = dItem(_i_Description).Text
         Dim validUntil As DateTime = dItem(_i_validUntil).Text
         Dim maxLicences As Integer = dItem(_i_maxLicences).Text
@@ -665,8 +666,10 @@ Partial Class editor_phone_params_schemes
         End If
 
         Dim lnkIcon As String = "<img src=""{0}"" alt=""{1}"" border=""0"" />"
-        Dim urlTemplate As String = String.Format("return showDetails({{0}}, '{0}', '{1}')", sid, desc)
-        Dim urlDuplicate As String = String.Format("showDuplicateScheme('{0}', '{1}')", sid, desc)
+        ' The description goes into a script string inside an onclick attribute.
+        Dim jsDesc As String = HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(desc))
+        Dim urlTemplate As String = String.Format("return showDetails({{0}}, '{0}', '{1}')", sid, jsDesc)
+        Dim urlDuplicate As String = String.Format("showDuplicateScheme('{0}', '{1}')", sid, jsDesc)
 
         Dim qsFetchUrl As New StringBuilder
         HelpersAutoprov.Software.BuildFetchUrlQS(qsFetchUrl, AutoprovConsts.Software.FetchURL.Names.Base, AutoprovConsts.Software.FetchURL.Values.Base)
@@ -725,7 +728,7 @@ Partial Class editor_phone_params_schemes
         If PollTimerText = "" Or PollTimerText = "&nbsp;" Then dItem(_i_pollTimer).Text = String.Format("{0}""", _license.pollTimer)
 
         'send message
-        Dim messageEditorParams() As String = New String() {"false", Enums.AutoprovMessageSenders.ByScheme, sid, "", "", desc}
+        Dim messageEditorParams() As String = New String() {"false", Enums.AutoprovMessageSenders.ByScheme, sid, "", "", jsDesc}
         Dim jsSendMessage As String = String.Format("showMessageEditor({0}, {1}, '{2}', '{3}', '{4}', '{5}')", messageEditorParams)
         dItem(_commSendMessage).Text = HelpersBrileVia.HTML.ImageTag(Consts.URLs.Images.Icons.x16.sendMessage, _t_sendMessage, jsSendMessage, "")
 
@@ -792,7 +795,7 @@ Partial Class editor_phone_params_schemes
             tbox_setupTemplate.Parent.Controls.Add(dd_setupTemplate)
             tbox_setupTemplate.CssClass = "tbox_scheme_setup_template"
 
-            Dim js As String = String.Format("savedBrandID={0}; savedSetupTemplate='{1}'; setSetupTemplates({0}, '{1}')", [brandID], tbox_setupTemplate.Text)
+            Dim js As String = String.Format("savedBrandID={0}; savedSetupTemplate='{1}'; setSetupTemplates({0}, '{1}')", [brandID], HttpUtility.JavaScriptStringEncode(tbox_setupTemplate.Text))
             ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "", js, True)
         End If
         tbox_setupTemplate = Nothing

@@ -116,6 +116,19 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
+    Public Sub Job2_DescriptionAndSetupTemplateStayTextInThePageAndItsScripts()
+        Dim b = Open("Q6X")
+        Dim guid = Db.AddScheme("Q6X <b>""it's""</b>", "q6xphone")
+        Db.Execute("UPDATE ninja_schemes SET SetupTemplate='6.7''12</script>' WHERE GUID='" & guid & "'")
+        b.Get(PagePath, "alphaIndex=Q6X")
+        Assert.DoesNotContain("<b>", b.Html)
+        Dim encoded = "Q6X &lt;b&gt;&quot;it&#39;s&quot;&lt;/b&gt;"
+        Assert.Contains(String.Format("showDuplicateScheme('{0}', '{1}')", guid, encoded), WebUtility.HtmlDecode(b.Html))
+        b.Click(b.ItemOf(encoded) & "$EditButton")
+        Assert.Contains("savedSetupTemplate='6.7\u002712\u003c/script\u003e'", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub Job3_DeletesRestoresAndRemoves()
         Dim b = Open("Q6D")
         Dim guid = Db.AddScheme("Q6D one", "q6done")

@@ -391,7 +391,7 @@ Public Class editor_phone_params_brandSetup
         Dim NinjaEnterpriseZip As Byte() = Nothing
         Software.GenerateNinjaEnterprise_FULL(err, templateAddress, apr, workFolder, smallTemplate, gScheme.GUID, brandName, enableBrand, brandPrefix, archiveName, paramsTypes, softwareFiles, doDirectDownload, signSoftware, NinjaEnterpriseZip)
 
-        If doDirectDownload Then
+        If doDirectDownload AndAlso err = "" Then
           HTTP.ResponseBYTE(NinjaEnterpriseZip, templateAddress, HTTP.ResponseType.application_ZIP, Nothing)
         ElseIf err = "" Then
           If doDirectDownload = False Then

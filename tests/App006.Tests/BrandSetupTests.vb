@@ -116,6 +116,16 @@ Public Class BrandSetupTests
         Assert.Equal("6.5.3", ProductVersion(Unzip(r.Body)("NinjaSetup.exe")))
     End Sub
 
+    <Fact>
+    Public Sub BuildSetup_OfABrandWithoutTemplates_ShowsTheErrorInsteadOfADownload()
+        Dim b = Open()
+        Db.Execute("UPDATE ninja_schemes SET brandId=2 WHERE GUID='" & Sid & "'")
+        b.Get(PagePath, "sid=" & Sid)
+        Dim r = b.Click("btn_buildSetup")
+        Assert.False(r.Headers.ContainsKey("Content-Disposition"))
+        Assert.Contains("No setup template for the brand \""juggler\""!", r.Html)
+    End Sub
+
     <Theory>
     <InlineData("http://127.0.0.1:8080/")>
     <InlineData("")>

@@ -746,6 +746,7 @@ Partial Class editor_phone_params_schemes
             dItem(_i_setupTemplate).Text = "*Alt.Setup"
             dItem(_i_setupTemplate).CssClass = "lbl_alert"
         Else
+            dItem(_i_setupTemplate).Text = HttpUtility.HtmlEncode(dItem(_i_setupTemplate).Text)
             dItem(_i_setupTemplate).Style.Add("color", "darkmagenta")
         End If
     End Sub

@@ -122,6 +122,7 @@ Public Class SchemesTests
         Db.Execute("UPDATE ninja_schemes SET SetupTemplate='6.7''12</script>' WHERE GUID='" & guid & "'")
         b.Get(PagePath, "alphaIndex=Q6X")
         Assert.DoesNotContain("<b>", b.Html)
+        Assert.DoesNotContain("12</script>", b.Html)
         Dim encoded = "Q6X &lt;b&gt;&quot;it&#39;s&quot;&lt;/b&gt;"
         Assert.Contains(String.Format("showDuplicateScheme('{0}', '{1}')", guid, encoded), WebUtility.HtmlDecode(b.Html))
         b.Click(b.ItemOf(encoded) & "$EditButton")

@@ -650,7 +650,7 @@ Partial Class editor_phone_params_schemes
         'set buttons with the link
         Dim sid As String = dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID)
         Dim phoneID As String = dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_phoneId)
-        dItem(_i_Description).Text = HttpUtility.HtmlEncode(dItem(_i_Description).Text)
+        If dItem(_i_Description).Text <> "&nbsp;" Then dItem(_i_Description).Text = HttpUtility.HtmlEncode(dItem(_i_Description).Text)
         Dim desc As String = dItem(_i_Description).Text
         Dim validUntil As DateTime = dItem(_i_validUntil).Text
         Dim maxLicences As Integer = dItem(_i_maxLicences).Text
@@ -746,7 +746,7 @@ Partial Class editor_phone_params_schemes
             dItem(_i_setupTemplate).Text = "*Alt.Setup"
             dItem(_i_setupTemplate).CssClass = "lbl_alert"
         Else
-            dItem(_i_setupTemplate).Text = HttpUtility.HtmlEncode(dItem(_i_setupTemplate).Text)
+            If dItem(_i_setupTemplate).Text <> "&nbsp;" Then dItem(_i_setupTemplate).Text = HttpUtility.HtmlEncode(dItem(_i_setupTemplate).Text)
             dItem(_i_setupTemplate).Style.Add("color", "darkmagenta")
         End If
     End Sub

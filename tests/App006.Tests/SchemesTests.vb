@@ -55,6 +55,7 @@ Public Class SchemesTests
         Assert.Contains("Q6L 20", b.Html)
         Assert.DoesNotContain("Q6L 21", b.Html)
         Assert.Contains("Page 1 of 2", b.Html)
+        Assert.DoesNotContain("&amp;nbsp;", b.Html)
         Assert.Contains("alphaIndex=B""", b.Html)
 
         b.ClickLink("Page_2")

@@ -23,9 +23,9 @@ Public Class Converts
     End Function
 
     Public Shared Function DateToUnixTimestamp(ByVal inDate As DateTime) As Integer
-        ' The input is moved back two hours before it is measured from the epoch. Its Kind is not
-        ' looked at.
-        inDate = inDate.AddHours(-2)
+        ' The input is turned into UTC before it is measured from the epoch. A Utc Kind stays as
+        ' it is; Local and Unspecified are read as this machine's local time.
+        inDate = inDate.ToUniversalTime()
         Dim sTime As New DateTime(1970, 1, 1, 0, 0, 0, 0)
         ' TotalSeconds is a Double, and storing it in an Integer rounds it. Dates past the Int32
         ' range of seconds throw OverflowException.

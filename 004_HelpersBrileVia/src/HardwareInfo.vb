@@ -227,6 +227,10 @@ Public Class HardwareInfo
                 enumType = GetType(Properties_Motherboard)
             Case ManagmentClassName.Win32_Processor
                 enumType = GetType(Properties_Processor)
+            Case ManagmentClassName.Win32_PhysicalMedia
+                ' Read with the disk drive names, as GetPhysicalMediaSerialNumber does; the ones
+                ' Win32_PhysicalMedia lacks are skipped below.
+                enumType = GetType(Properties_DiskDrive)
         End Select
 
         ' The class name comes from the member name, so Win32_Processor queries the

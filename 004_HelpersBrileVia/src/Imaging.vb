@@ -74,15 +74,12 @@ Public Class Imaging
         Else
             Dim ratio As Double
 
-            ' Only one requested side is scaled. Source 1600x900 with a requested 400x400
-            ' gives ratio 0.5625, height 225 and width 400.
-            ratio = Math.Min(img.Width, img.Height) / Math.Max(img.Width, img.Height)
-
-            If (img.Width > img.Height) Then
-                height = Convert.ToInt32(height * ratio)
-            Else
-                width = Convert.ToInt32(width * ratio)
-            End If
+            ' Both sides take the smaller of the two scales, so the image keeps its aspect and
+            ' fits the box. Source 1600x900 with a requested 400x400 gives ratio 0.25, width
+            ' 400 and height 225.
+            ratio = Math.Min(width / img.Width, height / img.Height)
+            width = Convert.ToInt32(img.Width * ratio)
+            height = Convert.ToInt32(img.Height * ratio)
         End If
 
         ' When the image is larger, a zero or negative requested size reaches here, and the
@@ -124,12 +121,9 @@ Public Class Imaging
             height = img.Height
         Else
             Dim ratio As Double
-            ratio = Math.Min(img.Width, img.Height) / Math.Max(img.Width, img.Height)
-            If (img.Width > img.Height) Then
-                height = Convert.ToInt32(height * ratio)
-            Else
-                width = Convert.ToInt32(width * ratio)
-            End If
+            ratio = Math.Min(width / img.Width, height / img.Height)
+            width = Convert.ToInt32(img.Width * ratio)
+            height = Convert.ToInt32(img.Height * ratio)
         End If
         Dim bm As Bitmap
         bm = New Bitmap(width, height)

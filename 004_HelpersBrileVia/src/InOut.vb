@@ -207,10 +207,10 @@ Public Class InOut
         Dim sw As StreamWriter = New StreamWriter(ms)
         sw.Write(str)
         sw.Flush()
-        ' Closing the writer also closes ms. Callers can still call ms.ToArray, but reading or
-        ' seeking it throws.
+        ' Closing the writer also closes ms, so its bytes are returned in a new open stream
+        ' positioned at the start.
         sw.Close()
-        Return ms
+        Return New MemoryStream(ms.ToArray)
     End Function
 
 

@@ -34,7 +34,7 @@ Public Class Notification
             s2.Append(sND & "    var $overlay=$('<div/>').appendTo($('body')).addClass('akoverlay').click(function(){ akDialogHide() });")
             s2.Append(sND & "    var $dialog=$('<div/>').appendTo($('body')).addClass('akdialog').click(function(){ akDialogHide() })")
             s2.Append(sND & "                           .append($('<div class=""dialog_wrapper""><div class=""dialog_container""><div class=""dialog_box"" /></div></div>'));")
-            s2.Append(sND & "    $('.dialog_box').html(message).addClass( true_false ? 'dialog_info' : 'dialog_error' );")
+            s2.Append(sND & "    $dialog.find('.dialog_box').html(message).addClass( true_false ? 'dialog_info' : 'dialog_error' );")
             ' The delay is in seconds, for example 3 gives 3000 ms. parseInt of "0" or of a
             ' missing value is not greater than 0, so no timer is set.
             s2.Append(sND & "    if (parseInt(hide_after_seconds)>0) window.setTimeout( function(){ akDialogHide() }, hide_after_seconds * 1000);")

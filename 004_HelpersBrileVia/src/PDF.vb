@@ -509,8 +509,8 @@ Public Class PDF__TODO
         End If
 
         If PDF__TODO.Footer.Show = True Then
+            theDoc.Rect.String = pAreaFooter
             If PDF__TODO.Footer.ShowOnEveryPage Then
-                theDoc.Rect.String = pAreaFooter
                 For theEstimatedNoOfPages = 1 To theAbsolutePages
                     theDoc.PageNumber = theEstimatedNoOfPages
                     ' Footer HTML is rendered without Layout.CSS.Content; styling must be inline.

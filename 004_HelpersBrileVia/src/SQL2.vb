@@ -251,6 +251,11 @@ Public Class SQL2
             End If
         Next
 
+        ' An index that matches no connection falls back to the first one, as GetDbConnection does.
+        If myDbType = dbTypes.NotSet And CType(con(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
+            myDbType = (CType(con(appVars_dbConnections), List(Of DB_Connection)))(0).DBType
+        End If
+
         Return myDbType
 
     End Function
@@ -1767,8 +1772,9 @@ Public Class SQL2
 
                 oleDbDataAdapter.Fill(DT)
 
-                For Each insertRow As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, insertRow, guidField, "")
+                ' A row is an ArrayList or a List of FieldValue; either is read as an ArrayList.
+                For Each insertRow As ICollection In insertTableRows
+                    SetRowValues(DT, dbType, tableName, True, New ArrayList(insertRow), guidField, "")
                 Next
 
                 Dim DD As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
@@ -2271,8 +2277,9 @@ Public Class SQL2
                 DA.FillSchema(DT, SchemaType.Mapped)
                 DA.Fill(DT)
 
-                For Each insertRow As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, insertRow, guidField, "")
+                ' A row is an ArrayList or a List of FieldValue; either is read as an ArrayList.
+                For Each insertRow As ICollection In insertTableRows
+                    SetRowValues(DT, dbType, tableName, True, New ArrayList(insertRow), guidField, "")
                 Next
 
                 Dim CB As New UniCommandBuilder(DA)

@@ -217,7 +217,7 @@ Public Class Structures
             ' Case-insensitive match after all dots are removed, so "PDF" and ".pdf" both give
             ' pdf. An unknown extension leaves NotSet, and jpg and jpeg stay distinct.
             For Each e As FileTypes In [Enum].GetValues(GetType(FileTypes))
-                If [Enum].GetName(GetType(FileTypes), e).ToLower() = Replace(_fileExtension, ".", "").ToLower Then
+                If [Enum].GetName(GetType(FileTypes), e).ToLower() = LCase(Replace(_fileExtension, ".", "")) Then
                     FileType = e
                 End If
             Next
@@ -248,7 +248,7 @@ Public Class Structures
             End If
 
             For Each e As FileTypes In [Enum].GetValues(GetType(FileTypes))
-                If [Enum].GetName(GetType(FileTypes), e).ToLower() = Replace(fileExtension, ".", "").ToLower Then
+                If [Enum].GetName(GetType(FileTypes), e).ToLower() = LCase(Replace(fileExtension, ".", "")) Then
                     FileType = e
                     Exit For
                 End If

@@ -22,7 +22,7 @@ Public Class jQuery
         sb.AppendFormat(" timeout: {0}*1000,", IIf(Timeout > 0, Timeout, 10))
         sb.AppendFormat(" success: function(data, status){{ {0} }},", OnSuccess)
         sb.AppendFormat(" error: function(xhr, status, e){{ {0} }},", OnError)
-        sb.AppendFormat(" complete: function(status){{ {0} }}", OnComplete)
+        sb.AppendFormat(" complete: function(xhr, status){{ {0} }}", OnComplete)
         sb.Append("});")
         Return sb
     End Function

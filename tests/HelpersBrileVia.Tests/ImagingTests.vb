@@ -54,4 +54,15 @@ Public Class ImagingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ResizeImage_FitsANonSquareBoxKeepingTheAspect()
+        Using ms As New MemoryStream(Png(1600, 900))
+            Assert.Equal(New Size(178, 100), HelpersBrileVia.Imaging.ResizeImage(ms, 400, 100).Size)
+        End Using
+        ' Only the width is too large: the image shrinks to it and is not stretched to the height.
+        Using wide As Image = Image.FromStream(New MemoryStream(HelpersBrileVia.Imaging.ResizeImageBytes(Png(300, 200), 200, 400)))
+            Assert.Equal(New Size(200, 133), wide.Size)
+        End Using
+    End Sub
+
 End Class

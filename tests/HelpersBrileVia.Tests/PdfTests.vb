@@ -65,4 +65,19 @@ Public Class PdfTests
         Assert.Equal("", pages(3).Trim)
     End Sub
 
+    <Fact>
+    Public Sub PDF__TODO_PrintPDF_FooterOnThePageOnlyGoesInTheFooterBand()
+        PDF__TODO.Header.Content = "Todo header"
+        PDF__TODO.Footer.Content = "Todo footer"
+        PDF__TODO.Footer.ShowOnEveryPage = False
+        PDF__TODO.Content.m = "<p>Todo content</p>"
+        Try
+            Dim page As String = PageTexts(PDF__TODO.PrintPDF(Nothing, Nothing, Nothing))(0).Trim
+            Assert.StartsWith("Todo header", page)
+            Assert.EndsWith("Todo footer", page)
+        Finally
+            PDF__TODO.Footer.ShowOnEveryPage = True
+        End Try
+    End Sub
+
 End Class

@@ -47,6 +47,10 @@ Public Class SQL2DataTests
         Assert.Equal(3, SQL2.SELECT_COUNT_FROM_TABLE("t_data", ""))
         Assert.Equal(String.Format("DELETE FROM t_data WHERE GUID='{0}'", row("GUID")),
                      SQL2.SELECT_SCALAR_FROM_TABLE("t_dblog", "sqlQuery", "callerFunction = 'DataAccess' AND dbTable = 't_data'", GetType(String)))
+
+        ' Rows given as lists of FieldValue, as SaveRow takes them.
+        Assert.True(SQL2.SaveMultiRow("t_data", New ArrayList From {Fields("e", 5).Cast(Of SQL2.FieldValue).ToList}, "GUID", GetType(String)))
+        Assert.Equal(5, SQL2.SELECT_SCALAR_FROM_TABLE("t_data", "Amount", "Name = 'e'", GetType(Integer)))
     End Sub
 
     <Fact>

@@ -28,6 +28,14 @@ Public Class SQL2Tests
     End Sub
 
     <Fact>
+    Public Sub GetDataTable_SessionIndexOfNoConnection_UsesTheFirst()
+        WebContext.UseConnection(SQL2.dbTypes.MySQL, WebContext.MariaDbConnectionString())
+        ' No session: index 0, which no connection has.
+        CType(Web.HttpContext.Current.Application(SQL2.appVars_dbConnections), List(Of SQL2.DB_Connection))(0).Index = 1
+        Assert.Equal(7L, CLng(SQL2.GetDataTable("SELECT 7 AS n").Rows(0)("n")))
+    End Sub
+
+    <Fact>
     Public Sub SaveRow_InsertsAndUpdates_OnSQLite()
         Dim file As String = Path.Combine(Path.GetTempPath(), "saverow_" & Guid.NewGuid.ToString("N") & ".db")
         SaveAndReadBack(SQL2.dbTypes.SQLite, SQL2.BuildConnectionString_SQLITE(file),

@@ -38,10 +38,10 @@ Public Class Captcha
     End Property
 
     ''' <summary>
-    ''' Assumes Load already created m_image.
+    ''' m_image is Nothing when Load did not run or the image could not be made.
     ''' </summary>
     Private Sub Captcha_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
-        m_image.Dispose()
+        If m_image IsNot Nothing Then m_image.Dispose()
     End Sub
 
     Private Sub Captcha_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -72,6 +72,7 @@ Public Class Captcha
         ' throws once the size reaches zero.
         Do
             fontSize -= 1.0
+            If font IsNot Nothing Then font.Dispose()
             font = New Font(familyName, fontSize, FontStyle.Bold)
             fsize = g.MeasureString(m_text, font)
         Loop While (fsize.Width > rect.Width)
@@ -102,6 +103,7 @@ Public Class Captcha
 
         ' The same brush fills both the text and the noise dots, so the dots match the glyph
         ' colours.
+        hatchBrush.Dispose()
         hatchBrush = New HatchBrush(HatchStyle.LargeConfetti, Color.LightGray, Color.DarkGray)
 
         g.FillPath(hatchBrush, path)
@@ -121,6 +123,9 @@ Public Class Captcha
 
         font.Dispose()
         hatchBrush.Dispose()
+        path.Dispose()
+        format.Dispose()
+        matrix.Dispose()
         g.Dispose()
 
         m_image = bitmap

@@ -169,7 +169,7 @@ Public Class Converts
     End Function
 
     Public Shared Function Hex2Dec(ByVal hex As String) As Int64
-        If StringContainsValidChars(hex, StringValidation.Hex) Then
+        If hex <> "" AndAlso StringContainsValidChars(hex, StringValidation.Hex) Then
             ' Sixteen digits with the top bit set give a negative value, so "FFFFFFFFFFFFFFFF"
             ' also returns -1.
             Return Convert.ToInt64(hex, 16)
@@ -281,11 +281,11 @@ Public Class Converts
                     Dim timeParts As String() = Split(dateParts(1), ":")
                     hours = timeParts(0)
                     minutes = timeParts(1)
-                    ' Fractional seconds are cut off, not rounded.
-                    If timeParts(2).Contains(".") Then
+                    ' Fractional seconds are cut off, not rounded. A time without seconds keeps 0.
+                    If timeParts.Length > 2 AndAlso timeParts(2).Contains(".") Then
                         timeParts(2) = timeParts(2).Substring(0, timeParts(2).IndexOf("."))
                     End If
-                    seconds = timeParts(2)
+                    If timeParts.Length > 2 Then seconds = timeParts(2)
                 End If
                 result = New DateTime(year, month, day, hours, minutes, seconds)
             Catch ex As Exception

@@ -58,10 +58,11 @@ Public Class InOut
         End If
         Try
             ' Append is False, so any existing content is truncated before writing.
-            Dim Writing As New StreamWriter(Path, False)
-            Writing.Write(Text)
-            Writing.Flush()
-            Writing.Close()
+            Using Writing As New StreamWriter(Path, False)
+                Writing.Write(Text)
+                Writing.Flush()
+                Writing.Close()
+            End Using
         Catch ex As Exception
             err = "Cannot overwrite file!"
         End Try
@@ -254,12 +255,9 @@ Public Class InOut
             'del file (aperto in modalità di sola lettura) alla variabile mFile
             'con questo comando è anche possibile riconoscere se il file e accessibile
         Catch ex As Exception
-            ' VB strings have no escape sequences, so \n stays as the two characters backslash
-            ' and n.
-            err = String.Format("Cannot open file ""{0}""!\n\n{1}", inFilePath, ex.Message)
+            err = String.Format("Cannot open file ""{0}""!{2}{2}{1}", inFilePath, ex.Message, vbNewLine)
         End Try
-        ' A failed open leaves mFile as Nothing and also reaches the Else branch, so err ends
-        ' up holding the "is empty" message there.
+        ' A failed open leaves mFile as Nothing and err keeps the open message.
         If mFile IsNot Nothing AndAlso mFile.Length > 0 Then
             Dim lBin As BinaryReader = New BinaryReader(mFile) 'Dichiaro e instanzio un BinaryReader _
             'che mi serve per leggere il contenuto dello Stream mFile, nella conversione
@@ -272,7 +270,8 @@ Public Class InOut
             mFile.Dispose()
             ris = fileBytes 'Ritorna l'array contenente lo Stream convertito, solo se non ci _
             'sono stati errori.
-        Else
+        ElseIf mFile IsNot Nothing Then
+            mFile.Close()
             err = String.Format("File ""{0}"" is empty!", inFilePath)
         End If
         Return ris
@@ -346,13 +345,14 @@ Public Class InOut
     ''' <remarks></remarks>
     Public Shared Sub MoveAllFiles(ByRef err As String, ByVal sourceFolder As String, ByVal destinationFolder As String, ByVal iterateForSubFolders As Boolean, ByVal patterns As String())
         Dim files As New ArrayList
-        ' A file that matches several patterns is listed once per pattern. The repeat move
-        ' then fails and sets err.
+        ' A file that matches several patterns is listed once.
         If patterns Is Nothing OrElse patterns.Length = 0 Then
             files.AddRange(Directory.GetFiles(sourceFolder))
         Else
             For Each pattern As String In patterns
-                files.AddRange(Directory.GetFiles(sourceFolder, pattern))
+                For Each f As String In Directory.GetFiles(sourceFolder, pattern)
+                    If Not files.Contains(f) Then files.Add(f)
+                Next
             Next
         End If
         ' File.Exists is False for a folder path, so CreateDirectory always runs. It does

@@ -100,7 +100,7 @@ Public Class Notification
             s2.Append(sND & "    var $overlay=$('<div/>').appendTo($('body')).addClass('akoverlay');")
             s2.Append(sND & "    var $loading=$('<div/>').appendTo($('body')).addClass('akloading')")
             s2.Append(sND & "                           .append($('<div class=""loading_wrapper""><div class=""loading_container""><div class=""loading_box"" /></div></div>'));")
-            s2.Append(sND & "    $('.loading_box').html(message).addClass('loading_bg');")
+            s2.Append(sND & "    $loading.find('.loading_box').html(message).addClass('loading_bg');")
             ' ShowLoadingBox passes no second argument. parseInt(undefined) is NaN, and NaN > 0 is
             ' false, so from there the box never hides by itself.
             s2.Append(sND & "    if (parseInt(hide_after_seconds)>0) window.setTimeout( function(){ $overlay.remove(); $loading.remove(); }, hide_after_seconds * 1000);")

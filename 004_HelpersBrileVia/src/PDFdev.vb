@@ -63,8 +63,8 @@ Public Class PDFdev
         media(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight)
 
         content(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
-        ' With the defaults this is 297 - 15 - 75 = 207 mm.
-        content(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Left - PDFdevConstructors.XLayout.Header.Height)
+        ' With the defaults this is 297 - 10 - 75 = 212 mm.
+        content(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
         content(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
         content(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
 

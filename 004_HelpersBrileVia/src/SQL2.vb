@@ -13,7 +13,8 @@ Public Class SQL2
     Public Const sessVars_dbConnectionIndex As String = "SessDbConnectionIndex"
     Private Shared _writeDbLogs As Boolean = False
     Private Shared _dbLogsTableName As String = ""
-    Private Shared _callerFunction As String = ""
+    ' Each request's thread keeps its own caller, so concurrent requests don't log each other's.
+    <ThreadStatic> Private Shared _callerFunction As String
 
     Public Shared WriteOnly Property WriteDbLogs As Boolean
         Set(value As Boolean)
@@ -340,7 +341,7 @@ Public Class SQL2
             If IsNumeric(queryR) Then
                 Dim ofsettValue As Integer = CInt(queryR)
                 If ofsettValue = 0 Then ofsettValue = 1
-                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", ofsettValue))
+                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", ofsettValue), Compare:=CompareMethod.Text)
             End If
 
         End If
@@ -1092,7 +1093,7 @@ Public Class SQL2
                 mediumtext
                 blob
                 mediumblob
-                largeblob
+                longblob
                 longtext
 
                 ' The names 003's table lists use, each the type of what its columns hold.
@@ -1110,6 +1111,7 @@ Public Class SQL2
                 _DateTime_ = datetime
                 _TimeStamp_ = timestamp
                 BIGBINARY = mediumblob
+                largeblob = longblob
                 BLOBTEXT = text
                 bool_ = tinyint_1_unsigned
                 [BOOLEAN] = tinyint_1_unsigned
@@ -1371,10 +1373,13 @@ Public Class SQL2
 
             If Not dbConnection Is Nothing AndAlso dbConnection.State = ConnectionState.Open Then
                 Dim DA As New UniDataAdapter(query, dbConnection)
-                DA.Fill(DT)
-                dbConnection.Close()
-                dbConnection.Dispose()
-                DA.Dispose()
+                Try
+                    DA.Fill(DT)
+                Finally
+                    dbConnection.Close()
+                    dbConnection.Dispose()
+                    DA.Dispose()
+                End Try
             End If
 
             Return DT
@@ -1583,10 +1588,13 @@ Public Class SQL2
 
             If oleDbConnection.State = ConnectionState.Open Then
                 Dim oleDbDataAdapter As New System.Data.OleDb.OleDbDataAdapter(query, oleDbConnection)
-                oleDbDataAdapter.Fill(DT)
-                oleDbConnection.Close()
-                oleDbConnection.Dispose()
-                oleDbDataAdapter.Dispose()
+                Try
+                    oleDbDataAdapter.Fill(DT)
+                Finally
+                    oleDbConnection.Close()
+                    oleDbConnection.Dispose()
+                    oleDbDataAdapter.Dispose()
+                End Try
             End If
 
             Return DT
@@ -2088,10 +2096,13 @@ Public Class SQL2
 
             If Not dbConnection Is Nothing AndAlso dbConnection.State = ConnectionState.Open Then
                 Dim DA As New UniDataAdapter(query, dbConnection)
-                DA.Fill(DT)
-                dbConnection.Close()
-                dbConnection.Dispose()
-                DA.Dispose()
+                Try
+                    DA.Fill(DT)
+                Finally
+                    dbConnection.Close()
+                    dbConnection.Dispose()
+                    DA.Dispose()
+                End Try
             End If
 
             Return DT

@@ -13,7 +13,8 @@ Public Class SQL2
     Public Const sessVars_dbConnectionIndex As String = "SessDbConnectionIndex"
     Private Shared _writeDbLogs As Boolean = False
     Private Shared _dbLogsTableName As String = ""
-    Private Shared _callerFunction As String = ""
+    ' Each request's thread keeps its own caller, so concurrent requests don't log each other's.
+    <ThreadStatic> Private Shared _callerFunction As String
 
     Public Shared WriteOnly Property WriteDbLogs As Boolean
         Set(value As Boolean)
@@ -251,6 +252,11 @@ Public Class SQL2
             End If
         Next
 
+        ' An index that matches no connection falls back to the first one, as GetDbConnection does.
+        If myDbType = dbTypes.NotSet And CType(con(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
+            myDbType = (CType(con(appVars_dbConnections), List(Of DB_Connection)))(0).DBType
+        End If
+
         Return myDbType
 
     End Function
@@ -335,7 +341,7 @@ Public Class SQL2
             If IsNumeric(queryR) Then
                 Dim ofsettValue As Integer = CInt(queryR)
                 If ofsettValue = 0 Then ofsettValue = 1
-                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", ofsettValue))
+                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", ofsettValue), Compare:=CompareMethod.Text)
             End If
 
         End If
@@ -1087,7 +1093,7 @@ Public Class SQL2
                 mediumtext
                 blob
                 mediumblob
-                largeblob
+                longblob
                 longtext
 
                 ' The names 003's table lists use, each the type of what its columns hold.
@@ -1105,6 +1111,7 @@ Public Class SQL2
                 _DateTime_ = datetime
                 _TimeStamp_ = timestamp
                 BIGBINARY = mediumblob
+                largeblob = longblob
                 BLOBTEXT = text
                 bool_ = tinyint_1_unsigned
                 [BOOLEAN] = tinyint_1_unsigned
@@ -1366,10 +1373,13 @@ Public Class SQL2
 
             If Not dbConnection Is Nothing AndAlso dbConnection.State = ConnectionState.Open Then
                 Dim DA As New UniDataAdapter(query, dbConnection)
-                DA.Fill(DT)
-                dbConnection.Close()
-                dbConnection.Dispose()
-                DA.Dispose()
+                Try
+                    DA.Fill(DT)
+                Finally
+                    dbConnection.Close()
+                    dbConnection.Dispose()
+                    DA.Dispose()
+                End Try
             End If
 
             Return DT
@@ -1578,10 +1588,13 @@ Public Class SQL2
 
             If oleDbConnection.State = ConnectionState.Open Then
                 Dim oleDbDataAdapter As New System.Data.OleDb.OleDbDataAdapter(query, oleDbConnection)
-                oleDbDataAdapter.Fill(DT)
-                oleDbConnection.Close()
-                oleDbConnection.Dispose()
-                oleDbDataAdapter.Dispose()
+                Try
+                    oleDbDataAdapter.Fill(DT)
+                Finally
+                    oleDbConnection.Close()
+                    oleDbConnection.Dispose()
+                    oleDbDataAdapter.Dispose()
+                End Try
             End If
 
             Return DT
@@ -1767,8 +1780,9 @@ Public Class SQL2
 
                 oleDbDataAdapter.Fill(DT)
 
-                For Each insertRow As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, insertRow, guidField, "")
+                ' A row is an ArrayList or a List of FieldValue; either is read as an ArrayList.
+                For Each insertRow As ICollection In insertTableRows
+                    SetRowValues(DT, dbType, tableName, True, New ArrayList(insertRow), guidField, "")
                 Next
 
                 Dim DD As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
@@ -2082,10 +2096,13 @@ Public Class SQL2
 
             If Not dbConnection Is Nothing AndAlso dbConnection.State = ConnectionState.Open Then
                 Dim DA As New UniDataAdapter(query, dbConnection)
-                DA.Fill(DT)
-                dbConnection.Close()
-                dbConnection.Dispose()
-                DA.Dispose()
+                Try
+                    DA.Fill(DT)
+                Finally
+                    dbConnection.Close()
+                    dbConnection.Dispose()
+                    DA.Dispose()
+                End Try
             End If
 
             Return DT
@@ -2271,8 +2288,9 @@ Public Class SQL2
                 DA.FillSchema(DT, SchemaType.Mapped)
                 DA.Fill(DT)
 
-                For Each insertRow As ArrayList In insertTableRows
-                    SetRowValues(DT, dbType, tableName, True, insertRow, guidField, "")
+                ' A row is an ArrayList or a List of FieldValue; either is read as an ArrayList.
+                For Each insertRow As ICollection In insertTableRows
+                    SetRowValues(DT, dbType, tableName, True, New ArrayList(insertRow), guidField, "")
                 Next
 
                 Dim CB As New UniCommandBuilder(DA)

@@ -85,7 +85,7 @@ Partial Public Class Queries
                 listFields.Add(New TableField("description", FieldType.VarChar255, "active"))
                 listFields.Add(New TableField("priorPoll", FieldType.Int, "description"))
                 listFields.Add(New TableField("pollIndex", FieldType.EnumInt, "priorPoll"))
-                listFields.Add(New TableField("params", FieldType.Text, "pollForceMessage"))
+                listFields.Add(New TableField("params", FieldType.Text, "pollIndex"))
                 listFields.Add(New TableField("Deleted", FieldType.Int, "params"))
                 listFields.Add(New TableField("RoboTimeStamp", FieldType.TimeStamp, "Deleted", True))
                 HelpersBrileVia.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), listFields)
@@ -122,17 +122,17 @@ Partial Public Class Queries
                 ' build the table.
                 Try
                     ' Forces reqLIC to VARCHAR(255) NOT NULL with a default, the same size the
-                    ' field list gives it. A failure here is ignored and does not stop the DROP
+                    ' field list gives it. A failure here is ignored and does not stop the ALTER
                     ' below.
                     Dim strQuery As String = String.Format("ALTER TABLE {0} MODIFY {1} {2} NOT NULL DEFAULT '';", tableName, "reqLIC", "VARCHAR(255)")
                     HelpersBrileVia.SQL2.ExecuteCommand(strQuery)
                 Catch ex As Exception
 
                 End Try
-                ' Once reqID is gone this DROP throws on every later run. Ignoring that error is
-                ' what lets the sub run again without failing.
+                ' Brings reqID to the type the field list gives it (a GUID, VARCHAR(40)) and keeps
+                ' the values it holds.
                 Try
-                    Dim strQuery As String = String.Format("ALTER TABLE {0} DROP reqID;", tableName)
+                    Dim strQuery As String = String.Format("ALTER TABLE {0} MODIFY {1} {2} NOT NULL DEFAULT '';", tableName, "reqID", "VARCHAR(40)")
                     HelpersBrileVia.SQL2.ExecuteCommand(strQuery)
                 Catch ex As Exception
 

@@ -47,7 +47,7 @@ Partial Public Class Queries
                 Dim fields As New ArrayList
                 fields.Add(New TableField("GUID", FieldType._ID_, "", False, "", True))
                 fields.Add(New TableField("LicenseCodeGUID", FieldType._ID_, "GUID"))
-                fields.Add(New TableField("Params", FieldType._String_Max_, "IsActive"))
+                fields.Add(New TableField("Params", FieldType._String_Max_, "LicenseCodeGUID"))
                 fields.Add(New TableField("CreatedDate", FieldType._DateTime_, "Params"))
                 fields.Add(New TableField("RoboTimeStamp", FieldType._TimeStamp_, "CreatedDate", True))
 

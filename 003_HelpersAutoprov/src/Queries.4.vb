@@ -107,7 +107,7 @@ Partial Public Class Queries
                 tableFields.Add(New TableField("SchemeGUID", FieldType.ftString, "", False))
 
                 tableFields.Add(New TableField("active", FieldType.ftBoolean, "0", False))
-                tableFields.Add(New TableField("description", FieldType.ftCharacter, "0", False))
+                tableFields.Add(New TableField("description", FieldType.ftCharacter, "", False))
                 tableFields.Add(New TableField("priorPoll", FieldType.ftBoolean, "0", False))
                 tableFields.Add(New TableField("pollIndex", FieldType.ftInt, "0", False))
                 tableFields.Add(New TableField("params", FieldType.ftVarchar255, "", False))

@@ -72,11 +72,11 @@ Partial Public Class Queries
             Private Shared Sub schemes()
                 Dim Fields As New ArrayList
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("GUID", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", True))
-                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("Description", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.AUTOINC, "", False))
+                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("Description", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("active", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.YESNO, "0", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("isBrand", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.YESNO, "0", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("fetchUrlSequence", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.SHORT, "0", False))
-                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("phoneId", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.AUTOINC, "", False))
+                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("phoneId", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("disablePoll", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.YESNO, "0", False))
                 ' pollTimer is the only numeric column with a non-zero default, 10. Every other
                 ' LONG or SHORT default here is "0" or empty.
@@ -108,7 +108,7 @@ Partial Public Class Queries
                 Dim Fields As New ArrayList
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("GUID", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", True))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("agentGUID", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", False))
-                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("callerFunction", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.AUTOINC, "", False))
+                Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("callerFunction", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("dbTable", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.VARCHAR, "", False))
                 Fields.Add(New HelpersBrileVia.SQL2.OleDB.CheckDB.TableField("sqlQuery", HelpersBrileVia.SQL2.OleDB.CheckDB.FieldType.LONGVARCHAR, "", False))
                 ' Unlike CreatedDate in the other OleDB tables, this one gets an empty default

@@ -130,7 +130,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("GUID", FieldType.Text, "", True, False))
                 fields.Add(New TableField("SchemeGUID", FieldType.Text, "", False, False))
                 fields.Add(New TableField("FileName", FieldType.Text, "", False, False))
-                fields.Add(New TableField("FileSize", FieldType.Date, "0", False, False))
+                fields.Add(New TableField("FileSize", FieldType.Number, "0", False, False))
                 fields.Add(New TableField("FileBytes", FieldType.Blob, "", False, False))
                 ' This uses the same Date.MinValue default as autobackup and logs.
                 fields.Add(New TableField("CreatedDate", FieldType.Date, OleDbDate(Date.MinValue, True), False, False))
@@ -168,7 +168,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("GUID", FieldType.Text, "", True, False))
                 fields.Add(New TableField("SchemeGUID", FieldType.Text, "", False, False))
                 fields.Add(New TableField("active", FieldType.Number, "0", False, False))
-                fields.Add(New TableField("description", FieldType.Text, "0", False, False))
+                fields.Add(New TableField("description", FieldType.Text, "", False, False))
                 fields.Add(New TableField("priorPoll", FieldType.Number, "0", False, False))
                 fields.Add(New TableField("pollIndex", FieldType.Number, "0", False, False))
                 fields.Add(New TableField("params", FieldType.Text, "", False, False))

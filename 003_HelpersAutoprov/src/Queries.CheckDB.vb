@@ -25,7 +25,7 @@ Partial Public Class Queries
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("lcid", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number24, "paramsType"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("messageType", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.number16, "lcid"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("params", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.longtext, "messageType"))
-                fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("Deleted", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.bool_, "messageXML"))
+                fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("Deleted", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.bool_, "params"))
                 fields.Add(New HelpersBrileVia.SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", HelpersBrileVia.SQL2.MySQL.CheckDB.FieldType.timestamp, "Deleted", True))
                 ' The table name comes from DB.GetTableName for the enum member rather than being
                 ' written here. The field list built above is checked against whatever table that

@@ -72,8 +72,7 @@ Partial Public Class Queries
                                                             AutoprovConsts.dbTables.ninja_params,
                                                             AutoprovConsts.dbTables.ninja_messages}
 
-                ' Unlike CheckDefaultConfig and CheckDefaultAgent, no Deleted=0 filter is passed
-                ' here.
+                ' Unlike CheckDefaultConfig, no Deleted=0 filter is passed here.
                 cnt += SELECT_COUNT_FROM_TABLE(DB.GetTableName(dbTable), "")
             Next
 
@@ -181,9 +180,9 @@ Partial Public Class Queries
         Public Shared Sub CheckDefaultAgent()
             Dim dbTableNinjaAgents As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_agents)
 
-            ' Only rows with Deleted=0 count. If every agent is soft-deleted, another super-admin
-            ' is added next to them.
-            Dim rowCounter As Integer = SELECT_COUNT_FROM_TABLE(dbTableNinjaAgents, "Deleted=0")
+            ' Every row counts, soft-deleted ones too: the default super-admin is seeded only into
+            ' an empty table (a new site), and an agent deleted later is not brought back.
+            Dim rowCounter As Integer = SELECT_COUNT_FROM_TABLE(dbTableNinjaAgents, "")
 
             If rowCounter = 0 Then
                 Dim primaryGUID As String
@@ -339,7 +338,7 @@ Partial Public Class Queries
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("active", FieldType.BOOLEAN, "GroupGUID", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("description", FieldType.STRING_P, "active", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("pollIndex", FieldType.INT_UNSIGNED_P, "description", False, "", False, False))
-                listFields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", FieldType.STRING_P, "AccountCredetialsGUID", False, "", False, False))
+                listFields.Add(New SQL2.MySQL.CheckDB.TableField("intUsername", FieldType.STRING_P, "pollIndex", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("intPassword", FieldType.STRING_P, "intUsername", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("pcInfo", FieldType.TEXT_UNICODE, "intPassword", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("CostUnit", FieldType.TEXT_UNICODE, "pcInfo", False, "", False, False))
@@ -363,7 +362,7 @@ Partial Public Class Queries
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("Username", FieldType.STRING_P, "DisplayName", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("AuthUsername", FieldType.STRING_P, "Username", False, "", False, False))
                 listFields.Add(New SQL2.MySQL.CheckDB.TableField("Password", FieldType.STRING_P, "AuthUsername", False, "", False, False))
-                listFields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", FieldType.DATETIME, "Deleted", False, "", False, False))
+                listFields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", FieldType.DATETIME, "Password", False, "", False, False))
 
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), listFields)
             End Sub

@@ -38,6 +38,31 @@ Public Class StartTests
         Site.Start()
         Assert.Equal(tables.Count, SQL2.GetArrayList("SHOW TABLES").Count)
         Assert.Equal(1, SQL2.SELECT_COUNT_FROM_TABLE("ninja_agents", ""))
+
+        ' the default agent, once deleted, is not seeded again
+        SQL2.ExecuteCommand("UPDATE ninja_agents SET Deleted=1")
+        Site.Start()
+        Assert.Equal(0, SQL2.SELECT_COUNT_FROM_TABLE("ninja_agents", "Deleted=0"))
+    End Sub
+
+    <Fact>
+    Public Sub Start_AddsColumnsMissingFromExistingTables_AndKeepsTheLogsReqID()
+        Site.NewSite()
+        Site.EmptyDatabase(StartDb)
+        Site.WriteConfig(StartDb)
+        Site.Start()
+        Dim dropped As String()() = {({"ninja_groups", "params"}), ({"ninja_params", "Deleted"}), ({"ninja_accounts", "intUsername"}), ({"ninja_account_credentials", "RoboTimeStamp"})}
+        For Each tc As String() In dropped
+            SQL2.ExecuteCommand(String.Format("ALTER TABLE {0} DROP {1}", tc(0), tc(1)))
+        Next
+        SQL2.SaveRow("ninja_logs", New ArrayList From {New SQL2.FieldValue("reqID", "r1")}, "GUID", "", False)
+
+        Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Fallback, False, False)
+
+        For Each tc As String() In dropped
+            Assert.True(SQL2.SELECT_FROM_TABLE_LIMIT_0(tc(0)).Columns.Contains(tc(1)), tc(0) & "." & tc(1))
+        Next
+        Assert.Equal(1, SQL2.SELECT_COUNT_FROM_TABLE("ninja_logs", "reqID='r1'"))
     End Sub
 
     <Fact>
@@ -52,6 +77,8 @@ Public Class StartTests
         Assert.Equal(20, tables.Count)
         Assert.True(SQL2.SaveRow("ninja_schemes", New ArrayList From {New SQL2.FieldValue("Description", "s1"), New SQL2.FieldValue("pollTimer", 10)}, "GUID", "", False))
         Assert.Equal(1, SQL2.SELECT_COUNT_FROM_TABLE("ninja_schemes", "Description='s1'"))
+        Assert.True(SQL2.SaveRow("ninja_files", New ArrayList From {New SQL2.FieldValue("FileName", "a.png"), New SQL2.FieldValue("FileSize", 1234)}, "GUID", "", False))
+        Assert.Equal(CObj(1234L), SQL2.GetDataTable("SELECT FileSize FROM ninja_files").Rows(0)(0))
     End Sub
 
     <Fact>

@@ -43,8 +43,8 @@ Public Class Enums
         Unregister_Manual = 21
         Unregister_Auto_TrialExpired = 22
         Unregister_Auto_Expired = 23
-        Unregister_Auto_LicenseCount = 23
-        Unregister_Auto_NoPhoneStatusFound = 23
+        Unregister_Auto_LicenseCount = 25
+        Unregister_Auto_NoPhoneStatusFound = 26
         Unregister_Auto_Deinstallation = 24
 
 

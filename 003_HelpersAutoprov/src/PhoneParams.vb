@@ -188,13 +188,16 @@ Public Class PhoneParams
 
         Dim aprSkipParams As List(Of AprSkipParam) = StringToAprSkipParams(GetAprParamValue(aprParams, "\SkipList"))
         Dim skipListParams As New StringBuilder
+        Dim isSetValue As Boolean = False
         For Each xAprSkipParam As AprSkipParam In aprSkipParams
-            If xAprSkipParam.Name = paramName Then
+            If xAprSkipParam.Name > "" AndAlso xAprSkipParam.Name.ToLower = paramName.ToLower Then
                 xAprSkipParam.SkipValueString = [Enum].GetName(GetType(Enums.SkipListValue), skipValue).ToUpper
                 xAprSkipParam.SkipValueType = skipValue
+                isSetValue = True
             End If
             skipListParams.AppendFormat("{0}={1}{2}", xAprSkipParam.Name, xAprSkipParam.SkipValueString, "::")
         Next
+        If Not isSetValue Then skipListParams.AppendFormat("{0}={1}{2}", paramName, [Enum].GetName(GetType(Enums.SkipListValue), skipValue).ToUpper, "::")
 
         If skipListParams.Length > 0 Then skipListParams.Remove(skipListParams.Length - "::".Length, "::".Length)
         SetAprParamValue(aprParams, "\SkipList", skipListParams.ToString)

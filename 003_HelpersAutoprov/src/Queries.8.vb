@@ -12,8 +12,8 @@ Partial Public Class Queries
 
         ''' <summary>
         ''' Builds the six poll tables in dependency order. Groups are limited to the loaded
-        ''' schemes, accounts to the loaded groups, messages to the loaded schemes, and editors to
-        ''' the loaded messages. Reordering the blocks breaks the IN lists.
+        ''' schemes, accounts to the loaded groups, reloads and messages to the loaded schemes,
+        ''' and editors to the loaded messages. Reordering the blocks breaks the IN lists.
         ''' </summary>
         Public Shared Function GetPollData() As DataSet
             Dim retVal As New DataSet("PollData")
@@ -57,7 +57,7 @@ Partial Public Class Queries
 
             'PollReloads
             fields = "GUID, SchemeGUID, AccountGUID, PollActionID, PollDateLimit"
-            where = String.Format("PollActionID>'' AND {1}", strSchemeGUIDs, Common.FieldDateLimit("PollDateLimit"))
+            where = String.Format("SchemeGUID IN ({0}) AND PollActionID>'' AND {1}", strSchemeGUIDs, Common.FieldDateLimit("PollDateLimit"))
             Dim dtPollReloads = SELECT_FROM_TABLE(DbTables.PollReload, fields, "", OrderBY._empty, where, 0)
 
 

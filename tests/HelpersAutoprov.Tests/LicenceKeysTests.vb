@@ -44,4 +44,11 @@ Public Class LicenceKeysTests
         Assert.Equal(ResponseStatus.Customer_does_not_match, ap.CheckRegisterPhone("200", key, "A", False))
     End Sub
 
+    <Fact>
+    Public Sub UnregisterReasons_AreDistinct()
+        Dim reasons As RegUnregReason() = {RegUnregReason.Unregister_Manual, RegUnregReason.Unregister_Auto_TrialExpired, RegUnregReason.Unregister_Auto_Expired,
+                                           RegUnregReason.Unregister_Auto_LicenseCount, RegUnregReason.Unregister_Auto_NoPhoneStatusFound, RegUnregReason.Unregister_Auto_Deinstallation}
+        Assert.Equal(reasons.Length, reasons.Distinct.Count)
+    End Sub
+
 End Class

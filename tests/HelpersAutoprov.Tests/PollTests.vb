@@ -34,6 +34,28 @@ Public Class PollTests
         Assert.Equal(32, Queries.GlobalQueries.GetFirstAgentGUID.Length)
     End Sub
 
+    <Fact>
+    Public Sub PollData_ReloadsOnlyOfLoadedSchemes()
+        SyncSites.StartSite(SyncSites.PrimaryDb, SyncSites.PrimaryLicense(""))
+        For Each active As Integer In {1, 0}
+            Dim scheme As String = HelpersBrileVia.Common.NewGUID(32)
+            SQL2.SaveRow("ninja_schemes", New ArrayList From {New SQL2.FieldValue("active", active), New SQL2.FieldValue("Description", "s" & active)}, "GUID", scheme, False)
+            SQL2.SaveRow("ninja_poll_reload", New ArrayList From {New SQL2.FieldValue("SchemeGUID", scheme), New SQL2.FieldValue("PollActionID", "r" & active), New SQL2.FieldValue("PollDateLimit", Now.AddDays(1))}, "GUID", "", False)
+        Next
+
+        Dim reloads As DataTable = Queries.GlobalQueries.GetPollData().Tables("PollReloads")
+
+        Assert.Equal("r1", reloads.Rows.Cast(Of DataRow).Single()("PollActionID"))
+    End Sub
+
+    <Fact>
+    Public Sub SetAprSkipValue_AddsANewName_AndSetsOneOfAnyCase()
+        Dim aprParams As New List(Of PhoneParams.AprParam) From {New PhoneParams.AprParam("\SkipList", "\A\B=NEVER")}
+        PhoneParams.SetAprSkipValue(aprParams, "\a\b", Enums.SkipListValue.Always)
+        PhoneParams.SetAprSkipValue(aprParams, "\C", Enums.SkipListValue.Exists)
+        Assert.Equal("\A\B=ALWAYS::\C=EXISTS", PhoneParams.GetAprParamValue(aprParams, "\SkipList"))
+    End Sub
+
     <Theory>
     <InlineData("123-0000", "123", "123")>
     <InlineData("123-0007", "123-0007", "123")>

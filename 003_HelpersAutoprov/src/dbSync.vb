@@ -69,6 +69,15 @@ Public Class dbSync
 
                 Next
 
+                ' Each request above stored its own new time in the one entry all primaries share.
+                ' The entry may only advance to the earliest of those times, and not at all when a
+                ' primary failed, or the next run skips the changes that primary has not sent.
+                If serverSync IsNot Nothing AndAlso resultList.Count > 1 Then
+                    config = v2.Config.GetConfig(True)
+                    config.ServerSyncs.Find(Function(x) x.Type = v2.Structures.Sync.SyncType.PhoneLicenses).TimeStamp = If(resultList.Exists(Function(x) x.Errors.Count > 0), timeStamp, resultList.Min(Function(x) x.TimeStampUpdatedTo))
+                    v2.Config.SaveConfig(config)
+                End If
+
             End If
 
             Return resultList
@@ -115,10 +124,17 @@ Public Class dbSync
             ' write the object to the output stream
             ' -------------------------------------
             '
-            Dim requestStream As System.IO.Stream = webrequest.GetRequestStream()
-            requestStream.Write(requestObjectBytes, 0, requestObjectBytes.Length)
-            requestStream.Flush()
-            requestStream.Close()
+            ' A target that is down or unreachable fails here: the result carries the error, and
+            ' the caller goes on with the other servers.
+            Try
+                Using requestStream As System.IO.Stream = webrequest.GetRequestStream()
+                    requestStream.Write(requestObjectBytes, 0, requestObjectBytes.Length)
+                    requestStream.Flush()
+                End Using
+            Catch ex As Exception
+                result.Errors.Add(New v2.Structures.Sync.Error(v2.Structures.Sync.ErrorType.Exception, ex.Message))
+                Return result
+            End Try
 
             ' --------------------------------------------------------
             ' at this point we got call the Sync receive method on
@@ -149,20 +165,18 @@ Public Class dbSync
 
             If response IsNot Nothing Then
 
-                Dim receiveStream As System.IO.Stream = response.GetResponseStream()
-                Dim br As New System.IO.BinaryReader(receiveStream)
+                ' Closing the stream, also when a read fails, releases the response's connection.
+                Using receiveStream As System.IO.Stream = response.GetResponseStream(), br As New System.IO.BinaryReader(receiveStream)
 
-                ' get the bytes fom the receive stream
-                ' ------------------------------------
-                '
-                Dim count As Integer = Convert.ToInt32(response.ContentLength)
-                ' ReadBytes returns fewer than count bytes if the stream ends early. The short
-                ' buffer is passed on to deserialization as it is.
-                receivedBytes = br.ReadBytes(count)
+                    ' get the bytes fom the receive stream
+                    ' ------------------------------------
+                    '
+                    Dim count As Integer = Convert.ToInt32(response.ContentLength)
+                    ' ReadBytes returns fewer than count bytes if the stream ends early. The short
+                    ' buffer is passed on to deserialization as it is.
+                    receivedBytes = br.ReadBytes(count)
 
-                br.Close()
-
-                receiveStream.Close()
+                End Using
                 response.Close()
 
             End If

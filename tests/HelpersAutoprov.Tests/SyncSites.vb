@@ -25,6 +25,20 @@ Public Module SyncSites
         Site.Start()
     End Sub
 
+    ''' <summary>Runs test(primaryURL, key) with a primary started beside this site, holding a key with the phone phoneId.</summary>
+    Public Sub WithPrimary(phoneId As String, test As Action(Of String, String))
+        Dim primaryURL As String = String.Format("http://127.0.0.1:{0}/", New Random().Next(20000, 30000))
+        Dim domain As AppDomain = AppDomain.CreateDomain("primary", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Dim primary As PeerSite = PeerSite.Create(domain)
+            primary.Start(primaryURL, PrimaryDb, "")
+            test(primaryURL, primary.SaveKeyWithPhone(phoneId))
+            primary.Stop()
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
     Public Function PrimaryLicense(fallbackURL As String) As HelpersAutoprov.XLicense.Lic
         Dim lic As HelpersAutoprov.XLicense.Lic = Site.LicenceWithLicensing()
         lic.serverType = HelpersAutoprov.XLicense.Enums.ServerType.Primary

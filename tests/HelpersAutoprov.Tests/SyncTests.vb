@@ -9,35 +9,42 @@ Public Class SyncTests
 
     <Fact>
     Public Sub Fallback_FetchesThePrimarysLicenceRows_OverHttp()
-        Dim port As Integer = New Random().Next(20000, 30000)
-        Dim primaryURL As String = String.Format("http://127.0.0.1:{0}/", port)
-        Dim domain As AppDomain = AppDomain.CreateDomain("primary", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Try
-            Dim primary As SyncSites.PeerSite = SyncSites.PeerSite.Create(domain)
-            primary.Start(primaryURL, SyncSites.PrimaryDb, "")
-            Dim key As String = primary.SaveKeyWithPhone("555-0007")
+        SyncSites.WithPrimary("555-0007",
+            Sub(primaryURL, key)
+                SyncSites.StartSite(SyncSites.FallbackDb, SyncSites.FallbackLicense(primaryURL))
+                Dim config As Config = AutoprovLibs.v2.Config.GetConfig(True)
+                config.ServerSyncs.Add(New Config.ServerSync With {.Enabled = True, .Type = Sync.SyncType.PhoneLicenses, .TimeStamp = #12/31/1899#})
+                AutoprovLibs.v2.Config.SaveConfig(config)
+                SQL2.SaveRow("ninja_keys_license_codes_phoneids", New ArrayList From {New SQL2.FieldValue("LicenseKey", key), New SQL2.FieldValue("PhoneId", "gone")}, "GUID", "G0000000000000000000000000000001", False)
 
-            SyncSites.StartSite(SyncSites.FallbackDb, SyncSites.FallbackLicense(primaryURL))
-            Dim config As Config = AutoprovLibs.v2.Config.GetConfig(True)
-            config.ServerSyncs.Add(New Config.ServerSync With {.Enabled = True, .Type = Sync.SyncType.PhoneLicenses, .TimeStamp = #12/31/1899#})
-            AutoprovLibs.v2.Config.SaveConfig(config)
-            SQL2.SaveRow("ninja_keys_license_codes_phoneids", New ArrayList From {New SQL2.FieldValue("LicenseKey", key), New SQL2.FieldValue("PhoneId", "gone")}, "GUID", "G0000000000000000000000000000001", False)
+                Dim result As Sync.SyncResult = dbSync.PhoneLicensing.SyncLicenses().Single
 
-            Dim result As Sync.SyncResult = dbSync.PhoneLicensing.SyncLicenses().Single
+                Assert.Empty(result.Errors)
+                Assert.Equal(SyncSites.PrimaryGUID, result.TargetServer.GUID)
+                Assert.Equal(New Integer() {1, 1, 1, 1, 0}, {result.CountLicenseCodes, result.CountLicenseCodesParams, result.CountLicenseCodesPhoneIDs, result.CountLicenseCodesPhoneIDsDeletes, result.CountUpdateErrors})
+                Dim keys As New KeysLicense(0, "", "ninja_keys_license_codes", "ninja_keys_license_codes_phoneids", "ninja_keys_license_codes_params")
+                Dim jk As KeysLicense.Autoprovisioning.JugglerKey = New KeysLicense.Autoprovisioning().GetJugglerKey(key)
+                Assert.True(jk.IsActive)
+                Assert.Equal("555-0007", jk.PhoneIDs.Single.PhoneID)
+                Assert.Equal(HelpersAutoprov.Enums.PhoneStatus.Unregistered, jk.PhoneIDs.Single.PhoneStatus)
+                Assert.Equal(result.TimeStampUpdatedTo, AutoprovLibs.v2.Config.GetConfig(True).ServerSyncs.Single.TimeStamp)
+            End Sub)
+    End Sub
 
-            Assert.Empty(result.Errors)
-            Assert.Equal(SyncSites.PrimaryGUID, result.TargetServer.GUID)
-            Assert.Equal(New Integer() {1, 1, 1, 1, 0}, {result.CountLicenseCodes, result.CountLicenseCodesParams, result.CountLicenseCodesPhoneIDs, result.CountLicenseCodesPhoneIDsDeletes, result.CountUpdateErrors})
-            Dim keys As New KeysLicense(0, "", "ninja_keys_license_codes", "ninja_keys_license_codes_phoneids", "ninja_keys_license_codes_params")
-            Dim jk As KeysLicense.Autoprovisioning.JugglerKey = New KeysLicense.Autoprovisioning().GetJugglerKey(key)
-            Assert.True(jk.IsActive)
-            Assert.Equal("555-0007", jk.PhoneIDs.Single.PhoneID)
-            Assert.Equal(HelpersAutoprov.Enums.PhoneStatus.Unregistered, jk.PhoneIDs.Single.PhoneStatus)
-            Assert.Equal(result.TimeStampUpdatedTo, AutoprovLibs.v2.Config.GetConfig(True).ServerSyncs.Single.TimeStamp)
-            primary.Stop()
-        Finally
-            AppDomain.Unload(domain)
-        End Try
+    <Fact>
+    Public Sub Fallback_WithAPrimaryDown_SyncsTheOthers_AndKeepsTheSyncTime()
+        SyncSites.WithPrimary("555-0009",
+            Sub(primaryURL, key)
+                Dim license As HelpersAutoprov.XLicense.Lic = SyncSites.FallbackLicense(primaryURL)
+                license.PrimaryServers.Add(New HelpersAutoprov.XLicense.LicPrimaryServer With {.Enabled = True, .ServerGUID = "P0000000000000000000000000000002", .AutoprovURL = "http://127.0.0.1:1/"})
+                SyncSites.StartSite(SyncSites.FallbackDb, license, "<ServerSyncs><ServerSync><Enabled>true</Enabled><Type>151</Type><TimeStamp>1899-12-31T00:00:00</TimeStamp></ServerSync></ServerSyncs>")
+
+                Dim results As List(Of Sync.SyncResult) = dbSync.PhoneLicensing.SyncLicenses()
+
+                Assert.Equal(1, results(0).CountLicenseCodes)
+                Assert.Equal(Sync.ErrorType.Exception, results(1).Errors.Single.ErrorType)
+                Assert.Equal(#12/31/1899#, AutoprovLibs.v2.Config.GetConfig(True).ServerSyncs.Single.TimeStamp)
+            End Sub)
     End Sub
 
     <Fact>

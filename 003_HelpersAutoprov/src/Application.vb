@@ -21,7 +21,7 @@ Public Class Application
             End If
 
         Catch ex As Exception
-
+            Log.WriteLog("SetDbConnectionsII", ex.Message)
         End Try
 
     End Sub
@@ -106,6 +106,8 @@ Public Class Application
                 appState.UnLock()
             End If
         Catch ex As Exception
+            ' A lookup inside the lock failed: release it (a no-op when this thread holds none).
+            appState.UnLock()
             Log.WriteLog("SetApplicationGlobalVariable", String.Format("Application({0}). Error: {1}", varName, ex.Message))
         End Try
     End Sub

@@ -6,9 +6,9 @@ Public Class Installer
             If strMetabasePath.EndsWith("/W3SVC/AppPools") Then
                 Dim blnExists As Boolean = AppPoolExists(strMetabasePath, strAppPoolName)
                 If blnExists = False Then
-                    Dim AppPools As New DirectoryEntry(strMetabasePath)
-                    Dim NewPool As DirectoryEntry = AppPools.Children.Add(strAppPoolName, "IIsApplicationPool")
-                    NewPool.CommitChanges()
+                    Using AppPools As New DirectoryEntry(strMetabasePath), NewPool As DirectoryEntry = AppPools.Children.Add(strAppPoolName, "IIsApplicationPool")
+                        NewPool.CommitChanges()
+                    End Using
                 End If
             Else
                 Throw New Exception("Application pools can only be created in the */W3SVC/AppPools node.")
@@ -20,20 +20,22 @@ Public Class Installer
 
     Public Shared Sub AssignVDirToAppPool(ByVal strMetabasePath As String, ByVal strAppPoolName As String)
         Try
-            Dim objVDir As New DirectoryEntry(strMetabasePath)
-            Dim strType As String = objVDir.SchemaClassName.ToString
-            If strType.EndsWith("VirtualDir") Then
-                Dim varParameters(2) As Object
-                varParameters(0) = 0
-                varParameters(1) = strAppPoolName
-                varParameters(2) = True
-                objVDir.Invoke("AppCreate3", varParameters) 'this one needs to be run prior to changing the App Pool...
+            Using objVDir As New DirectoryEntry(strMetabasePath)
+                Dim strType As String = objVDir.SchemaClassName.ToString
+                If strType.EndsWith("VirtualDir") Then
+                    Dim varParameters(2) As Object
+                    varParameters(0) = 0
+                    varParameters(1) = strAppPoolName
+                    varParameters(2) = True
+                    objVDir.Invoke("AppCreate3", varParameters) 'this one needs to be run prior to changing the App Pool...
 
-                'need to set the AppPool here.
-                objVDir.Properties("AppIsolated")(0) = "2"
-            Else
-                Throw New Exception("Only virtual directories can be assigned to application pools")
-            End If
+                    'need to set the AppPool here.
+                    objVDir.Properties("AppIsolated")(0) = "2"
+                    objVDir.CommitChanges()
+                Else
+                    Throw New Exception("Only virtual directories can be assigned to application pools")
+                End If
+            End Using
         Catch ex As Exception
             Throw New Exception("Failed in AssignVDirToAppPool with the following exception: " & ex.Message)
         End Try

@@ -12,9 +12,9 @@ Public Class Resources
     Public Shared Sub WriteGifImageToResponse(ByVal context As HttpContext, ByVal resourcePath As String)
         Dim resp As HttpResponse = context.Response
         Dim m_assembly As Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim m_stream As Stream = m_assembly.GetManifestResourceStream(resourcePath)
-        Dim m_image As System.Drawing.Image = Image.FromStream(m_stream)
-        m_image.Save(context.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Jpeg)
+        Using m_stream As Stream = m_assembly.GetManifestResourceStream(resourcePath), m_image As System.Drawing.Image = Image.FromStream(m_stream)
+            m_image.Save(context.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
     End Sub
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports BrileVia
-
 Public Class Licenser
 Public Class CustomerLicenseCodes
     ''' <summary>

@@ -1,8 +1,6 @@
 Imports System.Security.Cryptography
 Imports AutoprovSharedLibs.Enums
 Imports AutoprovSharedLibs.Enums.ActivationKey
-Imports BrileVia.Misc
-Imports BrileVia.Number
 
 Partial Public Class Structures
     Public Class Licensing

@@ -156,7 +156,7 @@ Public Class dev_readBaseParams
 
         For Each r In pBaseParams.Params.RadioBoxes
             ' A type string that does not parse leaves the enum at its zero value.
-            [Enum].TryParse(CStr(r.tempType), r.Type)
+            [Enum].TryParse(r.tempType, r.Type)
         Next
 
         For Each g In pBaseParams.Params.Groups
@@ -172,9 +172,9 @@ Public Class dev_readBaseParams
 
                 ' Zero-type params render as input rows but are never saved, since the save loop
                 ' only takes types 1 to 9.
-                [Enum].TryParse(CStr(param.tempType), param.Type)
+                [Enum].TryParse(param.tempType, param.Type)
 
-                [Enum].TryParse(CStr(param.tempDataType), param.DataType)
+                [Enum].TryParse(param.tempDataType, param.DataType)
             Next
         Next
 
@@ -263,30 +263,28 @@ Public Class dev_readBaseParams
             End With
 
             For Each param In paramGroup.Params
-                Dim s = param
                 Dim tr As New TableRow()
                 Dim tc3 As TableCell = Nothing
                 table.Controls.Add(tr)
 
-                If s.Type >= 10 Then
-                    Dim tc As New TableCell()
-                    tc.Text = "&nbsp;"
-                    tc3 = tc
+                If param.Type >= 10 Then
+                    tc3 = New TableCell()
+                    tc3.Text = "&nbsp;"
                     tr.Controls.Add(tc3)
 
                     tc3.ColumnSpan = 5 + radios.Count
-                    Select Case s.Type
+                    Select Case param.Type
                         Case BaseParams.Enums.xwcg_param_type.EmptySeparatorRow
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.LineSeparatorRow
                             tc3.CssClass = "td_lineseparator"
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.TextSeperator
-                            tc3.Text = s.Value
+                            tc3.Text = param.Value
                             Exit Select
                     End Select
                 Else
-                    Dim lName As String = s.ParamName
+                    Dim lName As String = param.ParamName
                     Dim paramId As String = Replace(lName, "\", "_")
                     If paramGroup.IsAccountManagment Then
                         ' Account tabs look up and save under a per-index name. For example,
@@ -296,7 +294,7 @@ Public Class dev_readBaseParams
                         lName = Replace(lName, "\Accounts\Account", "\Accounts\Account_" & paramGroup.AccountManagmentIndex, , , CompareMethod.Text)
                     End If
 
-                    Dim pValue As String = s.ParamValue
+                    Dim pValue As String = param.ParamValue
                     Dim foundDbParam As Boolean = False
                     Dim dbParam = pDBPhoneParams.AprParams.Find(Function(x) HelpersBrileVia.Common.StringsEqual(x.Name, lName))
                     If dbParam IsNot Nothing Then
@@ -306,7 +304,7 @@ Public Class dev_readBaseParams
 
                     ' A text area shows its stored value only when one exists, and otherwise the
                     ' XML CDATA. Stored text uses "::" for line breaks, which save reverses.
-                    Dim pValueX As String = IIf(s.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, s.CDATA)
+                    Dim pValueX As String = IIf(param.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, param.CDATA)
                     pValueX = Replace(pValueX, "::", Environment.NewLine)
 
                     ' With no skip entry, skList stays at the enum's zero value.
@@ -320,14 +318,14 @@ Public Class dev_readBaseParams
                     tr.Controls.Add(tc3)
                     With tc3.Controls
                         Dim literal As New Literal()
-                        literal.Text = s.Label
+                        literal.Text = param.Label
                         .Add(literal)
 
                         ' btn_save_Click reads Request.Form with this same GroupId + paramId
                         ' string, so both sides must build it the same way.
                         Dim cntrlID As String = String.Format("{0}{1}", paramGroup.GroupId, paramId)
 
-                        Select Case s.Type
+                        Select Case param.Type
                             Case BaseParams.Enums.xwcg_param_type.TextBox
                                 tc3 = New TableCell()
                                 tr.Controls.Add(tc3)
@@ -336,8 +334,8 @@ Public Class dev_readBaseParams
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
-                                    tbox.Columns = IIf(s.Width = 0, 60, s.Width)
-                                    tbox.MaxLength = s.MaxLength
+                                    tbox.Columns = IIf(param.Width = 0, 60, param.Width)
+                                    tbox.MaxLength = param.MaxLength
 
                                     .Add(tbox)
                                 End With
@@ -351,7 +349,7 @@ Public Class dev_readBaseParams
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
-                                    tbox.Columns = IIf(s.Width = 0, 60, s.Width)
+                                    tbox.Columns = IIf(param.Width = 0, 60, param.Width)
                                     tbox.TextMode = TextBoxMode.Password
 
                                     .Add(tbox)
@@ -366,10 +364,10 @@ Public Class dev_readBaseParams
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValueX
-                                    tbox.Columns = s.Width
+                                    tbox.Columns = param.Width
                                     tbox.TextMode = TextBoxMode.MultiLine
-                                    tbox.Rows = s.Height
-                                    tbox.MaxLength = s.MaxLength
+                                    tbox.Rows = param.Height
+                                    tbox.MaxLength = param.MaxLength
 
                                     .Add(tbox)
                                 End With
@@ -397,7 +395,7 @@ Public Class dev_readBaseParams
                                     tc3.Controls.Add(dl)
 
                                     ' A list name with no match leaves the drop-down empty.
-                                    Dim list = pBaseParams.Lists.Find(Function(x) x.Name = s.XWCGList)
+                                    Dim list = pBaseParams.Lists.Find(Function(x) x.Name = param.XWCGList)
                                     If list IsNot Nothing Then
                                         For Each listItem In list.ListItems
                                             dl.Items.Add(New ListItem(listItem.Text, listItem.Value))
@@ -413,7 +411,7 @@ Public Class dev_readBaseParams
                         tr.Controls.Add(tc3)
                         With tc3.Controls
                             Dim img_info As New Image()
-                            img_info.ToolTip = s.Value
+                            img_info.ToolTip = param.Value
                             img_info.ImageUrl = Replace(Consts.URLs.Images.Icons.x16.info, "../../", "../")
                             .Add(img_info)
                         End With
@@ -432,7 +430,7 @@ Public Class dev_readBaseParams
                         ' DisableRadio 1 puts a single checkbox in the first choice column,
                         ' checked when a stored value exists. Unchecking it greys the row, and the
                         ' other choice columns are filled by one spanning cell.
-                        If s.DisableRadio = 1 Then
+                        If param.DisableRadio = 1 Then
                             Dim cbox As New CheckBox()
                             cbox.ID = String.Format("{0}{1}{2}", pCheckboxSkipList, paramGroup.GroupId, paramId)
                             cbox.Checked = foundDbParam
@@ -445,7 +443,7 @@ Public Class dev_readBaseParams
 
                                 disableRow = Not cbox.Checked
                             End With
-                        ElseIf s.DisableRadio = 2 Then
+                        ElseIf param.DisableRadio = 2 Then
                             tr.Controls.Add(New TableCell With {.ColumnSpan = radios.Count})
                         Else
                             ' All radios of a row share this group name. Each posts its kind as
@@ -519,15 +517,15 @@ Public Class dev_readBaseParams
                         ' The codec text box stays the carrier of the value, and DrawCodecs adds a
                         ' sortable table beside it. Codec params must be text boxes, or DrawCodecs
                         ' draws nothing.
-                        If HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\Account\AudioCodecRank") Then
+                        If HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\Account\AudioCodecRank") Then
                             DrawCodecs(paramGroup.AudioCodecs, pValue, cntrl)
-                        ElseIf HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\Account\VideoCodecRank") Then
+                        ElseIf HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\Account\VideoCodecRank") Then
                             DrawCodecs(paramGroup.VideoCodecs, pValue, cntrl)
-                        ElseIf HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\CustomLogin\UseAutoProvFetchURL") Then
+                        ElseIf HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\CustomLogin\UseAutoProvFetchURL") Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCheckCustomLoginUseAutoProvFetchURL)
-                        ElseIf pCustomLoginUncheckIDs.Contains(s.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
+                        ElseIf pCustomLoginUncheckIDs.Contains(param.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCustomLoginUncheck)
-                        ElseIf pCustomLoginCheckIDs.Contains(s.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
+                        ElseIf pCustomLoginCheckIDs.Contains(param.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCustomLoginCheck)
                         End If
                     End With
@@ -584,8 +582,7 @@ Public Class dev_readBaseParams
         ' Rows follow Position from the XML, not the order in the stored value.
         codecs.Sort(Function(x, y) x.Position.CompareTo(y.Position))
 
-        For Each _codec As BaseParams.xwcg_group.xwcg_codec In codecs
-            Dim codec = _codec
+        For Each codec As BaseParams.xwcg_group.xwcg_codec In codecs
             table.Rows.Add(New TableRow With {.ID = HelpersBrileVia.Common.NewGUID(12)})
 
             Dim c = enabledCodecs.Find(Function(x) Math.Abs(x.Codec) = codec.Code)

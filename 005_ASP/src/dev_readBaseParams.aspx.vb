@@ -101,7 +101,7 @@ Public Class dev_readBaseParams
     End Sub
 
     Private Sub LoadLabels()
-        Dim resourceManager = HelpersBrileVia.Resources.GetResourceManager(1031)
+        Dim resourceManager = HelpersBrileVia.Resources.GetResourceManager(HelpersBrileVia.LanguageCodes.German)
         Dim prefix As String = "editor_builder_phone_params_paramsEditorGroup"
 
         pt_useThisValue = HelpersBrileVia.Resources.GetString(resourceManager, prefix, "", 1, True)
@@ -267,7 +267,7 @@ Public Class dev_readBaseParams
                 Dim tc3 As TableCell = Nothing
                 table.Controls.Add(tr)
 
-                If param.Type >= 10 Then
+                If param.Type >= BaseParams.Enums.xwcg_param_type.EmptySeparatorRow Then
                     tc3 = New TableCell()
                     tc3.Text = "&nbsp;"
                     tr.Controls.Add(tc3)
@@ -670,7 +670,7 @@ Public Class dev_readBaseParams
 
         For Each group In pBaseParams.Params.Groups
             For Each param In group.Params
-                If param.Type > 0 And param.Type < 10 Then ' 10 is the starting point for the separator rows
+                If param.Type > BaseParams.Enums.xwcg_param_type.NotSet And param.Type < BaseParams.Enums.xwcg_param_type.EmptySeparatorRow Then ' 10 is the starting point for the separator rows
 
                     Dim lName As String = param.ParamName
                     Dim paramId As String = Replace(lName, "\", "_")

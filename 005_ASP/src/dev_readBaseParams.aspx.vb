@@ -264,23 +264,23 @@ Public Class dev_readBaseParams
 
             For Each param In paramGroup.Params
                 Dim tr As New TableRow()
-                Dim tc3 As TableCell = Nothing
+                Dim tc As TableCell = Nothing
                 table.Controls.Add(tr)
 
                 If param.Type >= BaseParams.Enums.xwcg_param_type.EmptySeparatorRow Then
-                    tc3 = New TableCell()
-                    tc3.Text = "&nbsp;"
-                    tr.Controls.Add(tc3)
+                    tc = New TableCell()
+                    tc.Text = "&nbsp;"
+                    tr.Controls.Add(tc)
 
-                    tc3.ColumnSpan = 5 + radios.Count
+                    tc.ColumnSpan = 5 + radios.Count
                     Select Case param.Type
                         Case BaseParams.Enums.xwcg_param_type.EmptySeparatorRow
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.LineSeparatorRow
-                            tc3.CssClass = "td_lineseparator"
+                            tc.CssClass = "td_lineseparator"
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.TextSeperator
-                            tc3.Text = param.Value
+                            tc.Text = param.Value
                             Exit Select
                     End Select
                 Else
@@ -304,8 +304,8 @@ Public Class dev_readBaseParams
 
                     ' A text area shows its stored value only when one exists, and otherwise the
                     ' XML CDATA. Stored text uses "::" for line breaks, which save reverses.
-                    Dim pValueX As String = IIf(param.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, param.CDATA)
-                    pValueX = Replace(pValueX, "::", Environment.NewLine)
+                    Dim textAreaValue As String = IIf(param.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, param.CDATA)
+                    textAreaValue = Replace(textAreaValue, "::", Environment.NewLine)
 
                     ' With no skip entry, skList stays at the enum's zero value.
                     Dim skList As HelpersAutoprov.Enums.SkipListValue = Nothing
@@ -314,9 +314,9 @@ Public Class dev_readBaseParams
                         skList = dbSkipListParam.SkipValueType
                     End If
 
-                    tc3 = New TableCell()
-                    tr.Controls.Add(tc3)
-                    With tc3.Controls
+                    tc = New TableCell()
+                    tr.Controls.Add(tc)
+                    With tc.Controls
                         Dim literal As New Literal()
                         literal.Text = param.Label
                         .Add(literal)
@@ -327,10 +327,10 @@ Public Class dev_readBaseParams
 
                         Select Case param.Type
                             Case BaseParams.Enums.xwcg_param_type.TextBox
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
@@ -342,10 +342,10 @@ Public Class dev_readBaseParams
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.Password
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
@@ -357,13 +357,13 @@ Public Class dev_readBaseParams
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.TextArea
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
-                                    tbox.Text = pValueX
+                                    tbox.Text = textAreaValue
                                     tbox.Columns = param.Width
                                     tbox.TextMode = TextBoxMode.MultiLine
                                     tbox.Rows = param.Height
@@ -374,10 +374,10 @@ Public Class dev_readBaseParams
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.CheckBox
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim chk As New HtmlInputCheckBox()
                                     chk.ID = cntrlID
                                     chk.Checked = (pValue = "1") Or HelpersBrileVia.Common.StringsEqual(pValue, "true")
@@ -390,9 +390,9 @@ Public Class dev_readBaseParams
                                 Dim dl As New DropDownList()
                                 dl.ID = cntrlID
                                 With dl
-                                    tc3 = New TableCell()
-                                    tr.Controls.Add(tc3)
-                                    tc3.Controls.Add(dl)
+                                    tc = New TableCell()
+                                    tr.Controls.Add(tc)
+                                    tc.Controls.Add(dl)
 
                                     ' A list name with no match leaves the drop-down empty.
                                     Dim list = pBaseParams.Lists.Find(Function(x) x.Name = param.XWCGList)
@@ -407,18 +407,18 @@ Public Class dev_readBaseParams
                                 Exit Select
                         End Select
 
-                        tc3 = New TableCell()
-                        tr.Controls.Add(tc3)
-                        With tc3.Controls
+                        tc = New TableCell()
+                        tr.Controls.Add(tc)
+                        With tc.Controls
                             Dim img_info As New Image()
                             img_info.ToolTip = param.Value
                             img_info.ImageUrl = Replace(Consts.URLs.Images.Icons.x16.info, "../../", "../")
                             .Add(img_info)
                         End With
 
-                        tc3 = New TableCell()
-                        tr.Controls.Add(tc3)
-                        With tc3.Controls
+                        tc = New TableCell()
+                        tr.Controls.Add(tc)
+                        With tc.Controls
                             Dim literalName As New Literal()
                             ' Shows only the last path segment, e.g. "[AudioCodecRank]".
                             literalName.Text = String.Format("[{0}]", IIf(lName > "" AndAlso lName.IndexOf("\") > -1, lName.Substring(lName.LastIndexOf("\") + 1), lName))
@@ -435,10 +435,10 @@ Public Class dev_readBaseParams
                             cbox.ID = String.Format("{0}{1}{2}", pCheckboxSkipList, paramGroup.GroupId, paramId)
                             cbox.Checked = foundDbParam
                             With cbox
-                                tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
-                                tc3.Controls.Add(cbox)
+                                tc = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
+                                tc.Controls.Add(cbox)
 
-                                tr.Controls.Add(tc3)
+                                tr.Controls.Add(tc)
                                 tr.Controls.Add(New TableCell With {.ColumnSpan = radios.Count - 1})
 
                                 disableRow = Not cbox.Checked
@@ -449,11 +449,11 @@ Public Class dev_readBaseParams
                             ' All radios of a row share this group name. Each posts its kind as
                             ' the upper-case enum name, which btn_save_Click parses back
                             ' case-insensitively.
-                            Dim r = String.Format("{0}{1}{2}", pRadioSkipListGroupPrefix, paramGroup.GroupId, paramId)
-                            For Each skporParam In radios
+                            Dim grpID = String.Format("{0}{1}{2}", pRadioSkipListGroupPrefix, paramGroup.GroupId, paramId)
+                            For Each radio In radios
                                 Dim rId As String = ""
                                 Dim ch As Boolean = False
-                                Select Case skporParam.Type
+                                Select Case radio.Type
                                     Case BaseParams.Enums.xwcg_baseparams_radiobox_type.Always
                                         rId = String.Format("{0}{1}{2}", pRadioSkipList_ALWAYS, paramGroup.GroupId, paramId)
                                         ' This is the load side of the save mapping: Always is
@@ -482,17 +482,17 @@ Public Class dev_readBaseParams
                                 Dim rbox As New RadioButton()
                                 With rbox
                                     .ID = rId
-                                    .GroupName = r
+                                    .GroupName = grpID
                                     .Checked = ch
-                                    .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), skporParam.Type).ToUpper()
+                                    .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), radio.Type).ToUpper()
                                     ' Mono renders, posts back and validates the value it keeps itself (the ID unless set)
                                     ' ahead of the value attribute, so that value is set to the same.
                                     GetType(RadioButton).GetProperty("ValueAttribute", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetSetMethod(True)?.Invoke(rbox, { .Attributes("value")})
                                 End With
 
-                                tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
-                                tr.Controls.Add(tc3)
-                                tc3.Controls.Add(rbox)
+                                tc = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
+                                tr.Controls.Add(tc)
+                                tc.Controls.Add(rbox)
                             Next
                         End If
 
@@ -674,7 +674,7 @@ Public Class dev_readBaseParams
 
                     Dim lName As String = param.ParamName
                     Dim paramId As String = Replace(lName, "\", "_")
-                    Dim bOrginalGroupId = String.Format("{0}{1}", group.GroupId, paramId)
+                    Dim cntrlID = String.Format("{0}{1}", group.GroupId, paramId)
 
                     Dim skipValue As String = ""
                     Dim goNextParam As Boolean = False
@@ -684,18 +684,18 @@ Public Class dev_readBaseParams
                         goNextParam = True
                         skipValue = "NEVER"
                     ElseIf param.DisableRadio = 1 Then
-                        Dim chkID = String.Format("{0}{1}", pCheckboxSkipList, bOrginalGroupId)
+                        Dim chkID = String.Format("{0}{1}", pCheckboxSkipList, cntrlID)
                         ' A checked box posts "on", and an unchecked one posts nothing.
                         If Request.Form(chkID) = "on" Then
                             goNextParam = True
                             skipValue = "NEVER"
                         End If
                     Else
-                        Dim grpID = String.Format("{0}{1}", pRadioSkipListGroupPrefix, bOrginalGroupId)
-                        Dim skporParam As BaseParams.Enums.xwcg_baseparams_radiobox_type
+                        Dim grpID = String.Format("{0}{1}", pRadioSkipListGroupPrefix, cntrlID)
+                        Dim radioType As BaseParams.Enums.xwcg_baseparams_radiobox_type
                         ' If no radio is checked, no skip entry and no value are written.
-                        If [Enum].TryParse(Request.Form(grpID), True, skporParam) Then
-                            Select Case skporParam
+                        If [Enum].TryParse(Request.Form(grpID), True, radioType) Then
+                            Select Case radioType
                                 Case BaseParams.Enums.xwcg_baseparams_radiobox_type.Always
                                     skipValue = "NEVER"
                                     goNextParam = True
@@ -731,7 +731,7 @@ Public Class dev_readBaseParams
                         If defaultValue Then
                             param_value = param.ParamValue ' DEFAULT value from the PARAM tag (the VALUE attr)
                         Else
-                            param_value = Request.Form(bOrginalGroupId)
+                            param_value = Request.Form(cntrlID)
                             If param.Type = BaseParams.Enums.xwcg_param_type.CheckBox Then
                                 ' Check boxes are stored as 1 or 0.
                                 param_value = IIf(param_value = "on", 1, 0)
@@ -774,24 +774,24 @@ Public Class dev_readBaseParams
         End If
 
 
-        Dim arr As New ArrayList()
-        Dim arr2 As New ArrayList()
+        Dim skipLines As New ArrayList()
+        Dim paramLines As New ArrayList()
 
         For Each s In aprParams.Skips
-            arr.Add(String.Format("{0}={1}", s.Name, s.Value))
+            skipLines.Add(String.Format("{0}={1}", s.Name, s.Value))
         Next
 
         For Each p In aprParams.Params
-            arr2.Add(String.Format("{0}={1}", p.Name, p.Value))
+            paramLines.Add(String.Format("{0}={1}", p.Name, p.Value))
         Next
 
         Dim sb As New System.Text.StringBuilder()
         ' This is written in the format GetDbParams reads. Skip entries are joined by "::", so
         ' names and kinds must not contain it.
         sb.Append("\SkipList=")
-        sb.Append(String.Join("::", arr.ToArray()))
+        sb.Append(String.Join("::", skipLines.ToArray()))
         sb.Append(Environment.NewLine)
-        sb.Append(String.Join(Environment.NewLine, arr2.ToArray()))
+        sb.Append(String.Join(Environment.NewLine, paramLines.ToArray()))
 
         Dim paramGUID As String = hid_ParamsGUID.Value
         ' With no params GUID, a new 32-character one is made, and it is kept in the hidden field

@@ -101,7 +101,7 @@ Public Class dev_readBaseParams
     End Sub
 
     Private Sub LoadLabels()
-        Dim resourceManager = HelpersBrileVia.Resources.GetResourceManager(1031)
+        Dim resourceManager = HelpersBrileVia.Resources.GetResourceManager(HelpersBrileVia.LanguageCodes.German)
         Dim prefix As String = "editor_builder_phone_params_paramsEditorGroup"
 
         pt_useThisValue = HelpersBrileVia.Resources.GetString(resourceManager, prefix, "", 1, True)
@@ -156,7 +156,7 @@ Public Class dev_readBaseParams
 
         For Each r In pBaseParams.Params.RadioBoxes
             ' A type string that does not parse leaves the enum at its zero value.
-            [Enum].TryParse(CStr(r.tempType), r.Type)
+            [Enum].TryParse(r.tempType, r.Type)
         Next
 
         For Each g In pBaseParams.Params.Groups
@@ -172,9 +172,9 @@ Public Class dev_readBaseParams
 
                 ' Zero-type params render as input rows but are never saved, since the save loop
                 ' only takes types 1 to 9.
-                [Enum].TryParse(CStr(param.tempType), param.Type)
+                [Enum].TryParse(param.tempType, param.Type)
 
-                [Enum].TryParse(CStr(param.tempDataType), param.DataType)
+                [Enum].TryParse(param.tempDataType, param.DataType)
             Next
         Next
 
@@ -263,30 +263,28 @@ Public Class dev_readBaseParams
             End With
 
             For Each param In paramGroup.Params
-                Dim s = param
                 Dim tr As New TableRow()
-                Dim tc3 As TableCell = Nothing
+                Dim tc As TableCell = Nothing
                 table.Controls.Add(tr)
 
-                If s.Type >= 10 Then
-                    Dim tc As New TableCell()
+                If param.Type >= BaseParams.Enums.xwcg_param_type.EmptySeparatorRow Then
+                    tc = New TableCell()
                     tc.Text = "&nbsp;"
-                    tc3 = tc
-                    tr.Controls.Add(tc3)
+                    tr.Controls.Add(tc)
 
-                    tc3.ColumnSpan = 5 + radios.Count
-                    Select Case s.Type
+                    tc.ColumnSpan = 5 + radios.Count
+                    Select Case param.Type
                         Case BaseParams.Enums.xwcg_param_type.EmptySeparatorRow
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.LineSeparatorRow
-                            tc3.CssClass = "td_lineseparator"
+                            tc.CssClass = "td_lineseparator"
                             Exit Select
                         Case BaseParams.Enums.xwcg_param_type.TextSeperator
-                            tc3.Text = s.Value
+                            tc.Text = param.Value
                             Exit Select
                     End Select
                 Else
-                    Dim lName As String = s.ParamName
+                    Dim lName As String = param.ParamName
                     Dim paramId As String = Replace(lName, "\", "_")
                     If paramGroup.IsAccountManagment Then
                         ' Account tabs look up and save under a per-index name. For example,
@@ -296,7 +294,7 @@ Public Class dev_readBaseParams
                         lName = Replace(lName, "\Accounts\Account", "\Accounts\Account_" & paramGroup.AccountManagmentIndex, , , CompareMethod.Text)
                     End If
 
-                    Dim pValue As String = s.ParamValue
+                    Dim pValue As String = param.ParamValue
                     Dim foundDbParam As Boolean = False
                     Dim dbParam = pDBPhoneParams.AprParams.Find(Function(x) HelpersBrileVia.Common.StringsEqual(x.Name, lName))
                     If dbParam IsNot Nothing Then
@@ -306,8 +304,8 @@ Public Class dev_readBaseParams
 
                     ' A text area shows its stored value only when one exists, and otherwise the
                     ' XML CDATA. Stored text uses "::" for line breaks, which save reverses.
-                    Dim pValueX As String = IIf(s.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, s.CDATA)
-                    pValueX = Replace(pValueX, "::", Environment.NewLine)
+                    Dim textAreaValue As String = IIf(param.Type = BaseParams.Enums.xwcg_param_type.TextArea And foundDbParam, pValue, param.CDATA)
+                    textAreaValue = Replace(textAreaValue, "::", Environment.NewLine)
 
                     ' With no skip entry, skList stays at the enum's zero value.
                     Dim skList As HelpersAutoprov.Enums.SkipListValue = Nothing
@@ -316,42 +314,42 @@ Public Class dev_readBaseParams
                         skList = dbSkipListParam.SkipValueType
                     End If
 
-                    tc3 = New TableCell()
-                    tr.Controls.Add(tc3)
-                    With tc3.Controls
+                    tc = New TableCell()
+                    tr.Controls.Add(tc)
+                    With tc.Controls
                         Dim literal As New Literal()
-                        literal.Text = s.Label
+                        literal.Text = param.Label
                         .Add(literal)
 
                         ' btn_save_Click reads Request.Form with this same GroupId + paramId
                         ' string, so both sides must build it the same way.
                         Dim cntrlID As String = String.Format("{0}{1}", paramGroup.GroupId, paramId)
 
-                        Select Case s.Type
+                        Select Case param.Type
                             Case BaseParams.Enums.xwcg_param_type.TextBox
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
-                                    tbox.Columns = IIf(s.Width = 0, 60, s.Width)
-                                    tbox.MaxLength = s.MaxLength
+                                    tbox.Columns = IIf(param.Width = 0, 60, param.Width)
+                                    tbox.MaxLength = param.MaxLength
 
                                     .Add(tbox)
                                 End With
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.Password
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
                                     tbox.Text = pValue
-                                    tbox.Columns = IIf(s.Width = 0, 60, s.Width)
+                                    tbox.Columns = IIf(param.Width = 0, 60, param.Width)
                                     tbox.TextMode = TextBoxMode.Password
 
                                     .Add(tbox)
@@ -359,27 +357,27 @@ Public Class dev_readBaseParams
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.TextArea
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim tbox As New TextBox()
                                     tbox.ID = cntrlID
-                                    tbox.Text = pValueX
-                                    tbox.Columns = s.Width
+                                    tbox.Text = textAreaValue
+                                    tbox.Columns = param.Width
                                     tbox.TextMode = TextBoxMode.MultiLine
-                                    tbox.Rows = s.Height
-                                    tbox.MaxLength = s.MaxLength
+                                    tbox.Rows = param.Height
+                                    tbox.MaxLength = param.MaxLength
 
                                     .Add(tbox)
                                 End With
 
                                 Exit Select
                             Case BaseParams.Enums.xwcg_param_type.CheckBox
-                                tc3 = New TableCell()
-                                tr.Controls.Add(tc3)
+                                tc = New TableCell()
+                                tr.Controls.Add(tc)
 
-                                With tc3.Controls
+                                With tc.Controls
                                     Dim chk As New HtmlInputCheckBox()
                                     chk.ID = cntrlID
                                     chk.Checked = (pValue = "1") Or HelpersBrileVia.Common.StringsEqual(pValue, "true")
@@ -392,12 +390,12 @@ Public Class dev_readBaseParams
                                 Dim dl As New DropDownList()
                                 dl.ID = cntrlID
                                 With dl
-                                    tc3 = New TableCell()
-                                    tr.Controls.Add(tc3)
-                                    tc3.Controls.Add(dl)
+                                    tc = New TableCell()
+                                    tr.Controls.Add(tc)
+                                    tc.Controls.Add(dl)
 
                                     ' A list name with no match leaves the drop-down empty.
-                                    Dim list = pBaseParams.Lists.Find(Function(x) x.Name = s.XWCGList)
+                                    Dim list = pBaseParams.Lists.Find(Function(x) x.Name = param.XWCGList)
                                     If list IsNot Nothing Then
                                         For Each listItem In list.ListItems
                                             dl.Items.Add(New ListItem(listItem.Text, listItem.Value))
@@ -409,18 +407,18 @@ Public Class dev_readBaseParams
                                 Exit Select
                         End Select
 
-                        tc3 = New TableCell()
-                        tr.Controls.Add(tc3)
-                        With tc3.Controls
+                        tc = New TableCell()
+                        tr.Controls.Add(tc)
+                        With tc.Controls
                             Dim img_info As New Image()
-                            img_info.ToolTip = s.Value
+                            img_info.ToolTip = param.Value
                             img_info.ImageUrl = Replace(Consts.URLs.Images.Icons.x16.info, "../../", "../")
                             .Add(img_info)
                         End With
 
-                        tc3 = New TableCell()
-                        tr.Controls.Add(tc3)
-                        With tc3.Controls
+                        tc = New TableCell()
+                        tr.Controls.Add(tc)
+                        With tc.Controls
                             Dim literalName As New Literal()
                             ' Shows only the last path segment, e.g. "[AudioCodecRank]".
                             literalName.Text = String.Format("[{0}]", IIf(lName > "" AndAlso lName.IndexOf("\") > -1, lName.Substring(lName.LastIndexOf("\") + 1), lName))
@@ -432,30 +430,30 @@ Public Class dev_readBaseParams
                         ' DisableRadio 1 puts a single checkbox in the first choice column,
                         ' checked when a stored value exists. Unchecking it greys the row, and the
                         ' other choice columns are filled by one spanning cell.
-                        If s.DisableRadio = 1 Then
+                        If param.DisableRadio = 1 Then
                             Dim cbox As New CheckBox()
                             cbox.ID = String.Format("{0}{1}{2}", pCheckboxSkipList, paramGroup.GroupId, paramId)
                             cbox.Checked = foundDbParam
                             With cbox
-                                tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
-                                tc3.Controls.Add(cbox)
+                                tc = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
+                                tc.Controls.Add(cbox)
 
-                                tr.Controls.Add(tc3)
+                                tr.Controls.Add(tc)
                                 tr.Controls.Add(New TableCell With {.ColumnSpan = radios.Count - 1})
 
                                 disableRow = Not cbox.Checked
                             End With
-                        ElseIf s.DisableRadio = 2 Then
+                        ElseIf param.DisableRadio = 2 Then
                             tr.Controls.Add(New TableCell With {.ColumnSpan = radios.Count})
                         Else
                             ' All radios of a row share this group name. Each posts its kind as
                             ' the upper-case enum name, which btn_save_Click parses back
                             ' case-insensitively.
-                            Dim r = String.Format("{0}{1}{2}", pRadioSkipListGroupPrefix, paramGroup.GroupId, paramId)
-                            For Each skporParam In radios
+                            Dim grpID = String.Format("{0}{1}{2}", pRadioSkipListGroupPrefix, paramGroup.GroupId, paramId)
+                            For Each radio In radios
                                 Dim rId As String = ""
                                 Dim ch As Boolean = False
-                                Select Case skporParam.Type
+                                Select Case radio.Type
                                     Case BaseParams.Enums.xwcg_baseparams_radiobox_type.Always
                                         rId = String.Format("{0}{1}{2}", pRadioSkipList_ALWAYS, paramGroup.GroupId, paramId)
                                         ' This is the load side of the save mapping: Always is
@@ -484,17 +482,17 @@ Public Class dev_readBaseParams
                                 Dim rbox As New RadioButton()
                                 With rbox
                                     .ID = rId
-                                    .GroupName = r
+                                    .GroupName = grpID
                                     .Checked = ch
-                                    .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), skporParam.Type).ToUpper()
+                                    .Attributes("value") = System.Enum.GetName(GetType(BaseParams.Enums.xwcg_baseparams_radiobox_type), radio.Type).ToUpper()
                                     ' Mono renders, posts back and validates the value it keeps itself (the ID unless set)
                                     ' ahead of the value attribute, so that value is set to the same.
                                     GetType(RadioButton).GetProperty("ValueAttribute", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetSetMethod(True)?.Invoke(rbox, { .Attributes("value")})
                                 End With
 
-                                tc3 = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
-                                tr.Controls.Add(tc3)
-                                tc3.Controls.Add(rbox)
+                                tc = New TableCell With {.HorizontalAlign = HorizontalAlign.Center, .CssClass = pCssTdSkipList}
+                                tr.Controls.Add(tc)
+                                tc.Controls.Add(rbox)
                             Next
                         End If
 
@@ -519,15 +517,15 @@ Public Class dev_readBaseParams
                         ' The codec text box stays the carrier of the value, and DrawCodecs adds a
                         ' sortable table beside it. Codec params must be text boxes, or DrawCodecs
                         ' draws nothing.
-                        If HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\Account\AudioCodecRank") Then
+                        If HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\Account\AudioCodecRank") Then
                             DrawCodecs(paramGroup.AudioCodecs, pValue, cntrl)
-                        ElseIf HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\Account\VideoCodecRank") Then
+                        ElseIf HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\Account\VideoCodecRank") Then
                             DrawCodecs(paramGroup.VideoCodecs, pValue, cntrl)
-                        ElseIf HelpersBrileVia.Common.StringsEqual(s.ParamName, "\Accounts\CustomLogin\UseAutoProvFetchURL") Then
+                        ElseIf HelpersBrileVia.Common.StringsEqual(param.ParamName, "\Accounts\CustomLogin\UseAutoProvFetchURL") Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCheckCustomLoginUseAutoProvFetchURL)
-                        ElseIf pCustomLoginUncheckIDs.Contains(s.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
+                        ElseIf pCustomLoginUncheckIDs.Contains(param.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCustomLoginUncheck)
-                        ElseIf pCustomLoginCheckIDs.Contains(s.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
+                        ElseIf pCustomLoginCheckIDs.Contains(param.ParamName, StringComparer.InvariantCultureIgnoreCase) Then
                             DirectCast(cntrl, HtmlControl).Attributes.Add("class", pCssCustomLoginCheck)
                         End If
                     End With
@@ -584,8 +582,7 @@ Public Class dev_readBaseParams
         ' Rows follow Position from the XML, not the order in the stored value.
         codecs.Sort(Function(x, y) x.Position.CompareTo(y.Position))
 
-        For Each _codec As BaseParams.xwcg_group.xwcg_codec In codecs
-            Dim codec = _codec
+        For Each codec As BaseParams.xwcg_group.xwcg_codec In codecs
             table.Rows.Add(New TableRow With {.ID = HelpersBrileVia.Common.NewGUID(12)})
 
             Dim c = enabledCodecs.Find(Function(x) Math.Abs(x.Codec) = codec.Code)
@@ -673,11 +670,11 @@ Public Class dev_readBaseParams
 
         For Each group In pBaseParams.Params.Groups
             For Each param In group.Params
-                If param.Type > 0 And param.Type < 10 Then ' 10 is the starting point for the separator rows
+                If param.Type > BaseParams.Enums.xwcg_param_type.NotSet And param.Type < BaseParams.Enums.xwcg_param_type.EmptySeparatorRow Then ' 10 is the starting point for the separator rows
 
                     Dim lName As String = param.ParamName
                     Dim paramId As String = Replace(lName, "\", "_")
-                    Dim bOrginalGroupId = String.Format("{0}{1}", group.GroupId, paramId)
+                    Dim cntrlID = String.Format("{0}{1}", group.GroupId, paramId)
 
                     Dim skipValue As String = ""
                     Dim goNextParam As Boolean = False
@@ -687,18 +684,18 @@ Public Class dev_readBaseParams
                         goNextParam = True
                         skipValue = "NEVER"
                     ElseIf param.DisableRadio = 1 Then
-                        Dim chkID = String.Format("{0}{1}", pCheckboxSkipList, bOrginalGroupId)
+                        Dim chkID = String.Format("{0}{1}", pCheckboxSkipList, cntrlID)
                         ' A checked box posts "on", and an unchecked one posts nothing.
                         If Request.Form(chkID) = "on" Then
                             goNextParam = True
                             skipValue = "NEVER"
                         End If
                     Else
-                        Dim grpID = String.Format("{0}{1}", pRadioSkipListGroupPrefix, bOrginalGroupId)
-                        Dim skporParam As BaseParams.Enums.xwcg_baseparams_radiobox_type
+                        Dim grpID = String.Format("{0}{1}", pRadioSkipListGroupPrefix, cntrlID)
+                        Dim radioType As BaseParams.Enums.xwcg_baseparams_radiobox_type
                         ' If no radio is checked, no skip entry and no value are written.
-                        If [Enum].TryParse(Request.Form(grpID), True, skporParam) Then
-                            Select Case skporParam
+                        If [Enum].TryParse(Request.Form(grpID), True, radioType) Then
+                            Select Case radioType
                                 Case BaseParams.Enums.xwcg_baseparams_radiobox_type.Always
                                     skipValue = "NEVER"
                                     goNextParam = True
@@ -734,7 +731,7 @@ Public Class dev_readBaseParams
                         If defaultValue Then
                             param_value = param.ParamValue ' DEFAULT value from the PARAM tag (the VALUE attr)
                         Else
-                            param_value = Request.Form(bOrginalGroupId)
+                            param_value = Request.Form(cntrlID)
                             If param.Type = BaseParams.Enums.xwcg_param_type.CheckBox Then
                                 ' Check boxes are stored as 1 or 0.
                                 param_value = IIf(param_value = "on", 1, 0)
@@ -777,24 +774,24 @@ Public Class dev_readBaseParams
         End If
 
 
-        Dim arr As New ArrayList()
-        Dim arr2 As New ArrayList()
+        Dim skipLines As New ArrayList()
+        Dim paramLines As New ArrayList()
 
         For Each s In aprParams.Skips
-            arr.Add(String.Format("{0}={1}", s.Name, s.Value))
+            skipLines.Add(String.Format("{0}={1}", s.Name, s.Value))
         Next
 
         For Each p In aprParams.Params
-            arr2.Add(String.Format("{0}={1}", p.Name, p.Value))
+            paramLines.Add(String.Format("{0}={1}", p.Name, p.Value))
         Next
 
         Dim sb As New System.Text.StringBuilder()
         ' This is written in the format GetDbParams reads. Skip entries are joined by "::", so
         ' names and kinds must not contain it.
         sb.Append("\SkipList=")
-        sb.Append(String.Join("::", arr.ToArray()))
+        sb.Append(String.Join("::", skipLines.ToArray()))
         sb.Append(Environment.NewLine)
-        sb.Append(String.Join(Environment.NewLine, arr2.ToArray()))
+        sb.Append(String.Join(Environment.NewLine, paramLines.ToArray()))
 
         Dim paramGUID As String = hid_ParamsGUID.Value
         ' With no params GUID, a new 32-character one is made, and it is kept in the hidden field

@@ -1,7 +1,6 @@
 Option Explicit On
 Imports System.Runtime.InteropServices
 Imports NinjaTools
-Imports BrileVia.Enums
 
 Public Class HelpersNinjaTools
 

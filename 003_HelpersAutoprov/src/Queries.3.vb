@@ -1,6 +1,3 @@
-Imports BrileVia.Lists
-Imports BrileVia
-Imports BrileVia.Encryption
 Imports HelpersBrileVia
 Imports System.Math
 

@@ -3,13 +3,8 @@ Imports System.Runtime.InteropServices.Marshal
 Imports System.Web
 Imports System.Web.HttpUtility
 Imports HelpersBrileVia.Common
-Imports HelpersBrileVia.MyCrypto
-Imports HelpersBrileVia.Common.RegexP
-Imports HelpersBrileVia.MyError
 Imports HelpersBrileVia.SQL2
 Imports HelpersBrileVia.SQL2.SQLite
-Imports HelpersBrileVia.Validate
-Imports HelpersBrileVia.Forms.MsgBox
 
 
 Partial Public Class Queries

@@ -1,6 +1,5 @@
 Imports HelpersBrileVia.Common
 Imports HelpersBrileVia.SQL2
-Imports AutoprovLibs.Consts.Autoprov
 Imports AutoprovLibs.v2.Structures.DB
 Imports AutoprovLibs.v2.Structures
 Imports AutoprovLibs.v2

@@ -82,7 +82,7 @@ Public Class Application
                 appState.Lock()
                 Select Case varName
                     Case "Application_NinjaToolsHelper"
-                        xObject = CType(New NinjaTools.NinjaComTools(), NinjaTools.NinjaComTools)
+                        xObject = New NinjaTools.NinjaComTools()
                     Case "Application_License"
                         xObject = New XLicense.Lic(False, True, "")
                     Case "AppAllowCloseDbConnection"

@@ -21,7 +21,7 @@ Public Class Installer
     Public Shared Sub AssignVDirToAppPool(ByVal strMetabasePath As String, ByVal strAppPoolName As String)
         Try
             Using objVDir As New DirectoryEntry(strMetabasePath)
-                Dim strType As String = objVDir.SchemaClassName.ToString
+                Dim strType As String = objVDir.SchemaClassName
                 If strType.EndsWith("VirtualDir") Then
                     Dim varParameters(2) As Object
                     varParameters(0) = 0

@@ -200,8 +200,7 @@ Partial Public Class Queries
     Partial Public Class GlobalQueries
         Public Shared Function GetFirstAgentGUID() As String
             ' CStr throws if the scalar comes back as DBNull.
-            Dim guid As String = CStr(SQL2.SELECT_SCALAR_FROM_TABLE(DbTables.Agents, "GUID", "", GetType(String)))
-            Return guid
+            Return CStr(SQL2.SELECT_SCALAR_FROM_TABLE(DbTables.Agents, "GUID", "", GetType(String)))
         End Function
     End Class
 End Class

@@ -146,40 +146,35 @@ Partial Public Class Queries
             Dim sWhere As String
             sWhere = String.Format("RoboTimeStamp>'{0}'", MySqlDate(timeStamp, True))
             Dim dt = SQL2.SELECT_FROM_TABLE(DbTables.LicenseCodes, sWhere, 0)
-            Dim phoneIDs = HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes)(dt)
-            Return phoneIDs
+            Return HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes)(dt)
         End Function
 
         Public Shared Function GetLicenseCodesParams(timeStamp As Date) As List(Of Structures.DB.ninja_keys_license_codes_params)
             Dim sWhere As String
             sWhere = String.Format("RoboTimeStamp>'{0}'", MySqlDate(timeStamp, True))
             Dim dt = SQL2.SELECT_FROM_TABLE(DbTables.LicenseCodesParams, sWhere, 0)
-            Dim phoneIDs = HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_params)(dt)
-            Return phoneIDs
+            Return HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_params)(dt)
         End Function
 
         Public Shared Function GetLicenseCodesPhoneIDs(timeStamp As Date) As List(Of Structures.DB.ninja_keys_license_codes_phoneids)
             Dim sWhere As String
             sWhere = String.Format("RoboTimeStamp>'{0}'", MySqlDate(timeStamp, True))
             Dim dt = SQL2.SELECT_FROM_TABLE(DbTables.LicenseCodesPhoneIDs, sWhere, 0)
-            Dim phoneIDs = HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_phoneids)(dt)
-            Return phoneIDs
+            Return HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_phoneids)(dt)
         End Function
 
         Public Shared Function GetLicenseCodesLogs(timeStamp As Date) As List(Of Structures.DB.ninja_keys_license_codes_logs)
             Dim sWhere As String
             sWhere = String.Format("RoboTimeStamp>'{0}'", MySqlDate(timeStamp, True))
             Dim dt = SQL2.SELECT_FROM_TABLE(DbTables.LicenseCodesLogs, sWhere, 0)
-            Dim logs = HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_logs)(dt)
-            Return logs
+            Return HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_logs)(dt)
         End Function
 
         Public Shared Function GetLicenseCodesPhoneIDsDeletes(timeStamp As Date) As List(Of Structures.DB.ninja_keys_license_codes_phoneids_deletes)
             Dim sWhere As String
             sWhere = String.Format("RoboTimeStamp>'{0}'", MySqlDate(timeStamp, True))
             Dim dt = SQL2.SELECT_FROM_TABLE(DbTables.LicenseCodesPhoneIDsDeletes, sWhere, 0)
-            Dim phoneIDsDeletes = HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_phoneids_deletes)(dt)
-            Return phoneIDsDeletes
+            Return HelpersBrileVia.Data.DataTableToList(Of Structures.DB.ninja_keys_license_codes_phoneids_deletes)(dt)
         End Function
 
 

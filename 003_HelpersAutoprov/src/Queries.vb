@@ -106,8 +106,8 @@ Partial Public Class Queries
             ' CheckDbTables ignores this result.
             Dim bRet As Boolean = False
 
-            Dim dbTableNinjaAccounts As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
-            Dim dbTableNinjaAccountCredentials As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials))
+            Dim dbTableNinjaAccounts As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+            Dim dbTableNinjaAccountCredentials As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
             ' Both tables are loaded whole and matched in memory, so the cost grows with the
             ' number of accounts and credentials.

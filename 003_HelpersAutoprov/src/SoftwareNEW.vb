@@ -66,7 +66,7 @@ Public Class SoftwareNEW
             Dim escapeSIPUserData As Boolean = ("1" = Params.GetParamValue(paramsE, "\CompilerValue\SkipSIPUserDatainFetchURL", paramsListDelimiter.LineBreak))
             Dim escapeSIPUserPWD As Boolean = ("1" = Params.GetParamValue(paramsE, "\CompilerValue\SkipSIPUserPWDinFetchURL", paramsListDelimiter.LineBreak))
             Dim encryptionSalt As String = Params.GetParamValue(paramsE, "\WebApp\ParamSalt", paramsListDelimiter.LineBreak)
-            apr = Software.GenerateAPR(stringBrand, templateVersion, False, scheme.GUID, CInt(scheme.brandId), license, fetchUrlSeq,
+            apr = Software.GenerateAPR(stringBrand, templateVersion, False, scheme.GUID, scheme.brandId, license, fetchUrlSeq,
                                            checkExeName, licenseValidation, encryptionSalt, escapeSIPUserData, escapeSIPUserPWD, SendACSparam,
                                             "", "", isFromRequestURL, moreParams)
         End If

@@ -100,12 +100,11 @@ Public Class dbSync
             request.TimeStamp = timeStamp
             request.RequestServer = requestServerGUID
             request.TargetServer = targetServerGUID
-            Dim requestObject As v2.Structures.Sync.SyncRequest = request
 
 
             ' serialize object
             ' ----------------
-            Dim requestObjectBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of v2.Structures.Sync.SyncRequest)(requestObject, True, saltKey)
+            Dim requestObjectBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of v2.Structures.Sync.SyncRequest)(request, True, saltKey)
 
             ' create webrequest
             ' -----------------

@@ -17,8 +17,8 @@ Public Class Profiles
             Dim xmlGlobalParams As String = ""
             Dim xmlConfigParams As String = ""
 
-            Dim drGParams As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", row("GUID"), 9))
-            Dim drCParams As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", row("GUID"), 0))
+            Dim drGParams As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", row("GUID"), CInt(AutoprovConsts.ParamsTypes.Firmware)))
+            Dim drCParams As DataRow() = dtParams.Select(String.Format("Active=1 AND SchemeGUID='{0}' AND ParamsType={1}", row("GUID"), CInt(AutoprovConsts.ParamsTypes.configuration)))
 
             If drGParams.Length > 0 Then xmlGlobalParams = drGParams(0)("Params")
             If drCParams.Length > 0 Then xmlConfigParams = drCParams(0)("Params")

@@ -105,7 +105,7 @@ Partial Public Class Queries
             SQL.AppendFormat("SELECT SCH.GUID, PAR.params FROM {0} AS SCH, {1} AS PAR", DbTables.Schemes, DbTables.Params)
             SQL.Append(" WHERE SCH.GUID=PAR.SchemeGUID")
             SQL.Append(" AND SCH.IsBrand=1")
-            SQL.AppendFormat(" AND PAR.paramsType={0}", 9)
+            SQL.AppendFormat(" AND PAR.paramsType={0}", CInt(AutoprovConsts.ParamsTypes.Firmware))
             ' Each backslash becomes four in the SQL text. MySQL's string parser halves them and
             ' LIKE halves them again, so "\WebApp\ParamSalt" is written as
             ' "\\\\WebApp\\\\ParamSalt" and LIKE matches the literal "\WebApp\ParamSalt".

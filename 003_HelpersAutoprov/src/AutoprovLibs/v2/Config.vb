@@ -11,14 +11,14 @@ Namespace Global.AutoprovLibs.v2
 
         Public Shared Function SaveConfig(ByVal configObj As Structures.Config) As Boolean
             Try
-                Dim xml As XmlDocument = HelpersBrileVia.Data.GenericToXML(Of Structures.Config)(configObj, "NinjaAutoprov")
+                Dim xml As XmlDocument = HelpersBrileVia.Data.GenericToXML(Of Structures.Config)(configObj, Consts.Config.ConfigGeneral.ConfigXmlRoot)
                 ' The file is written before the shared state is updated. If saving throws, the
                 ' cache is left unchanged and False is returned.
                 xml.Save(GetConfigFilePath)
 
                 Dim context As System.Web.HttpContext = System.Web.HttpContext.Current
                 Dim application As System.Web.HttpApplicationState = context.Application
-                application.Item("Application_Configuration") = configObj
+                application.Item(Consts.Config.ConfigAppVariables.configObj) = configObj
 
                 Return True
             Catch ex As Exception
@@ -92,7 +92,7 @@ Namespace Global.AutoprovLibs.v2
         Private Shared Function CreateNewDefaultConfig() As Structures.Config
             Dim ServerSyncs As New List(Of Structures.Config.ServerSync)
             ServerSyncs.Add(New Structures.Config.ServerSync With {.Enabled = False,
-                                 .Type = 151,
+                                 .Type = Structures.Sync.SyncType.PhoneLicenses,
                                  .TimeStamp = Consts.Config.Sync.PhoneLicenses.TimeStamp,
                                  .Description = Consts.Config.Sync.PhoneLicenses.Description,
                                  .IsBgTask = False, .BgTaskTimerInMinutes = 2, .SaveXmlResults = False,

@@ -54,19 +54,19 @@ Public Class SoftwareNEW
 
         SetValues(license, isBrand, scheme.brandId, paramsE, brandFileName, archiveName, checkExeName, licenseValidation)
 
-        Dim stringBrand As String = ""
+        Dim err As String = ""
         Dim apr As Byte() = Nothing
         If license.enableBranding And isBrand Then
             Dim aprParams As List(Of PhoneParams.AprParam) = PhoneParams.GetDbAprParams(paramsE, paramsG, moreParams)
 
-            apr = Software.GenerateAPR(stringBrand, templateVersion, False, scheme.GUID, aprParams, license)
+            apr = Software.GenerateAPR(err, templateVersion, False, scheme.GUID, aprParams, license)
 
         Else
             ' Only the value "1" switches this on. A missing parameter means off.
             Dim escapeSIPUserData As Boolean = ("1" = Params.GetParamValue(paramsE, "\CompilerValue\SkipSIPUserDatainFetchURL", paramsListDelimiter.LineBreak))
             Dim escapeSIPUserPWD As Boolean = ("1" = Params.GetParamValue(paramsE, "\CompilerValue\SkipSIPUserPWDinFetchURL", paramsListDelimiter.LineBreak))
             Dim encryptionSalt As String = Params.GetParamValue(paramsE, "\WebApp\ParamSalt", paramsListDelimiter.LineBreak)
-            apr = Software.GenerateAPR(stringBrand, templateVersion, False, scheme.GUID, scheme.brandId, license, fetchUrlSeq,
+            apr = Software.GenerateAPR(err, templateVersion, False, scheme.GUID, scheme.brandId, license, fetchUrlSeq,
                                            checkExeName, licenseValidation, encryptionSalt, escapeSIPUserData, escapeSIPUserPWD, SendACSparam,
                                             "", "", isFromRequestURL, moreParams)
         End If

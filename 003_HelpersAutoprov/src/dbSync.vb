@@ -197,8 +197,8 @@ Public Class dbSync
 
                     ' declare counters
                     ' ----------------
-                    Dim errCountPhoneIDs As Integer = 0
-                    ' The one errCountPhoneIDs is passed to all four calls below and becomes
+                    Dim countErrors As Integer = 0
+                    ' The one countErrors is passed to all four calls below and becomes
                     ' CountUpdateErrors. Keep the order codes, params, phone IDs, deletions;
                     ' ReceiveSyncRequest loads the four sets in the same order.
                     Dim countLicensePhoneIDsDeletes As Integer = 0
@@ -211,10 +211,10 @@ Public Class dbSync
                     ' sync license codes and its params
                     ' ---------------------------------
                     '
-                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, errCountPhoneIDs, countInserts, countLicenseCodes)
-                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, errCountPhoneIDs, countInserts, countLicenseCodesParams)
-                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, errCountPhoneIDs, countInserts, countLicenseCodesPhoneIDs)
-                    Queries.Sync.DeletePhoneIDs(syncResponse.LicenseCodesPhoneIDsDeletes, errCountPhoneIDs, countLicensePhoneIDsDeletes)
+                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, countErrors, countInserts, countLicenseCodes)
+                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, countErrors, countInserts, countLicenseCodesParams)
+                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, countErrors, countInserts, countLicenseCodesPhoneIDs)
+                    Queries.Sync.DeletePhoneIDs(syncResponse.LicenseCodesPhoneIDsDeletes, countErrors, countLicensePhoneIDsDeletes)
 
                     ' set counters
                     ' ------------
@@ -224,7 +224,7 @@ Public Class dbSync
                     result.CountLicenseCodesPhoneIDs = countLicenseCodesPhoneIDs
                     result.CountLicenseCodesLogs = countLicenseCodesLogs
                     result.CountLicenseCodesPhoneIDsDeletes = countLicensePhoneIDsDeletes
-                    result.CountUpdateErrors = errCountPhoneIDs
+                    result.CountUpdateErrors = countErrors
 
                     ' update sync time stamp of requestServer
                     ' ---------------------------------------

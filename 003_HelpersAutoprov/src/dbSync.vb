@@ -100,12 +100,11 @@ Public Class dbSync
             request.TimeStamp = timeStamp
             request.RequestServer = requestServerGUID
             request.TargetServer = targetServerGUID
-            Dim requestObject As v2.Structures.Sync.SyncRequest = request
 
 
             ' serialize object
             ' ----------------
-            Dim requestObjectBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of v2.Structures.Sync.SyncRequest)(requestObject, True, saltKey)
+            Dim requestObjectBytes As Byte() = HelpersBrileVia.Data.SerializeObject(Of v2.Structures.Sync.SyncRequest)(request, True, saltKey)
 
             ' create webrequest
             ' -----------------
@@ -198,8 +197,8 @@ Public Class dbSync
 
                     ' declare counters
                     ' ----------------
-                    Dim errCountPhoneIDs As Integer = 0
-                    ' The one errCountPhoneIDs is passed to all four calls below and becomes
+                    Dim countErrors As Integer = 0
+                    ' The one countErrors is passed to all four calls below and becomes
                     ' CountUpdateErrors. Keep the order codes, params, phone IDs, deletions;
                     ' ReceiveSyncRequest loads the four sets in the same order.
                     Dim countLicensePhoneIDsDeletes As Integer = 0
@@ -212,10 +211,10 @@ Public Class dbSync
                     ' sync license codes and its params
                     ' ---------------------------------
                     '
-                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, errCountPhoneIDs, countInserts, countLicenseCodes)
-                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, errCountPhoneIDs, countInserts, countLicenseCodesParams)
-                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, errCountPhoneIDs, countInserts, countLicenseCodesPhoneIDs)
-                    Queries.Sync.DeletePhoneIDs(syncResponse.LicenseCodesPhoneIDsDeletes, errCountPhoneIDs, countLicensePhoneIDsDeletes)
+                    Queries.Sync.SaveLicenseCodes(licensingUseInternRequest, syncResponse.LicenseCodes, countErrors, countInserts, countLicenseCodes)
+                    Queries.Sync.SaveLicenseCodesParams(syncResponse.LicenseCodesParams, countErrors, countInserts, countLicenseCodesParams)
+                    Queries.Sync.SaveLicenseCodesPhoneIDs(syncResponse.LicenseCodesPhoneIDs, countErrors, countInserts, countLicenseCodesPhoneIDs)
+                    Queries.Sync.DeletePhoneIDs(syncResponse.LicenseCodesPhoneIDsDeletes, countErrors, countLicensePhoneIDsDeletes)
 
                     ' set counters
                     ' ------------
@@ -225,7 +224,7 @@ Public Class dbSync
                     result.CountLicenseCodesPhoneIDs = countLicenseCodesPhoneIDs
                     result.CountLicenseCodesLogs = countLicenseCodesLogs
                     result.CountLicenseCodesPhoneIDsDeletes = countLicensePhoneIDsDeletes
-                    result.CountUpdateErrors = errCountPhoneIDs
+                    result.CountUpdateErrors = countErrors
 
                     ' update sync time stamp of requestServer
                     ' ---------------------------------------

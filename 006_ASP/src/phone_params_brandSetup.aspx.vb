@@ -2,7 +2,6 @@ Imports System.Text
 Imports System.Web
 Imports System.Web.UI
 Imports Telerik.Web.UI
-Imports BrileVia
 Imports HelpersBrileVia
 Imports HelpersAutoprov
 Imports System.Web.UI.WebControls

@@ -6,7 +6,6 @@ Imports System.Web.UI.WebControls
 Imports AutoprovConsts
 Imports Helpers.Common
 Imports HelpersAutoprov.Common
-Imports HelpersAutoprov.JugglerFilesBase
 Imports HelpersBrileVia
 Imports HelpersObnorelTelerik
 Imports Telerik.Web.UI

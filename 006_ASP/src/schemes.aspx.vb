@@ -41,7 +41,7 @@ Partial Class editor_phone_params_schemes
     Private Const _commPollReload As String = "COMMAND_PollReload"
     Private Const _commSendMessage As String = "COMMAND_SendMessage"
     Private Const _commEcho As String = "COMMAND_Echo"
-    Private Const _c_copyGUID As String = "COMMAND_CopyGUID"
+    Private Const _commCopyGUID As String = "COMMAND_CopyGUID"
     Private Const _i_GUID As String = "GUID"
     Private Const _i_Deleted As String = "Deleted"
     Private Const _i_showActions As String = "ShowActions"
@@ -64,7 +64,7 @@ Partial Class editor_phone_params_schemes
     Private Const _i_pollIndex As String = "pollIndex"
     Private Const _i_brandId As String = "brandId"
     Private Const _i_maxLicences As String = "maxLicences"
-    Private Const __i_pollCount As String = "pollCount"
+    Private Const _i_pollCount As String = "pollCount"
     Private Const _i_validUntil As String = "validUntil"
     Private Const _i_Force As String = "Force"
     Private Const _i_boolForceDisplayName As String = "boolForceDisplayName"
@@ -82,7 +82,7 @@ Partial Class editor_phone_params_schemes
     Private _t_addNew As String
     Private _t_edit As String
     Private _t_setActivated As String
-    Private _t_setDesactivated As String
+    Private _t_setDeactivated As String
     Private _t_delete As String
     Private _t_duplicate As String
     Private _a_duplicate As String
@@ -120,7 +120,7 @@ Partial Class editor_phone_params_schemes
     Private _e_checkInput As String
     Private _e_emptyDescription As String
     Private _e_emptyPhoneID As String
-    Private _e_invalidmMaxLicences As String
+    Private _e_invalidMaxLicences As String
     Private _e_invalidDate As String
     Private _e_existingDescription As String
     Private _e_existingPhoneId As String
@@ -325,7 +325,7 @@ Partial Class editor_phone_params_schemes
         ' Grid labels
         '#########################
         Dim keyLabel As String = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 1, False)
-        HelpersBrileVia.Resources.SetGridStrings(resMan, keyLabel, _t_addNew, _t_edit, _t_duplicate, _a_duplicate, _t_delete, _a_delete, _t_restore, _t_remove, _a_remove, _t_setActivated, _t_setDesactivated, _a_dataSaved, _t_noRecords)
+        HelpersBrileVia.Resources.SetGridStrings(resMan, keyLabel, _t_addNew, _t_edit, _t_duplicate, _a_duplicate, _t_delete, _a_delete, _t_restore, _t_remove, _a_remove, _t_setActivated, _t_setDeactivated, _a_dataSaved, _t_noRecords)
 
         '#########################
         ' Page title
@@ -374,7 +374,7 @@ Partial Class editor_phone_params_schemes
         _e_existingPhoneId = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 41, False)
         _e_emptyParams = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 42, False)
         _e_invalidDate = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 43, False)
-        _e_invalidmMaxLicences = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 44, False)
+        _e_invalidMaxLicences = HelpersBrileVia.Resources.GetString(resMan, pageName, k, 44, False)
 
         '#########################
         ' Text to localize
@@ -537,7 +537,7 @@ Partial Class editor_phone_params_schemes
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_i_ShowSetup, showSetupTemplate, "", 16, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_i_ShowStats, True, "", 16, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
 
-            .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_c_copyGUID, _rightEdit, "", 1, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
+            .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_commCopyGUID, _rightEdit, "", 1, HorizontalAlign.NotSet, HorizontalAlign.NotSet))
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_i_boolActive, True, _h_active))
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(_i_brandId, showBrands, _h_brandId, 1, _dataMemberBrands, "value", "name", HorizontalAlign.NotSet, HorizontalAlign.NotSet))
 
@@ -657,7 +657,7 @@ Partial Class editor_phone_params_schemes
         'Hide inexisting Force option
         If dItem(_i_pollIndex).Text = "" Or dItem(_i_pollIndex).Text = Polls.none.ToString() Then dItem(_i_pollIndex).Text = "&nbsp;"
         dItem(_i_Force).Text = "&nbsp;"
-        dItem(_c_copyGUID).Text = "&nbsp;"
+        dItem(_commCopyGUID).Text = "&nbsp;"
 
         If dItem(_i_boolDisablePoll).HasControls AndAlso TypeOf dItem(_i_boolDisablePoll).Controls(0) Is CheckBox Then
             Dim checkBox_INV As CheckBox = dItem(_i_boolDisablePoll).Controls(0)
@@ -763,7 +763,7 @@ Partial Class editor_phone_params_schemes
 
         'add copy GUID button
         Dim grdEditMngr As GridEditManager = dItem.EditManager
-        Dim tbox_copyGUID As TextBox = DirectCast(grdEditMngr.GetColumnEditor(_c_copyGUID), GridTextBoxColumnEditor).TextBoxControl
+        Dim tbox_copyGUID As TextBox = DirectCast(grdEditMngr.GetColumnEditor(_commCopyGUID), GridTextBoxColumnEditor).TextBoxControl
         Dim buttonGuidCss As String = "btn_copy_guid"
         Dim btn_copyGUID As New HtmlControls.HtmlInputButton
         With btn_copyGUID
@@ -779,7 +779,7 @@ Partial Class editor_phone_params_schemes
         'Manage brandID and setupTemplate
         Dim cellBrandID As DropDownList = dItem(_i_brandId).Controls(0)
         cellBrandID.CssClass = "dd_scheme_brand_id"
-        Dim [brandID] As Integer = cellBrandID.SelectedValue
+        Dim brandID As Integer = cellBrandID.SelectedValue
         Dim dtSetupTemplates As DataTable = DirectCast(dItem.OwnerTableView.DataSource, DataSet).Tables("SetupTemplates")
         Dim lstSetupTemplates As List(Of SetupTemplates) = HelpersBrileVia.Data.DataTableToList(Of SetupTemplates)(dtSetupTemplates)
 
@@ -795,7 +795,7 @@ Partial Class editor_phone_params_schemes
             tbox_setupTemplate.Parent.Controls.Add(dd_setupTemplate)
             tbox_setupTemplate.CssClass = "tbox_scheme_setup_template"
 
-            Dim js As String = String.Format("savedBrandID={0}; savedSetupTemplate='{1}'; setSetupTemplates({0}, '{1}')", [brandID], HttpUtility.JavaScriptStringEncode(tbox_setupTemplate.Text))
+            Dim js As String = String.Format("savedBrandID={0}; savedSetupTemplate='{1}'; setSetupTemplates({0}, '{1}')", brandID, HttpUtility.JavaScriptStringEncode(tbox_setupTemplate.Text))
             ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "", js, True)
         End If
         tbox_setupTemplate = Nothing
@@ -823,7 +823,6 @@ Partial Class editor_phone_params_schemes
         Dim tbox_descr As TextBox = DirectCast(grdEditMngr.GetColumnEditor(_i_Description), GridTextBoxColumnEditor).TextBoxControl
         tbox_descr.Columns = 28
         tbox_descr.MaxLength = 255
-        Dim s_description = tbox_descr.Text
         Helpers.Scripts.RegisterInputFilterAJAX(tbox_descr.ClientID, Helpers.Scripts.InputFilterType.specialChars)
 
         'phone id
@@ -1030,15 +1029,15 @@ Partial Class editor_phone_params_schemes
             ACSActive = IIf(dTable(_i_boolACSActive), 1, 0)
             ACSServer = dTable(_i_ACSServer)
         End If
-        Dim pollCount As Integer = 0
+        Dim maxLicenceCount As Integer = 0
         Dim validUntil As New Date(1899, 12, 31)
         If description = "" Then errors.Add(_e_emptyDescription)
 
         If maxLicences > "" Then
             Try
-                pollCount = CInt(maxLicences)
+                maxLicenceCount = CInt(maxLicences)
             Catch
-                errors.Add(_e_invalidmMaxLicences)
+                errors.Add(_e_invalidMaxLicences)
             End Try
         End If
 
@@ -1055,7 +1054,7 @@ Partial Class editor_phone_params_schemes
         If Queries2.Common.ExistingValue(schemeGUID, dbTables.Schemes, _i_phoneId, phoneId, GetType(String)) Then errors.Add(_e_existingPhoneId)
 
         If errors.Count = 0 Then
-            If Queries2.Schemes.Save(schemeGUID, description, boolActive, enableBranding, phoneId, boolDisablePoll, pollTimer, boolPriorPoll, pollIndex, brandId, setupTemplate, ACSActive, ACSServer, pollCount, validUntil, forceDisplayName, forceUsername, forceAuthUsername, forcePassword, fetchUrlSeq, 0, False) Then
+            If Queries2.Schemes.Save(schemeGUID, description, boolActive, enableBranding, phoneId, boolDisablePoll, pollTimer, boolPriorPoll, pollIndex, brandId, setupTemplate, ACSActive, ACSServer, maxLicenceCount, validUntil, forceDisplayName, forceUsername, forceAuthUsername, forcePassword, fetchUrlSeq, 0, False) Then
                 If vars.agent.AgentType = HelpersBrileVia.Enums.AgentType.partner Then
                     vars.agent.Schemes.Add(schemeGUID)
                     Queries2.Agents.UpdateSchemes(vars.agent.GUID, HelpersBrileVia.Common.ArrayToString(vars.agent.Schemes, ";"))
@@ -1067,7 +1066,7 @@ Partial Class editor_phone_params_schemes
 #Region "Grid post back"
     Protected Sub rGrid_ItemCommand(ByVal source As Object, ByVal e As GridCommandEventArgs) Handles rGrid.ItemCommand
         Dim GUID As String = ""
-        Dim bln_suscess As Boolean = False
+        Dim bln_success As Boolean = False
 
 
         If Not e.Item Is Nothing Then
@@ -1084,7 +1083,7 @@ Partial Class editor_phone_params_schemes
             Case "PerformInsert", "Update"   'save item
                 Dim errors As New ArrayList
                 rGridSave(GUID, e.Item, errors)
-                bln_suscess = (errors.Count = 0)
+                bln_success = (errors.Count = 0)
                 If errors.Count > 0 Then
                     e.Canceled = True
                     Notification.DialogBox.ShowDialogBox(HelpersBrileVia.Common.ArrayToString(errors, "<br>"), False, 0)
@@ -1109,19 +1108,19 @@ Partial Class editor_phone_params_schemes
                 End If
 
             Case _commToggleBrand
-                bln_suscess = Queries2.Schemes.ToggleIsBrand(GUID)
+                bln_success = Queries2.Schemes.ToggleIsBrand(GUID)
 
             Case _commDelete
-                bln_suscess = Queries2.Common.SetAsDeleted(dbTables.Schemes, GUID, _i_GUID)
+                bln_success = Queries2.Common.SetAsDeleted(dbTables.Schemes, GUID, _i_GUID)
 
             Case _commRestore  'restore the scheme
-                bln_suscess = Queries2.Common.SetAsRestored(dbTables.Schemes, GUID, _i_GUID)
+                bln_success = Queries2.Common.SetAsRestored(dbTables.Schemes, GUID, _i_GUID)
 
             Case _commRemove 'remove from the database
-                bln_suscess = Queries2.Schemes.RemoveScheme(GUID)
+                bln_success = Queries2.Schemes.RemoveScheme(GUID)
         End Select
 
-        If bln_suscess Then
+        If bln_success Then
             e.Item.OwnerTableView.OwnerGrid.Rebind()
             If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.Polls) Then _a_dataSaved &= "<br>Poll data reloaded... OK"
             If HelpersAutoprov.Services.ReloadAutoprovAppicationData(_license.autoprovURL, HelpersAutoprov.Services.Service.Profiles) Then _a_dataSaved &= "<br>Profiles reloaded... OK"

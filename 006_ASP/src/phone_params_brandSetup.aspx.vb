@@ -171,14 +171,14 @@ Public Class editor_phone_params_brandSetup
     End Sub
 
     Private Sub LoadJS()
-      Dim script As New StringBuilder, _nl As String = Environment.NewLine
-      script.Append(_nl & "$(function() {")
+      Dim script As New StringBuilder, NL As String = Environment.NewLine
+      script.Append(NL & "$(function() {")
       ' Clearing alertGreen on every load keeps the green ZIP notice from one click from carrying
       ' over to the next page render.
-      script.AppendFormat(_nl & "  $('#{0}').removeClass('{1}');", val_Link.ClientID, "alertGreen")
-      script.AppendFormat(_nl & "  $('#{0}').click(function(e){{ akLoadingShow('{1}', 5); }});", btn_buildSetup.ClientID, pt_generateSoftware)
-      script.AppendFormat(_nl & "  $('#{0}, #{1}').click(function(e){{ akLoadingShow('{2}'); }});", btn_GenerateSoftware.ClientID, lnk_GenerateSoftware.ClientID, pt_generateSoftware)
-      script.AppendFormat(_nl & "  $('#{0}, #{1}').click(function(e){{ ", btn_GenerateGPO.ClientID, lnk_GenerateGPO.ClientID)
+      script.AppendFormat(NL & "  $('#{0}').removeClass('{1}');", val_Link.ClientID, "alertGreen")
+      script.AppendFormat(NL & "  $('#{0}').click(function(e){{ akLoadingShow('{1}', 5); }});", btn_buildSetup.ClientID, pt_generateSoftware)
+      script.AppendFormat(NL & "  $('#{0}, #{1}').click(function(e){{ akLoadingShow('{2}'); }});", btn_GenerateSoftware.ClientID, lnk_GenerateSoftware.ClientID, pt_generateSoftware)
+      script.AppendFormat(NL & "  $('#{0}, #{1}').click(function(e){{ ", btn_GenerateGPO.ClientID, lnk_GenerateGPO.ClientID)
       ' When GPO is disabled, the click is cancelled in the browser and a dialog names the missing
       ' parameter instead.
       If pEnableGenerateGPO Then
@@ -188,21 +188,21 @@ Public Class editor_phone_params_brandSetup
         ' "\\CompilerValue\\Dir" shows as "\CompilerValue\Dir".
         script.AppendFormat("e.preventDefault(); akDialogShow('{0}', false, 8)", "Set ""<b>\\CompilerValue\\Dir</b>"" to enable GPO generating!")
       End If
-      script.Append(_nl & "        });")
+      script.Append(NL & "        });")
       ' Without a previous build, the link controls are cancelled in the browser so no link is
       ' generated.
       If Not pEnableGenerateLink Then
-        script.AppendFormat(_nl & "  $('#{0}, #{1}').click(function(e){{ e.preventDefault() }});", btn_GenerateLink.ClientID, lnk_GenerateLink.ClientID)
+        script.AppendFormat(NL & "  $('#{0}, #{1}').click(function(e){{ e.preventDefault() }});", btn_GenerateLink.ClientID, lnk_GenerateLink.ClientID)
       End If
       ' The click posts back explicitly with the control's UniqueID, because __doPostBack needs
       ' the server name rather than the ClientID to raise the server click handler.
-      script.AppendFormat(_nl & "  $('#{0}').click(function() {{ setInfoTextZIP(); __doPostBack('{1}', ''); }});", btn_GenerateSoftwareZip.ClientID, btn_GenerateSoftwareZip.UniqueID)
-      script.AppendFormat(_nl & "  $('#{0}').click(function() {{ setInfoTextZIP(); __doPostBack('{1}', ''); }});", lnk_GenerateSoftwareZip.ClientID, lnk_GenerateSoftwareZip.UniqueID)
-      script.Append(_nl & "    function setInfoTextZIP() {")
-      script.AppendFormat(_nl & "  $('#{0}').html('{1}').addClass('{2}');", val_Link.ClientID, _t_infoTextZIP, "alertGreen")
-      script.Append(_nl & "        resizeFrame();")
-      script.Append(_nl & "    }")
-      script.Append(_nl & "});")
+      script.AppendFormat(NL & "  $('#{0}').click(function() {{ setInfoTextZIP(); __doPostBack('{1}', ''); }});", btn_GenerateSoftwareZip.ClientID, btn_GenerateSoftwareZip.UniqueID)
+      script.AppendFormat(NL & "  $('#{0}').click(function() {{ setInfoTextZIP(); __doPostBack('{1}', ''); }});", lnk_GenerateSoftwareZip.ClientID, lnk_GenerateSoftwareZip.UniqueID)
+      script.Append(NL & "    function setInfoTextZIP() {")
+      script.AppendFormat(NL & "  $('#{0}').html('{1}').addClass('{2}');", val_Link.ClientID, _t_infoTextZIP, "alertGreen")
+      script.Append(NL & "        resizeFrame();")
+      script.Append(NL & "    }")
+      script.Append(NL & "});")
 
       Scripts.RegStartupScript(script.ToString, "")
     End Sub
@@ -300,12 +300,12 @@ Public Class editor_phone_params_brandSetup
       Dim enableACS As Boolean = gScheme.ACSActive And XLicense.ModuleIsenabled(_license, XLicense.Enums.Modules.firmware_options)
       Dim fetchUrlSequence As AutoprovConsts.fetchUrlSequence = gScheme.fetchUrlSequence
       Dim enableBrand As Boolean = gScheme.isBrand And _license.enableBranding
-      Dim brandId As Integer = CInt(gScheme.brandId)
+      Dim brandId As Integer = gScheme.brandId
       Dim brandPrefix As String = ""
       Dim archiveName As String = ""
       Dim checkExeName As String = ""
-      Dim ACSValuesSourceTempFile As String
-      Dim idleEnabled As Boolean
+      Dim webAppParamSalt As String
+      Dim licenseValidation As Boolean
 
       ' Only the direct download uses the template picked in the list. The link and ZIP paths
       ' always use the scheme's stored template.
@@ -335,11 +335,11 @@ Public Class editor_phone_params_brandSetup
 
       archiveName = Params.GetParamValue(paramsTypes, "\CompilerValue\ArchiveName", Params.paramsListDelimiter.newLine)
       ' Carries the \WebApp\ParamSalt value, which getAPR receives as webAppParamSalt.
-      ACSValuesSourceTempFile = Params.GetParamValue(paramsTypes, "\WebApp\ParamSalt", Params.paramsListDelimiter.newLine)
+      webAppParamSalt = Params.GetParamValue(paramsTypes, "\WebApp\ParamSalt", Params.paramsListDelimiter.newLine)
       ' Only the exact value "1" turns these flags on. Empty or any other value means off.
       Dim skipSIPUserData As Boolean = "1" = Params.GetParamValue(paramsTypes, "\CompilerValue\SkipSIPUserDatainFetchURL", Params.paramsListDelimiter.newLine)
       Dim skipSIPUserPWD As Boolean = "1" = Params.GetParamValue(paramsTypes, "\CompilerValue\SkipSIPUserPWDinFetchURL", Params.paramsListDelimiter.newLine)
-      idleEnabled = "1" = Params.GetParamValue(paramsTypes, "\CompilerValue\LicenseValidation\Enabled", Params.paramsListDelimiter.newLine)
+      licenseValidation = "1" = Params.GetParamValue(paramsTypes, "\CompilerValue\LicenseValidation\Enabled", Params.paramsListDelimiter.newLine)
 
       Dim brandName As String = ""
       Dim templateURL As String = ""
@@ -363,7 +363,7 @@ Public Class editor_phone_params_brandSetup
       Dim err As String = ""
       If generateZIP Then
         ' The ZIP path asks for template version 0, since no setup template is resolved for it.
-        Dim apr As Byte() = getAPR(err, 0, gScheme.GUID, enableBrand, brandId, skipSIPUserData, skipSIPUserPWD, enableACS, fetchUrlSequence, checkExeName, ACSValuesSourceTempFile, idleEnabled)
+        Dim apr As Byte() = getAPR(err, 0, gScheme.GUID, enableBrand, brandId, skipSIPUserData, skipSIPUserPWD, enableACS, fetchUrlSequence, checkExeName, webAppParamSalt, licenseValidation)
         If apr Is Nothing OrElse apr.Length = 0 Then
           ' Keeps the message from getAPR when it set one, and otherwise reports the empty buffer.
           err = IIf((err > ""), err, "Empty APR buffer")
@@ -377,7 +377,7 @@ Public Class editor_phone_params_brandSetup
         Dim smallTemplate As String = ""
         Dim templateVersion As Integer = 0
         SoftwareNEW.SetSoftwareTemplateInfo(setupTemplate, brandName, smallTemplate, templateVersion)
-        Dim apr As Byte() = getAPR(err, templateVersion, gScheme.GUID, enableBrand, brandId, skipSIPUserData, skipSIPUserPWD, enableACS, fetchUrlSequence, checkExeName, ACSValuesSourceTempFile, idleEnabled)
+        Dim apr As Byte() = getAPR(err, templateVersion, gScheme.GUID, enableBrand, brandId, skipSIPUserData, skipSIPUserPWD, enableACS, fetchUrlSequence, checkExeName, webAppParamSalt, licenseValidation)
         If apr Is Nothing OrElse apr.Length = 0 Then
           err = IIf((err > ""), err, "Empty APR buffer")
           Notification.DialogBox.ShowDialogBox(err, False, 0)

@@ -7,7 +7,7 @@
 Public Class SessionVars
     Public agent As New HelpersBrileVia.Structures.Agent
     ''' <summary>The LCID of the labels (HelpersBrileVia.Resources).</summary>
-    Public Language As Integer = 1033
+    Public Language As Integer = HelpersBrileVia.Enums.Language.eng
     ''' <summary>True: the schemes page lists the brand schemes; False: the autoprov schemes.</summary>
     Public Brands As Boolean
     ''' <summary>The folder of the built setups (Setups\ in it).</summary>

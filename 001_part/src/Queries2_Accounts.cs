@@ -46,8 +46,7 @@ public partial class Queries2
             {
                 aParams.Add(new SQL2.FieldValue("deleted", deleted));
             }            
-            bool booReturn = SQL2.SaveRow(DB.GetTableName(dbTables.Accounts), aParams, "GUID", accountGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(DB.GetTableName(dbTables.Accounts), aParams, "GUID", accountGUID, false);
         }
         /// <summary>
         /// Returns the accounts matching both the scheme and the group, including deleted ones,
@@ -55,12 +54,10 @@ public partial class Queries2
         /// </summary>
         public static DataTable getAccounts(string schemeGUID, string groupGUID)
         {
-            DataTable dTable;
             StringBuilder sbFilter = new StringBuilder();
             sbFilter.AppendFormat("SELECT * FROM {0} WHERE SchemeGUID='{1}' AND GroupGUID='{2}'",
                 DB.GetTableName(dbTables.Accounts), EscapeSqlValue(schemeGUID), EscapeSqlValue(groupGUID));
-            dTable = SQL2.GetDataTable(sbFilter.ToString());
-            return dTable;
+            return SQL2.GetDataTable(sbFilter.ToString());
         }
         /// <summary>
         /// Returns the scheme's accounts, of one group or (groupGUID "") of all groups, as the

@@ -35,8 +35,7 @@ public partial class Queries2
             {
                 aParams.Add(new SQL2.FieldValue("Deleted", deleted));
             }            
-            bool booReturn = SQL2.SaveRow(DB.GetTableName(dbTables.Groups), aParams, "GUID", groupGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(DB.GetTableName(dbTables.Groups), aParams, "GUID", groupGUID, false);
         }
         public static DataTable getGroups(string schemeGUID, bool addEmptyRow)
         {

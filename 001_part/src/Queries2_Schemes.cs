@@ -74,8 +74,7 @@ public partial class Queries2
             {
                 aParams.Add(new SQL2.FieldValue("Deleted", deleted));
             }
-            bool booReturn = SQL2.SaveRow(dbTable, aParams, "GUID", schemeGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(dbTable, aParams, "GUID", schemeGUID, false);
         }
 
         /// <summary>
@@ -313,8 +312,7 @@ public partial class Queries2
         public static int GetPollTimer(string schemeGUID)
         {
             // Converts the result with Convert.ToInt32; a null result becomes 0.
-            int pollTimer = Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(dbTable, "PollTimer", string.Format("GUID='{0}'", EscapeSqlValue(schemeGUID)), typeof(int)));
-            return pollTimer;
+            return Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(dbTable, "PollTimer", string.Format("GUID='{0}'", EscapeSqlValue(schemeGUID)), typeof(int)));
         }
         /// <summary>
         /// Returns the largest poll timer among active, non-deleted, non-brand schemes that are
@@ -323,7 +321,6 @@ public partial class Queries2
         public static int GetMaxPollTimer()
         {
             SQL2.dbTypes dbType = SQL2.GetDbType();
-            int maxPollTimer;
             StringBuilder sbFilter = new StringBuilder();
             sbFilter.AppendFormat("SELECT MAX(pollTimer) FROM {0}", dbTable);
             sbFilter.Append(" WHERE Deleted=0 ");
@@ -344,8 +341,7 @@ public partial class Queries2
                 ////SQLITE
                 sbFilter.AppendFormat(" (ValidUntil={0} OR ValidUntil>={1})",
                     HelpersBrileVia.Common.SQLiteDate(new DateTime(1899, 12, 31)), HelpersBrileVia.Common.SQLiteDate(DateAndTime.Today));
-            maxPollTimer = Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(sbFilter.ToString(), typeof(int)));
-            return maxPollTimer;
+            return Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(sbFilter.ToString(), typeof(int)));
         }
         public static bool ToggleIsBrand(string schemeGUID)
         {
@@ -354,8 +350,7 @@ public partial class Queries2
             value = value == 1 ? 0 : 1;
             ArrayList aParams = new ArrayList();
             aParams.Add(new SQL2.FieldValue("isBrand", value));
-            bool booReturn = SQL2.SaveRow(Queries2.Schemes.dbTable, aParams, "GUID", schemeGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(Queries2.Schemes.dbTable, aParams, "GUID", schemeGUID, false);
         }
         /// <summary>
         /// Lists the .exe files in the templates folder whose name contains an enabled brand's

@@ -100,17 +100,17 @@ public partial class Queries2
                 string newGroupGUID = HelpersBrileVia.Common.NewGUID(32);
                 // The copy's description gets a " (BIS)" suffix. For example, Sales becomes Sales
                 // (BIS).
-                string description = Convert.ToString(drow["description"] + " (BIS)");
+                string description = drow["description"] + " (BIS)";
                 // The deleted flag is copied from the source group, so copying a deleted group
                 // gives a deleted copy.
                 Save(newGroupGUID, schemeGUID, Convert.ToInt32(drow["active"]), description,
                     Convert.ToInt32(drow["priorPoll"]), (Polls)Convert.ToInt32(drow["pollIndex"]), Convert.ToString(drow["params"]), Convert.ToInt32(drow["deleted"]), true);
-                string sqlAccounts = string.Format(DB.GetTableName(dbTables.Accounts));
+                string tableAccounts = DB.GetTableName(dbTables.Accounts);
                 string filterAccounts = string.Format("GroupGUID='{0}' AND Deleted=0", EscapeSqlValue(groupGUID));
                 ArrayList oldAccountGUIDs = new ArrayList();
                 ArrayList newAccountGUIDs = new ArrayList();
                 ArrayList aAccountsParams = new ArrayList();
-                foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlAccounts, filterAccounts, SQL2.dbTypes.sqlServer).Rows)
+                foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableAccounts, filterAccounts, SQL2.dbTypes.sqlServer).Rows)
                 {
                     string newAccountGUID = HelpersBrileVia.Common.NewGUID(32);
                     oldAccountGUIDs.Add(row["GUID"]);
@@ -128,7 +128,6 @@ public partial class Queries2
                     aThisAccountParams.Add(new SQL2.FieldValue("CostUnit", row["CostUnit"]));
                     aAccountsParams.Add(aThisAccountParams);
                 }
-                string tableAccounts = sqlAccounts;
                 int savedRows = 0;
                 SQL2.SaveMultiRow(tableAccounts, aAccountsParams, "GUID", typeof(string), ref savedRows);
                 // The old and new account GUID lists are aligned by index, so credentials follow

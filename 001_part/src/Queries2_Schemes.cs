@@ -226,8 +226,8 @@ public partial class Queries2
                 SQL2.SaveMultiRow(tableParams, aParams, "GUID", typeof(string), ref savedRows);
                 if (duplicateGroups)
                 {
-                    string sqlGroups = string.Format(DB.GetTableName(dbTables.Groups));
-                    string sqlAccounts = string.Format(DB.GetTableName(dbTables.Accounts));
+                    string tableGroups = DB.GetTableName(dbTables.Groups);
+                    string tableAccounts = DB.GetTableName(dbTables.Accounts);
                     // This filter is reused for the account query below. Accounts are therefore
                     // picked by SchemeGUID and Deleted, not by group.
                     string filterGroups = string.Format("SchemeGUID='{0}' AND Deleted=0", EscapeSqlValue(schemeGUID));
@@ -237,7 +237,7 @@ public partial class Queries2
                     ArrayList newGroupGUIDs = new ArrayList();
                     ////GROUPS
                     ArrayList aGroupParams = new ArrayList();
-                    foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlGroups, filterGroups, SQL2.dbTypes.sqlServer).Rows)
+                    foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableGroups, filterGroups, SQL2.dbTypes.sqlServer).Rows)
                     {
                         string newGroupGUID = HelpersBrileVia.Common.NewGUID(32);
                         oldGroupGUIDs.Add(row["GUID"]);
@@ -252,7 +252,6 @@ public partial class Queries2
                         aThisGroupParams.Add(new SQL2.FieldValue("params", row["Params"]));
                         aGroupParams.Add(aThisGroupParams);
                     }
-                    string tableGroups = sqlGroups;
                     savedRows = 0;
                     SQL2.SaveMultiRow(tableGroups, aGroupParams, "GUID", typeof(string), ref savedRows);
                     if (duplicateAccounts)
@@ -263,7 +262,7 @@ public partial class Queries2
                         ArrayList aAccountsParams = new ArrayList();
                         // An account whose GroupGUID is not among the copied groups (its group is
                         // deleted or absent) is not copied.
-                        foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlAccounts, filterGroups, SQL2.dbTypes.sqlServer).Rows)
+                        foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableAccounts, filterGroups, SQL2.dbTypes.sqlServer).Rows)
                         {
                             int groupIndex = oldGroupGUIDs.IndexOf(row["GroupGUID"]);
                             if (groupIndex < 0) continue;
@@ -284,7 +283,6 @@ public partial class Queries2
                             aThisAccountParams.Add(new SQL2.FieldValue("CostUnit", row["CostUnit"]));
                             aAccountsParams.Add(aThisAccountParams);
                         }
-                        string tableAccounts = sqlAccounts;
                         savedRows = 0;
                         SQL2.SaveMultiRow(tableAccounts, aAccountsParams, "GUID", typeof(string), ref savedRows);
                         // This runs only after the accounts are saved, and it relies on the old

@@ -170,11 +170,11 @@ public partial class Queries2
                 // It is only assigned when the source row exists, so on a miss the caller keeps
                 // whatever value it passed in.
                 newSchemeGUID = HelpersBrileVia.Common.NewGUID(32);
-                string buid = HelpersBrileVia.Common.NewGUID(32);
+                string newPhoneId = HelpersBrileVia.Common.NewGUID(32);
                 // The "[DUPL]" suffix marks the copy. For example, a source described as Office
                 // gives Office [DUPL].
                 string description = string.Format("{0} [DUPL]", drow["description"]);
-                Save(newSchemeGUID, description, Convert.ToInt32(drow["active"]), Convert.ToInt32(drow["isBrand"]), buid, Convert.ToInt32(drow["disablePoll"]),
+                Save(newSchemeGUID, description, Convert.ToInt32(drow["active"]), Convert.ToInt32(drow["isBrand"]), newPhoneId, Convert.ToInt32(drow["disablePoll"]),
                     Convert.ToInt32(drow["pollTimer"]), Convert.ToInt32(drow["priorPoll"]), (Polls)Convert.ToInt32(drow["pollIndex"]), Convert.ToInt32(drow["brandId"]),
                     Convert.ToString(drow["setupTemplate"]), Convert.ToInt32(drow["ACSActive"]), Convert.ToString(drow["ACSServer"]), Convert.ToInt32(drow["maxLicences"]),
                     Convert.ToDateTime(drow["validUntil"]), Convert.ToInt32(drow["forceDisplayName"]), Convert.ToInt32(drow["forceUsername"]),

@@ -74,8 +74,7 @@ public partial class Queries2
             {
                 aParams.Add(new SQL2.FieldValue("Deleted", deleted));
             }
-            bool booReturn = SQL2.SaveRow(dbTable, aParams, "GUID", schemeGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(dbTable, aParams, "GUID", schemeGUID, false);
         }
 
         /// <summary>
@@ -171,11 +170,11 @@ public partial class Queries2
                 // It is only assigned when the source row exists, so on a miss the caller keeps
                 // whatever value it passed in.
                 newSchemeGUID = HelpersBrileVia.Common.NewGUID(32);
-                string buid = HelpersBrileVia.Common.NewGUID(32);
+                string newPhoneId = HelpersBrileVia.Common.NewGUID(32);
                 // The "[DUPL]" suffix marks the copy. For example, a source described as Office
                 // gives Office [DUPL].
                 string description = string.Format("{0} [DUPL]", drow["description"]);
-                Save(newSchemeGUID, description, Convert.ToInt32(drow["active"]), Convert.ToInt32(drow["isBrand"]), buid, Convert.ToInt32(drow["disablePoll"]),
+                Save(newSchemeGUID, description, Convert.ToInt32(drow["active"]), Convert.ToInt32(drow["isBrand"]), newPhoneId, Convert.ToInt32(drow["disablePoll"]),
                     Convert.ToInt32(drow["pollTimer"]), Convert.ToInt32(drow["priorPoll"]), (Polls)Convert.ToInt32(drow["pollIndex"]), Convert.ToInt32(drow["brandId"]),
                     Convert.ToString(drow["setupTemplate"]), Convert.ToInt32(drow["ACSActive"]), Convert.ToString(drow["ACSServer"]), Convert.ToInt32(drow["maxLicences"]),
                     Convert.ToDateTime(drow["validUntil"]), Convert.ToInt32(drow["forceDisplayName"]), Convert.ToInt32(drow["forceUsername"]),
@@ -227,8 +226,8 @@ public partial class Queries2
                 SQL2.SaveMultiRow(tableParams, aParams, "GUID", typeof(string), ref savedRows);
                 if (duplicateGroups)
                 {
-                    string sqlGroups = string.Format(DB.GetTableName(dbTables.Groups));
-                    string sqlAccounts = string.Format(DB.GetTableName(dbTables.Accounts));
+                    string tableGroups = DB.GetTableName(dbTables.Groups);
+                    string tableAccounts = DB.GetTableName(dbTables.Accounts);
                     // This filter is reused for the account query below. Accounts are therefore
                     // picked by SchemeGUID and Deleted, not by group.
                     string filterGroups = string.Format("SchemeGUID='{0}' AND Deleted=0", EscapeSqlValue(schemeGUID));
@@ -238,7 +237,7 @@ public partial class Queries2
                     ArrayList newGroupGUIDs = new ArrayList();
                     ////GROUPS
                     ArrayList aGroupParams = new ArrayList();
-                    foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlGroups, filterGroups, SQL2.dbTypes.sqlServer).Rows)
+                    foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableGroups, filterGroups, SQL2.dbTypes.sqlServer).Rows)
                     {
                         string newGroupGUID = HelpersBrileVia.Common.NewGUID(32);
                         oldGroupGUIDs.Add(row["GUID"]);
@@ -253,7 +252,6 @@ public partial class Queries2
                         aThisGroupParams.Add(new SQL2.FieldValue("params", row["Params"]));
                         aGroupParams.Add(aThisGroupParams);
                     }
-                    string tableGroups = sqlGroups;
                     savedRows = 0;
                     SQL2.SaveMultiRow(tableGroups, aGroupParams, "GUID", typeof(string), ref savedRows);
                     if (duplicateAccounts)
@@ -264,7 +262,7 @@ public partial class Queries2
                         ArrayList aAccountsParams = new ArrayList();
                         // An account whose GroupGUID is not among the copied groups (its group is
                         // deleted or absent) is not copied.
-                        foreach (DataRow row in SQL2.SELECT_FROM_TABLE(sqlAccounts, filterGroups, SQL2.dbTypes.sqlServer).Rows)
+                        foreach (DataRow row in SQL2.SELECT_FROM_TABLE(tableAccounts, filterGroups, SQL2.dbTypes.sqlServer).Rows)
                         {
                             int groupIndex = oldGroupGUIDs.IndexOf(row["GroupGUID"]);
                             if (groupIndex < 0) continue;
@@ -285,7 +283,6 @@ public partial class Queries2
                             aThisAccountParams.Add(new SQL2.FieldValue("CostUnit", row["CostUnit"]));
                             aAccountsParams.Add(aThisAccountParams);
                         }
-                        string tableAccounts = sqlAccounts;
                         savedRows = 0;
                         SQL2.SaveMultiRow(tableAccounts, aAccountsParams, "GUID", typeof(string), ref savedRows);
                         // This runs only after the accounts are saved, and it relies on the old
@@ -313,8 +310,7 @@ public partial class Queries2
         public static int GetPollTimer(string schemeGUID)
         {
             // Converts the result with Convert.ToInt32; a null result becomes 0.
-            int pollTimer = Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(dbTable, "PollTimer", string.Format("GUID='{0}'", EscapeSqlValue(schemeGUID)), typeof(int)));
-            return pollTimer;
+            return Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(dbTable, "PollTimer", string.Format("GUID='{0}'", EscapeSqlValue(schemeGUID)), typeof(int)));
         }
         /// <summary>
         /// Returns the largest poll timer among active, non-deleted, non-brand schemes that are
@@ -323,7 +319,6 @@ public partial class Queries2
         public static int GetMaxPollTimer()
         {
             SQL2.dbTypes dbType = SQL2.GetDbType();
-            int maxPollTimer;
             StringBuilder sbFilter = new StringBuilder();
             sbFilter.AppendFormat("SELECT MAX(pollTimer) FROM {0}", dbTable);
             sbFilter.Append(" WHERE Deleted=0 ");
@@ -344,8 +339,7 @@ public partial class Queries2
                 ////SQLITE
                 sbFilter.AppendFormat(" (ValidUntil={0} OR ValidUntil>={1})",
                     HelpersBrileVia.Common.SQLiteDate(new DateTime(1899, 12, 31)), HelpersBrileVia.Common.SQLiteDate(DateAndTime.Today));
-            maxPollTimer = Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(sbFilter.ToString(), typeof(int)));
-            return maxPollTimer;
+            return Convert.ToInt32(SQL2.SELECT_SCALAR_FROM_TABLE(sbFilter.ToString(), typeof(int)));
         }
         public static bool ToggleIsBrand(string schemeGUID)
         {
@@ -354,8 +348,7 @@ public partial class Queries2
             value = value == 1 ? 0 : 1;
             ArrayList aParams = new ArrayList();
             aParams.Add(new SQL2.FieldValue("isBrand", value));
-            bool booReturn = SQL2.SaveRow(Queries2.Schemes.dbTable, aParams, "GUID", schemeGUID, false);
-            return booReturn;
+            return SQL2.SaveRow(Queries2.Schemes.dbTable, aParams, "GUID", schemeGUID, false);
         }
         /// <summary>
         /// Lists the .exe files in the templates folder whose name contains an enabled brand's

@@ -4,7 +4,7 @@
 '''        HelpersBrileVia.PDF.Dimensions.Margin.Left = 10
 '''        HelpersBrileVia.PDF.Layout.Header.Content = Header
 '''        HelpersBrileVia.PDF.Layout.CSS.Content = CSS
-'''        HelpersBrileVia.PDF.Layout.Content.l = Content
+'''        HelpersBrileVia.PDF.Layout.Content.Content = Content
 '''        Dim PDFs As New ArrayList From {HelpersBrileVia.PDF.PrintPDF}
 '''        Return HelpersBrileVia.PDF.CollectivePDFs(PDFs)
 ''' </summary>
@@ -85,7 +85,7 @@ Public Class PDF
             ''' Defaults to a non-breaking space so the content render always has something to draw.
             ''' </summary>
             Friend Shared pContent As String = "&nbsp;"
-            Public Shared WriteOnly Property l As String
+            Public Shared WriteOnly Property Content As String
                 Set(value As String)
                     pContent = value
                 End Set
@@ -191,31 +191,31 @@ Public Class PDF
     ''' inverted.
     ''' </summary>
     Private Shared Sub DefineAreas()
-        Dim areas, areas2, areas3, areas4, areas5 As String()
-        areas = {Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(0),
+        Dim mediaBox, areaHeader, areaContent1, areaContent2, areaFooter As String()
+        mediaBox = {Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(0),
                  Converts.MilimeterToDidot(Dimensions.pPageWidth), Converts.MilimeterToDidot(Dimensions.pPageHeight)}
-        areas2 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
+        areaHeader = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
                   Converts.MilimeterToDidot(Dimensions.pPageHeight - Dimensions.Margin.pTop - Layout.Header.pHeight),
                   Converts.MilimeterToDidot(Dimensions.pPageWidth - Dimensions.Margin.pRight),
                   Converts.MilimeterToDidot(Dimensions.pPageHeight - Dimensions.Margin.pTop)}
-        areas3 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
+        areaContent1 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
                   Converts.MilimeterToDidot(PDF.Dimensions.Margin.pBottom + Layout.Footer.pHeight),
                   Converts.MilimeterToDidot(Dimensions.pPageWidth - Dimensions.Margin.pRight),
                   Converts.MilimeterToDidot(Dimensions.pPageHeight - Dimensions.Margin.pTop - Layout.Header.pHeight)}
-        areas4 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
+        areaContent2 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
                   Converts.MilimeterToDidot(Dimensions.Margin.pBottom + Layout.Footer.pHeight),
                   Converts.MilimeterToDidot(Dimensions.pPageWidth - Dimensions.Margin.pRight),
                   Converts.MilimeterToDidot(Dimensions.pPageHeight - Dimensions.Margin.pTop)}
-        areas5 = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
+        areaFooter = {Converts.MilimeterToDidot(Dimensions.Margin.pLeft),
                   Converts.MilimeterToDidot(PDF.Dimensions.Margin.pBottom),
                   Converts.MilimeterToDidot(Dimensions.pPageWidth - Dimensions.Margin.pRight),
                   Converts.MilimeterToDidot(Dimensions.Margin.pBottom + Layout.Footer.pHeight)}
         ' MediaBox takes comma-separated values; the Rect strings are space-separated.
-        _mediaBox = String.Format("{0},{1},{2},{3}", areas)
-        _areaHeader = String.Format("{0} {1} {2} {3}", areas2)
-        _areaContent1 = String.Format("{0} {1} {2} {3}", areas3)
-        _areaContent2 = String.Format("{0} {1} {2} {3}", areas4)
-        _areaFooter = String.Format("{0} {1} {2} {3}", areas5)
+        _mediaBox = String.Format("{0},{1},{2},{3}", mediaBox)
+        _areaHeader = String.Format("{0} {1} {2} {3}", areaHeader)
+        _areaContent1 = String.Format("{0} {1} {2} {3}", areaContent1)
+        _areaContent2 = String.Format("{0} {1} {2} {3}", areaContent2)
+        _areaFooter = String.Format("{0} {1} {2} {3}", areaFooter)
     End Sub
 
     Public Shared Function PrintPDF() As Byte()
@@ -223,30 +223,30 @@ Public Class PDF
         ' Runs first so any Dimensions or Layout change made since the last call is picked up.
         DefineAreas()
 
-        Dim theEstimatedNoOfPages As Integer
+        Dim thePage As Integer
         Dim theDoc As New WebSupergoo.ABCpdf9.Doc
         Dim theAbsolutePages As Integer
-        Dim theAbsoluteNoOfPages As Integer = 0
+        Dim theID As Integer = 0
         theAbsolutePages = 0
-        theEstimatedNoOfPages = 0
+        thePage = 0
         theDoc.MediaBox.String = _mediaBox
         ' Page one's content sits below the header band.
         theDoc.Rect.String = _areaContent1
         ' Paged rendering lets overflowing HTML continue on new pages. The returned ID is what
         ' Chainable and AddImageToChain carry on from.
-        theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Content.pContent, True, 0, True)
+        theID = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Content.pContent, True, 0, True)
 
-        Do While theDoc.Chainable(theAbsoluteNoOfPages)
+        Do While theDoc.Chainable(theID)
             theDoc.Page = theDoc.AddPage()
             ' Later pages use the taller area up to the top margin, because by default the header
             ' is drawn only on page one.
             theDoc.Rect.String = _areaContent2
-            theAbsoluteNoOfPages = theDoc.AddImageToChain(theAbsoluteNoOfPages)
+            theID = theDoc.AddImageToChain(theID)
         Loop
         ' Each page is flattened after the content is placed, before header and footer are drawn
         ' over it.
-        For theEstimatedNoOfPages = 1 To theDoc.PageCount
-            theDoc.PageNumber = theEstimatedNoOfPages
+        For thePage = 1 To theDoc.PageCount
+            theDoc.PageNumber = thePage
             theDoc.Flatten()
         Next
 
@@ -262,19 +262,19 @@ Public Class PDF
         If PDF.Layout.Header.pShow = True Then
             theDoc.Rect.String = _areaHeader
             If PDF.Layout.Header.pShowOnEveryPage Then
-                For theEstimatedNoOfPages = 1 To theAbsolutePages
-                    theDoc.PageNumber = theEstimatedNoOfPages
-                    theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Header.pContent, False, 0, True)
+                For thePage = 1 To theAbsolutePages
+                    theDoc.PageNumber = thePage
+                    theID = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Header.pContent, False, 0, True)
                 Next
                 ' Uses PageCount rather than the saved count, so the blank duplex page is
                 ' flattened too.
-                For theEstimatedNoOfPages = 1 To theDoc.PageCount
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theDoc.PageCount
+                    theDoc.PageNumber = thePage
                     theDoc.Flatten()
                 Next
             Else
                 theDoc.PageNumber = 1
-                theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Header.pContent, False, 0, True)
+                theID = theDoc.AddImageHtml(PDF.Layout.CSS.pContent & PDF.Layout.Header.pContent, False, 0, True)
                 theDoc.Flatten()
             End If
         End If
@@ -282,19 +282,19 @@ Public Class PDF
         If PDF.Layout.Footer.pShow = True Then
             theDoc.Rect.String = _areaFooter
             If PDF.Layout.Footer.pShowOnEveryPage Then
-                For theEstimatedNoOfPages = 1 To theAbsolutePages
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theAbsolutePages
+                    theDoc.PageNumber = thePage
                     ' Footer HTML is rendered without the CSS block, so any styling must be inline
                     ' in Footer.Content.
-                    theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF.Layout.Footer.pContent, False, 0, True)
+                    theID = theDoc.AddImageHtml(PDF.Layout.Footer.pContent, False, 0, True)
                 Next
-                For theEstimatedNoOfPages = 1 To theDoc.PageCount
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theDoc.PageCount
+                    theDoc.PageNumber = thePage
                     theDoc.Flatten()
                 Next
             Else
                 theDoc.PageNumber = 1
-                theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF.Layout.Footer.pContent, False, 0, True)
+                theID = theDoc.AddImageHtml(PDF.Layout.Footer.pContent, False, 0, True)
                 theDoc.Flatten()
             End If
         End If
@@ -314,8 +314,8 @@ Public Class PDF
             theDoc.Transform.Rotate(-30, 0, 0)
             theDoc.Rect.Move(-200, -280)
             ' Watermark text goes only on the pages counted before the duplex page.
-            For theEstimatedNoOfPages = 1 To theAbsolutePages
-                theDoc.PageNumber = theEstimatedNoOfPages
+            For thePage = 1 To theAbsolutePages
+                theDoc.PageNumber = thePage
                 theDoc.AddText(PDF.Layout.Watermark.pContent)
             Next
         End If
@@ -381,7 +381,7 @@ Public Class PDF__TODO
     End Class
 
     Public Class Content
-        Public Shared Property m As String = "&nbsp;"
+        Public Shared Property Content As String = "&nbsp;"
         Public Shared Property AddBlankPageForDuplex As Boolean = False
     End Class
 
@@ -430,54 +430,54 @@ Public Class PDF__TODO
     ''' </summary>
     Private Shared Sub DefineAreas(ByVal dimensions As PDF__TODO.Dimensions, ByVal margin As PDF__TODO.Margin, ByVal layout As PDF__TODO.Layout)
 
-        Dim areas, areas2, areas3, areas4, areas5 As String()
-        areas = {Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(Dimensions.PageWidth), Converts.MilimeterToDidot(Dimensions.PageHeight)}
-        areas2 = {Converts.MilimeterToDidot(Margin.Left),
+        Dim mediaBox, areaHeader, areaContent1, areaContent2, areaFooter As String()
+        mediaBox = {Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(0), Converts.MilimeterToDidot(Dimensions.PageWidth), Converts.MilimeterToDidot(Dimensions.PageHeight)}
+        areaHeader = {Converts.MilimeterToDidot(Margin.Left),
                   Converts.MilimeterToDidot(Dimensions.PageHeight - Margin.Top - PDF__TODO.Header.Height),
                   Converts.MilimeterToDidot(Dimensions.PageWidth - Margin.Right),
                   Converts.MilimeterToDidot(Dimensions.PageHeight - Margin.Top)}
-        areas3 = {Converts.MilimeterToDidot(Margin.Left),
+        areaContent1 = {Converts.MilimeterToDidot(Margin.Left),
                   Converts.MilimeterToDidot(Margin.Bottom + PDF__TODO.Footer.Height),
                   Converts.MilimeterToDidot(Dimensions.PageWidth - Margin.Right),
                   Converts.MilimeterToDidot(Dimensions.PageHeight - Margin.Top - Header.Height)}
-        areas4 = {Converts.MilimeterToDidot(Margin.Left),
+        areaContent2 = {Converts.MilimeterToDidot(Margin.Left),
                   Converts.MilimeterToDidot(Margin.Bottom + Footer.Height),
                   Converts.MilimeterToDidot(Dimensions.PageWidth - Margin.Right),
                   Converts.MilimeterToDidot(Dimensions.PageHeight - Margin.Top)}
-        areas5 = {Converts.MilimeterToDidot(Margin.Left),
+        areaFooter = {Converts.MilimeterToDidot(Margin.Left),
                   Converts.MilimeterToDidot(Margin.Bottom),
                   Converts.MilimeterToDidot(Dimensions.PageWidth - Margin.Right),
                   Converts.MilimeterToDidot(Margin.Bottom + Footer.Height)}
 
-        pMediaBox = String.Format("{0},{1},{2},{3}", areas)
-        pAreaHeader = String.Format("{0} {1} {2} {3}", areas2)
-        pAreaContent1 = String.Format("{0} {1} {2} {3}", areas3)
-        pAreaContent2 = String.Format("{0} {1} {2} {3}", areas4)
-        pAreaFooter = String.Format("{0} {1} {2} {3}", areas5)
+        pMediaBox = String.Format("{0},{1},{2},{3}", mediaBox)
+        pAreaHeader = String.Format("{0} {1} {2} {3}", areaHeader)
+        pAreaContent1 = String.Format("{0} {1} {2} {3}", areaContent1)
+        pAreaContent2 = String.Format("{0} {1} {2} {3}", areaContent2)
+        pAreaFooter = String.Format("{0} {1} {2} {3}", areaFooter)
     End Sub
 
     Public Shared Function PrintPDF(ByVal dimensions As PDF__TODO.Dimensions, ByVal margin As PDF__TODO.Margin, ByVal layout As PDF__TODO.Layout) As Byte()
 
         DefineAreas(dimensions, margin, layout)
 
-        Dim theEstimatedNoOfPages As Integer
+        Dim thePage As Integer
         Dim theDoc As New WebSupergoo.ABCpdf9.Doc
         Dim theAbsolutePages As Integer
-        Dim theAbsoluteNoOfPages As Integer = 0
+        Dim theID As Integer = 0
         theAbsolutePages = 0
-        theEstimatedNoOfPages = 0
+        thePage = 0
         theDoc.MediaBox.String = pMediaBox
         ' Page one's content sits below the header band; later pages use pAreaContent2.
         theDoc.Rect.String = pAreaContent1
-        theAbsoluteNoOfPages = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Content.m, True, 0, True)
+        theID = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Content.Content, True, 0, True)
 
-        Do While theDoc.Chainable(theAbsoluteNoOfPages)
+        Do While theDoc.Chainable(theID)
             theDoc.Page = theDoc.AddPage()
             theDoc.Rect.String = pAreaContent2
-            theAbsoluteNoOfPages = theDoc.AddImageToChain(theAbsoluteNoOfPages)
+            theID = theDoc.AddImageToChain(theID)
         Loop
-        For theEstimatedNoOfPages = 1 To theDoc.PageCount
-            theDoc.PageNumber = theEstimatedNoOfPages
+        For thePage = 1 To theDoc.PageCount
+            theDoc.PageNumber = thePage
             theDoc.Flatten()
         Next
 
@@ -493,17 +493,17 @@ Public Class PDF__TODO
         If PDF__TODO.Header.Show = True Then
             theDoc.Rect.String = pAreaHeader
             If PDF__TODO.Header.ShowOnEveryPage Then
-                For theEstimatedNoOfPages = 1 To theAbsolutePages
-                    theDoc.PageNumber = theEstimatedNoOfPages
-                    theAbsoluteNoOfPages = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Header.Content, False, 0, True)
+                For thePage = 1 To theAbsolutePages
+                    theDoc.PageNumber = thePage
+                    theID = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Header.Content, False, 0, True)
                 Next
-                For theEstimatedNoOfPages = 1 To theDoc.PageCount
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theDoc.PageCount
+                    theDoc.PageNumber = thePage
                     theDoc.Flatten()
                 Next
             Else
                 theDoc.PageNumber = 1
-                theAbsoluteNoOfPages = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Header.Content, False, 0, True)
+                theID = theDoc.AddImageHtml(Layout.CSS.Content & PDF__TODO.Header.Content, False, 0, True)
                 theDoc.Flatten()
             End If
         End If
@@ -511,18 +511,18 @@ Public Class PDF__TODO
         If PDF__TODO.Footer.Show = True Then
             theDoc.Rect.String = pAreaFooter
             If PDF__TODO.Footer.ShowOnEveryPage Then
-                For theEstimatedNoOfPages = 1 To theAbsolutePages
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theAbsolutePages
+                    theDoc.PageNumber = thePage
                     ' Footer HTML is rendered without Layout.CSS.Content; styling must be inline.
-                    theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF__TODO.Footer.Content, False, 0, True)
+                    theID = theDoc.AddImageHtml(PDF__TODO.Footer.Content, False, 0, True)
                 Next
-                For theEstimatedNoOfPages = 1 To theDoc.PageCount
-                    theDoc.PageNumber = theEstimatedNoOfPages
+                For thePage = 1 To theDoc.PageCount
+                    theDoc.PageNumber = thePage
                     theDoc.Flatten()
                 Next
             Else
                 theDoc.PageNumber = 1
-                theAbsoluteNoOfPages = theDoc.AddImageHtml(PDF__TODO.Footer.Content, False, 0, True)
+                theID = theDoc.AddImageHtml(PDF__TODO.Footer.Content, False, 0, True)
                 theDoc.Flatten()
             End If
         End If
@@ -537,8 +537,8 @@ Public Class PDF__TODO
             theDoc.Rect.String = pMediaBox
             theDoc.Transform.Rotate(-30, 0, 0)
             theDoc.Rect.Move(-200, -280)
-            For theEstimatedNoOfPages = 1 To theAbsolutePages
-                theDoc.PageNumber = theEstimatedNoOfPages
+            For thePage = 1 To theAbsolutePages
+                theDoc.PageNumber = thePage
                 theDoc.AddText(PDF__TODO.Watermark.Content)
             Next
         End If

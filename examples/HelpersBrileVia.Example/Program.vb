@@ -82,7 +82,7 @@ Public Module Program
         PDF.Layout.Header.Height = 25
         PDF.Layout.Header.Content = "<h2>HelpersBrileVia example</h2>"
         PDF.Layout.Footer.Content = "Printed " & Common.FormatDate(Now, True)
-        PDF.Layout.Content.l = "<p>A table printed by PDF.PrintPDF:</p><table><tr><td>desk</td><td>2 accounts</td></tr><tr><td>lobby</td><td>1 account</td></tr></table>"
+        PDF.Layout.Content.Content = "<p>A table printed by PDF.PrintPDF:</p><table><tr><td>desk</td><td>2 accounts</td></tr><tr><td>lobby</td><td>1 account</td></tr></table>"
 
         Dim bytes As Byte() = PDF.PrintPDF()
         IO.File.WriteAllBytes(file, bytes)

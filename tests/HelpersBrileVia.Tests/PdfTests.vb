@@ -25,7 +25,7 @@ Public Class PdfTests
         PDF.Layout.Footer.Content = "Footer &amp; page"
         PDF.Layout.Watermark.Show = True
         PDF.Layout.Watermark.Content = "DRAFT"
-        PDF.Layout.Content.l = Paragraphs(60)
+        PDF.Layout.Content.Content = Paragraphs(60)
 
         Dim data As Byte() = PDF.PrintPDF()
         Dim pages As String() = PageTexts(data)
@@ -70,7 +70,7 @@ Public Class PdfTests
         PDF__TODO.Header.Content = "Todo header"
         PDF__TODO.Footer.Content = "Todo footer"
         PDF__TODO.Footer.ShowOnEveryPage = False
-        PDF__TODO.Content.m = "<p>Todo content</p>"
+        PDF__TODO.Content.Content = "<p>Todo content</p>"
         Try
             Dim page As String = PageTexts(PDF__TODO.PrintPDF(Nothing, Nothing, Nothing))(0).Trim
             Assert.StartsWith("Todo header", page)

@@ -50,66 +50,66 @@ End Class
 
 Public Class PDFdev
     Public Shared Function PrintPDF(ByVal layout As PDFdevConstructors.XLayout) As Byte()
-        Dim ft As String, fh As String, ctrBox As String, ctr As String
-        Dim g As Integer, c As Integer
+        Dim footerRect As String, headerRect As String, contentRect As String, chainRect As String
+        Dim id As Integer, c As Integer
 
         ' Each array holds left, bottom, right and top, the order the rect strings below are
         ' written in.
-        Dim area(3) As String, content(3) As String, footer(3) As String, header(3) As String, media(3) As String
+        Dim contentArea(3) As String, headerArea(3) As String, chainArea(3) As String, footerArea(3) As String, media(3) As String
 
         media(0) = Converts.MilimeterToDidot(0)
         media(1) = Converts.MilimeterToDidot(0)
         media(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth)
         media(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight)
 
-        content(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        headerArea(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
         ' With the defaults this is 297 - 10 - 75 = 212 mm.
-        content(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
-        content(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
-        content(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
+        headerArea(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
+        headerArea(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        headerArea(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
 
-        area(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        contentArea(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
         ' With the defaults the bottom is 10 + 20 = 30 mm and the top is 297 - 10 - 75 = 212
         ' mm.
-        area(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
-        area(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
-        area(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
+        contentArea(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+        contentArea(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        contentArea(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top - PDFdevConstructors.XLayout.Header.Height)
 
-        footer(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
-        footer(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
-        footer(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        chainArea(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        chainArea(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+        chainArea(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
         ' With the defaults this rect runs from 30 mm to 287 mm. It holds the content on every
         ' chained page.
-        footer(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
+        chainArea(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageHeight - PDFdevConstructors.XLayout.Dimensions.Margin.Top)
 
-        header(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
-        header(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom)
-        header(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
+        footerArea(0) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Left)
+        footerArea(1) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom)
+        footerArea(2) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.PageWidth - PDFdevConstructors.XLayout.Dimensions.Margin.Right)
         ' With the defaults this band runs from 10 mm to 30 mm. It holds the footer.
-        header(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
+        footerArea(3) = Converts.MilimeterToDidot(PDFdevConstructors.XLayout.Dimensions.Margin.Bottom + PDFdevConstructors.XLayout.Footer.Height)
 
         ' The MediaBox string uses commas, while the rect strings use spaces.
-        Dim pureMedia = String.Format("{0},{1},{2},{3}", media)
-        fh = String.Format("{0} {1} {2} {3}", content)
-        ft = String.Format("{0} {1} {2} {3}", header)
-        ctrBox = String.Format("{0} {1} {2} {3}", area)
-        ctr = String.Format("{0} {1} {2} {3}", footer)
+        Dim mediaBox = String.Format("{0},{1},{2},{3}", media)
+        headerRect = String.Format("{0} {1} {2} {3}", headerArea)
+        footerRect = String.Format("{0} {1} {2} {3}", footerArea)
+        contentRect = String.Format("{0} {1} {2} {3}", contentArea)
+        chainRect = String.Format("{0} {1} {2} {3}", chainArea)
 
         Dim dc As New WebSupergoo.ABCpdf9.Doc()
-        g = 0
+        id = 0
         Dim pagesBefore As Integer = 0
         c = 0
-        dc.MediaBox.String = pureMedia
+        dc.MediaBox.String = mediaBox
 
-        dc.Rect.String = ctrBox
+        dc.Rect.String = contentRect
         ' The second argument is True, so the HTML is paged, and the returned ID can be
         ' chained onto further pages.
-        g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Content.Content, True, 0, True)
+        id = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Content.Content, True, 0, True)
         ' Each new page needs its rect set before the chain is continued onto it.
-        Do While dc.Chainable(g)
+        Do While dc.Chainable(id)
             dc.Page = dc.AddPage()
-            dc.Rect.String = ctr
-            g = dc.AddImageToChain(g)
+            dc.Rect.String = chainRect
+            id = dc.AddImageToChain(id)
         Loop
 
         For c = 1 To dc.PageCount
@@ -123,18 +123,17 @@ Public Class PDFdev
 
         If PDFdevConstructors.XLayout.Content.AddBlankPageForDuplex Then
             ' An odd count gets one extra page to make it even, for example 3 pages become 4.
-            Dim lastPage As Boolean = pagesBefore Mod 2 = 1
-            If lastPage Then
+            If pagesBefore Mod 2 = 1 Then
                 dc.Page = dc.AddPage()
             End If
         End If
 
         If PDFdevConstructors.XLayout.Header.Show Then
-            dc.Rect.String = fh
+            dc.Rect.String = headerRect
             If PDFdevConstructors.XLayout.Header.ShowOnEveryPage Then
                 For c = 1 To pagesBefore
                     dc.PageNumber = c
-                    g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
+                    id = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
                 Next
 
                 ' Flattening covers the duplex page too, since this loop runs to PageCount.
@@ -145,19 +144,19 @@ Public Class PDFdev
 
             Else
                 dc.PageNumber = 1
-                g = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
+                id = dc.AddImageHtml(PDFdevConstructors.XLayout.CSS.Content & PDFdevConstructors.XLayout.Header.Content, False, 0, True)
                 dc.Flatten()
             End If
         End If
 
         If PDFdevConstructors.XLayout.Footer.Show Then
-            dc.Rect.String = ft
+            dc.Rect.String = footerRect
             If PDFdevConstructors.XLayout.Footer.ShowOnEveryPage Then
                 For c = 1 To pagesBefore
                     dc.PageNumber = c
                     ' Unlike the content and header, the footer HTML is added without the CSS
                     ' prefix.
-                    g = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
+                    id = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
                 Next
 
                 For c = 1 To dc.PageCount
@@ -167,7 +166,7 @@ Public Class PDFdev
 
             Else
                 dc.PageNumber = 1
-                g = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
+                id = dc.AddImageHtml(PDFdevConstructors.XLayout.Footer.Content, False, 0, True)
                 dc.Flatten()
             End If
         End If
@@ -180,7 +179,7 @@ Public Class PDFdev
             dc.TextStyle.Bold = True
             dc.TextStyle.Size = 52
             dc.Font = dc.AddFont("Verdana")
-            dc.Rect.String = pureMedia
+            dc.Rect.String = mediaBox
             ' The rotation is about the page origin at the bottom left. The move then shifts
             ' the full-page rect back toward the visible area.
             dc.Transform.Rotate(-30, 0, 0)

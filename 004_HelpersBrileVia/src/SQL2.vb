@@ -186,9 +186,8 @@ Public Class SQL2
     Public Shared Function SaveDbConnections(IniConfigFilePath As String, rootNodeName As String, dbConnections As List(Of DB_Connection)) As Boolean
 
         Dim xmlDoc As New XmlDocument
-        Dim nodeZL As XmlNode
+        Dim connectionsNode As XmlNode
         Dim xPath As String
-        Dim xPathZL As String
 
 
         Try
@@ -210,12 +209,11 @@ Public Class SQL2
         End Try
 
         xPath = String.Format("/{0}/db_connections", rootNodeName)
-        xPathZL = String.Format("{0}/db_connection", xPath)
 
         XML.MakeXPath(xmlDoc, xmlDoc, xPath, "")
-        nodeZL = xmlDoc.SelectSingleNode(xPath)
+        connectionsNode = xmlDoc.SelectSingleNode(xPath)
 
-        nodeZL.RemoveAll()
+        connectionsNode.RemoveAll()
 
         For Each dbConn As DB_Connection In dbConnections
             Dim node As XmlNode
@@ -225,7 +223,7 @@ Public Class SQL2
             XML.MakeXPath(xmlDoc, node, "type", CInt(dbConn.DBType))
             XML.MakeXPath(xmlDoc, node, "connection_string", dbConn.ConnectionString)
 
-            nodeZL.AppendChild(node)
+            connectionsNode.AppendChild(node)
         Next
 
         xmlDoc.Save(IniConfigFilePath)
@@ -238,7 +236,7 @@ Public Class SQL2
 
         Dim myDbType As dbTypes = dbTypes.NotSet
 
-        Dim con As HttpApplicationState = HttpContext.Current.Application
+        Dim app As HttpApplicationState = HttpContext.Current.Application
         Dim index As Integer = 0
         Try
             index = HttpContext.Current.Session(sessVars_dbConnectionIndex)
@@ -246,15 +244,15 @@ Public Class SQL2
 
         End Try
 
-        For Each c As DB_Connection In con(appVars_dbConnections)
+        For Each c As DB_Connection In app(appVars_dbConnections)
             If c.Index = index Then
                 myDbType = c.DBType
             End If
         Next
 
         ' An index that matches no connection falls back to the first one, as GetDbConnection does.
-        If myDbType = dbTypes.NotSet And CType(con(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
-            myDbType = (CType(con(appVars_dbConnections), List(Of DB_Connection)))(0).DBType
+        If myDbType = dbTypes.NotSet And CType(app(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
+            myDbType = (CType(app(appVars_dbConnections), List(Of DB_Connection)))(0).DBType
         End If
 
         Return myDbType
@@ -264,7 +262,7 @@ Public Class SQL2
     Public Shared Function GetDbConnection(Open As Boolean) As UniConnection
 
         Dim conn As UniConnection = Nothing
-        Dim con As HttpApplicationState = HttpContext.Current.Application
+        Dim app As HttpApplicationState = HttpContext.Current.Application
         Dim index As Integer = 0
         Try
             index = HttpContext.Current.Session(sessVars_dbConnectionIndex)
@@ -272,7 +270,7 @@ Public Class SQL2
 
         End Try
 
-        For Each c As DB_Connection In con(appVars_dbConnections)
+        For Each c As DB_Connection In app(appVars_dbConnections)
             If c.Index = index Then
                 conn = New UniConnection(c.ConnectionString)
                 Exit For
@@ -280,9 +278,8 @@ Public Class SQL2
         Next
 
 
-        If conn Is Nothing And CType(con(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
-            Dim [cstr] As String = (CType(con(appVars_dbConnections), List(Of DB_Connection)))(0).ConnectionString
-            conn = New UniConnection([cstr])
+        If conn Is Nothing And CType(app(appVars_dbConnections), List(Of DB_Connection)).Count > 0 Then
+            conn = New UniConnection((CType(app(appVars_dbConnections), List(Of DB_Connection)))(0).ConnectionString)
         End If
 
         If Open And Not conn Is Nothing AndAlso conn.State <> ConnectionState.Open Then
@@ -339,9 +336,9 @@ Public Class SQL2
             queryR = Replace(queryR, " ", "")
             queryR = Replace(queryR, ";", "")
             If IsNumeric(queryR) Then
-                Dim ofsettValue As Integer = CInt(queryR)
-                If ofsettValue = 0 Then ofsettValue = 1
-                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", ofsettValue), Compare:=CompareMethod.Text)
+                Dim topCount As Integer = CInt(queryR)
+                If topCount = 0 Then topCount = 1
+                query = Replace(queryL, "SELECT ", String.Format("SELECT TOP {0} ", topCount), Compare:=CompareMethod.Text)
             End If
 
         End If
@@ -386,11 +383,7 @@ Public Class SQL2
         Return GetDataTable(String.Format("SELECT * FROM {0} LIMIT 0", tableName))
     End Function
     Public Shared Function SELECT_EMPTY_ROW_FROM_TABLE(tableName As String) As DataRow
-        Dim rEmpty As DataRow
-        Dim DT As DataTable = SELECT_FROM_TABLE_LIMIT_0(tableName)
-        rEmpty = DT.NewRow
-
-        Return rEmpty
+        Return SELECT_FROM_TABLE_LIMIT_0(tableName).NewRow
     End Function
     Public Shared Function SELECT_ROW_FROM_TABLE(tableName As String, conditions As String, useOnlyConditions As Boolean) As DataRow
 
@@ -1160,36 +1153,36 @@ Public Class SQL2
 
                     If Not dbConn Is Nothing Then
 
-                        Dim ar1 As String() = Split(dbConn.ServerVersion, "-")
-                        Dim ar2 As String() = Split(ar1(0), ".")
+                        Dim versionParts As String() = Split(dbConn.ServerVersion, "-")
+                        Dim versionNumbers As String() = Split(versionParts(0), ".")
 
-                        If IsNumeric(ar2(0)) Then
-                            pMySqlServerVersion.MajorVersion = ar2(0)
+                        If IsNumeric(versionNumbers(0)) Then
+                            pMySqlServerVersion.MajorVersion = versionNumbers(0)
                         End If
-                        If ar2.Length > 1 AndAlso IsNumeric(ar2(1)) Then
-                            pMySqlServerVersion.MinorVersion = ar2(1)
+                        If versionNumbers.Length > 1 AndAlso IsNumeric(versionNumbers(1)) Then
+                            pMySqlServerVersion.MinorVersion = versionNumbers(1)
                         End If
-                        If ar2.Length > 2 AndAlso IsNumeric(ar2(2)) Then
-                            pMySqlServerVersion.PatchVersion = ar2(2)
+                        If versionNumbers.Length > 2 AndAlso IsNumeric(versionNumbers(2)) Then
+                            pMySqlServerVersion.PatchVersion = versionNumbers(2)
                         End If
 
                         ' MariaDB reports "5.5.5-10.3.x-MariaDB-..." or, without that prefix, "10.11.x-MariaDB-...":
                         ' its own version is the part before "MariaDB".
-                        Dim iMariaDB As Integer = Array.FindIndex(ar1, Function(x) x.ToLower = "mariadb")
+                        Dim iMariaDB As Integer = Array.FindIndex(versionParts, Function(x) x.ToLower = "mariadb")
                         If iMariaDB > 0 Then
-                            If ar1(iMariaDB - 1) > "" Then
+                            If versionParts(iMariaDB - 1) > "" Then
                                 pMySqlServerVersion.IsMariaDB = True
 
-                                Dim ar3 As String() = Split(ar1(iMariaDB - 1), ".")
+                                Dim mariaDbNumbers As String() = Split(versionParts(iMariaDB - 1), ".")
 
-                                If IsNumeric(ar3(0)) Then
-                                    pMySqlServerVersion.MariaDbMajorVersion = ar3(0)
+                                If IsNumeric(mariaDbNumbers(0)) Then
+                                    pMySqlServerVersion.MariaDbMajorVersion = mariaDbNumbers(0)
                                 End If
-                                If ar3.Length > 1 AndAlso IsNumeric(ar3(1)) Then
-                                    pMySqlServerVersion.MariaDbMinorVersion = ar3(1)
+                                If mariaDbNumbers.Length > 1 AndAlso IsNumeric(mariaDbNumbers(1)) Then
+                                    pMySqlServerVersion.MariaDbMinorVersion = mariaDbNumbers(1)
                                 End If
-                                If ar3.Length > 2 AndAlso IsNumeric(ar3(2)) Then
-                                    pMySqlServerVersion.MariaDbPatchVersion = ar3(2)
+                                If mariaDbNumbers.Length > 2 AndAlso IsNumeric(mariaDbNumbers(2)) Then
+                                    pMySqlServerVersion.MariaDbPatchVersion = mariaDbNumbers(2)
                                 End If
 
                             End If
@@ -1215,9 +1208,7 @@ Public Class SQL2
                     For Each tfd As Object In tableFields
                         tf = tfd
 
-                        Dim addField As Boolean
-                        addField = Not DT.Columns.Contains(tf.fieldName)
-                        If addField Then
+                        If Not DT.Columns.Contains(tf.fieldName) Then
                             CheckDB.AddField(tableName, tf)
                         End If
                     Next
@@ -1287,7 +1278,6 @@ Public Class SQL2
 
             Private Shared Function SetField(tf As TableField) As String
 
-                Dim t As String = ""
 
                 Dim query As New StringBuilder
                 query.AppendFormat(" `{0}`", tf.fieldName)
@@ -1307,12 +1297,12 @@ Public Class SQL2
                         If tf.defaultValue = "" Then
                             Select Case tf.fieldType
                                 Case FieldType.[date]
-                                    Dim d1 As Date = #12/31/1899#
-                                    tf.defaultValue = Common.MySqlDate(d1, False)
+                                    Dim zeroDate As Date = #12/31/1899#
+                                    tf.defaultValue = Common.MySqlDate(zeroDate, False)
 
                                 Case FieldType.datetime
-                                    Dim d1 As Date = #12/31/1899#
-                                    tf.defaultValue = Common.MySqlDate(d1, True)
+                                    Dim zeroDate As Date = #12/31/1899#
+                                    tf.defaultValue = Common.MySqlDate(zeroDate, True)
 
                                 Case FieldType.tinyint_1_unsigned To FieldType.[double]
                                     tf.defaultValue = "0"
@@ -1693,20 +1683,20 @@ Public Class SQL2
 
                 SetRowValues(DT, dbType, tableName, forceInsert, fieldValues, guidField, guidValue)
 
-                Dim DD As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
-                DD.SetAllValues = False
-                DD.QuotePrefix = "`"
-                DD.QuoteSuffix = "`"
+                Dim CB As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
+                CB.SetAllValues = False
+                CB.QuotePrefix = "`"
+                CB.QuoteSuffix = "`"
                 oleDbDataAdapter.ContinueUpdateOnError = True
-                oleDbDataAdapter.InsertCommand = DD.GetInsertCommand
-                oleDbDataAdapter.UpdateCommand = DD.GetUpdateCommand
-                oleDbDataAdapter.DeleteCommand = DD.GetDeleteCommand
+                oleDbDataAdapter.InsertCommand = CB.GetInsertCommand
+                oleDbDataAdapter.UpdateCommand = CB.GetUpdateCommand
+                oleDbDataAdapter.DeleteCommand = CB.GetDeleteCommand
                 updates = oleDbDataAdapter.Update(DT)
                 DT.AcceptChanges()
 
                 oleDbConnection.Close()
                 oleDbConnection.Dispose()
-                DD.Dispose()
+                CB.Dispose()
                 oleDbDataAdapter.Dispose()
             End If
 
@@ -1736,20 +1726,20 @@ Public Class SQL2
 
                 SetRowValues(DT, dbType, tableName, forceInsert, fieldValues, guidField, guidValue)
 
-                Dim DD As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
-                DD.SetAllValues = False
-                DD.QuotePrefix = "`"
-                DD.QuoteSuffix = "`"
+                Dim CB As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
+                CB.SetAllValues = False
+                CB.QuotePrefix = "`"
+                CB.QuoteSuffix = "`"
                 oleDbDataAdapter.ContinueUpdateOnError = True
-                oleDbDataAdapter.InsertCommand = DD.GetInsertCommand
-                oleDbDataAdapter.UpdateCommand = DD.GetUpdateCommand
-                oleDbDataAdapter.DeleteCommand = DD.GetDeleteCommand
+                oleDbDataAdapter.InsertCommand = CB.GetInsertCommand
+                oleDbDataAdapter.UpdateCommand = CB.GetUpdateCommand
+                oleDbDataAdapter.DeleteCommand = CB.GetDeleteCommand
                 updates = oleDbDataAdapter.Update(DT)
                 DT.AcceptChanges()
 
                 oleDbConnection.Close()
                 oleDbConnection.Dispose()
-                DD.Dispose()
+                CB.Dispose()
                 oleDbDataAdapter.Dispose()
             End If
 
@@ -1785,14 +1775,14 @@ Public Class SQL2
                     SetRowValues(DT, dbType, tableName, True, New ArrayList(insertRow), guidField, "")
                 Next
 
-                Dim DD As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
-                DD.SetAllValues = False
-                DD.QuotePrefix = "`"
-                DD.QuoteSuffix = "`"
+                Dim CB As New System.Data.OleDb.OleDbCommandBuilder(oleDbDataAdapter)
+                CB.SetAllValues = False
+                CB.QuotePrefix = "`"
+                CB.QuoteSuffix = "`"
                 oleDbDataAdapter.ContinueUpdateOnError = True
-                oleDbDataAdapter.InsertCommand = DD.GetInsertCommand
-                oleDbDataAdapter.UpdateCommand = DD.GetUpdateCommand
-                oleDbDataAdapter.DeleteCommand = DD.GetDeleteCommand
+                oleDbDataAdapter.InsertCommand = CB.GetInsertCommand
+                oleDbDataAdapter.UpdateCommand = CB.GetUpdateCommand
+                oleDbDataAdapter.DeleteCommand = CB.GetDeleteCommand
                 countUpdates = oleDbDataAdapter.Update(DT)
                 DT.AcceptChanges()
 
@@ -1879,9 +1869,7 @@ Public Class SQL2
                     For Each tfd As Object In tableFields
                         tf = tfd
 
-                        Dim addField As Boolean
-                        addField = Not DT.Columns.Contains(tf.fieldName)
-                        If addField Then
+                        If Not DT.Columns.Contains(tf.fieldName) Then
                             AlterTable(tableName, tf)
                         End If
 
@@ -2028,9 +2016,7 @@ Public Class SQL2
                     For Each tfd As Object In tableFields
                         tf = tfd
 
-                        Dim addField As Boolean
-                        addField = Not DT.Columns.Contains(tf.fieldName)
-                        If addField Then
+                        If Not DT.Columns.Contains(tf.fieldName) Then
                             AlterTableAddColumn(tableName, tf)
                         End If
 
@@ -2125,8 +2111,8 @@ Public Class SQL2
                 If fieldName > "" Then
                     If fieldName.ToLower.IndexOf("date") > -1 Or fieldName.ToLower.IndexOf("timestamp") > -1 Then
                         If obj Is DBNull.Value OrElse obj = 0 Then
-                            Dim ZD As Date = #12/31/1899#
-                            obj = ZD
+                            Dim zeroDate As Date = #12/31/1899#
+                            obj = zeroDate
                         Else
                             obj = Converts.JulianToDate(CDbl(obj))
                         End If
@@ -2300,11 +2286,11 @@ Public Class SQL2
                 DA.UpdateCommand = CB.GetUpdateCommand
                 DA.DeleteCommand = CB.GetDeleteCommand
 
-                Dim p1 As String = String.Format("main.main.{0}", tableName)
-                Dim p2 As String = String.Format("main.{0}", tableName)
-                DA.InsertCommand.CommandText = Replace(DA.InsertCommand.CommandText, p1, p2)
-                DA.UpdateCommand.CommandText = Replace(DA.UpdateCommand.CommandText, p1, p2)
-                DA.DeleteCommand.CommandText = Replace(DA.DeleteCommand.CommandText, p1, p2)
+                Dim doubledName As String = String.Format("main.main.{0}", tableName)
+                Dim tableNameInMain As String = String.Format("main.{0}", tableName)
+                DA.InsertCommand.CommandText = Replace(DA.InsertCommand.CommandText, doubledName, tableNameInMain)
+                DA.UpdateCommand.CommandText = Replace(DA.UpdateCommand.CommandText, doubledName, tableNameInMain)
+                DA.DeleteCommand.CommandText = Replace(DA.DeleteCommand.CommandText, doubledName, tableNameInMain)
 
                 countUpdates = DA.Update(DT)
                 DT.AcceptChanges()

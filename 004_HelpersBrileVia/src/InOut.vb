@@ -177,7 +177,7 @@ Public Class InOut
         Dim i As Integer = 0
         Dim arr As Byte() = New Byte(CInt(streamLength - 1)) {}
         While i < streamLength
-            arr(i) = CType(binReader.ReadByte, Byte)
+            arr(i) = binReader.ReadByte
             i = i + 1
         End While
         Return arr

@@ -209,8 +209,8 @@ Public Class Converts
 
         Dim name As String
         Dim enumValue As Integer
-        For Each z As Object In enumValues
-            enumValue = CInt(z)
+        For Each item As Object In enumValues
+            enumValue = CInt(item)
             name = [Enum].GetName(CType(inEnum, Type), enumValue)
             ' A member named NotSet, in any case, is left out unless addNotSet is set. When it is
             ' kept, it gets an empty name.
@@ -226,11 +226,11 @@ Public Class Converts
     End Function
 
     Public Shared Function EnumToFileExtensions(ByVal inEnum As Object) As String()
-        Dim temp As String() = [Enum].GetNames(CType(inEnum, Type))
+        Dim names As String() = [Enum].GetNames(CType(inEnum, Type))
         ' Names keep GetNames order, and each gets a leading dot.
-        Dim result As String() = New String(temp.Length - 1) {}
-        For i As Integer = 0 To temp.Length - 1
-            result(i) = String.Format(".{0}", temp(i))
+        Dim result As String() = New String(names.Length - 1) {}
+        For i As Integer = 0 To names.Length - 1
+            result(i) = String.Format(".{0}", names(i))
         Next
         Return result
     End Function

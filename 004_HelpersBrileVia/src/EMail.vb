@@ -107,10 +107,10 @@ Public Class EMail
         ''' </summary>
         Public Sub New(ByVal _receiverTypeString As String, ByVal _name As String, ByVal _email As String)
             '' robimy to z EmailReceiverType Enum
-            For Each et As Integer In [Enum].GetValues(GetType(EmailReceiverType))
-                Dim te As EmailReceiverType = et
+            For Each value As Integer In [Enum].GetValues(GetType(EmailReceiverType))
+                Dim candidate As EmailReceiverType = value
                 Try
-                    If [Enum].GetName(GetType(EmailReceiverType), te).ToLower = _receiverTypeString.ToLower Then ReceiverType = te
+                    If [Enum].GetName(GetType(EmailReceiverType), candidate).ToLower = _receiverTypeString.ToLower Then ReceiverType = candidate
                 Catch ex As Exception
                     ReceiverType = EmailReceiverType.[To]
                 End Try

@@ -19,10 +19,10 @@ Public Class Data
         DS.RemotingFormat = SerializationFormat.Binary
         DS.SchemaSerializationMode = SchemaSerializationMode.IncludeSchema
 
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, DS)
+        binFormatter.Serialize(MS, DS)
         data = MS.ToArray
         DS.Clear()
         DS.Dispose()
@@ -43,11 +43,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, saltKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim DS As DataSet
             Dim MS As New MemoryStream(data)
-            DS = binReader.Deserialize(MS)
+            DS = binFormatter.Deserialize(MS)
             MS.Close()
             MS.Dispose()
 
@@ -114,10 +114,10 @@ Public Class Data
         DS.RemotingFormat = SerializationFormat.Binary
         DS.SchemaSerializationMode = SchemaSerializationMode.IncludeSchema
 
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, DS)
+        binFormatter.Serialize(MS, DS)
         data = MS.ToArray
         DS.Clear()
         DS.Dispose()
@@ -140,11 +140,11 @@ Public Class Data
                 data = Crypt.TripleDES.DecryptBuffer(data, saltKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim DS As DataSet
             Dim MS As New MemoryStream(data)
-            DS = binReader.Deserialize(MS)
+            DS = binFormatter.Deserialize(MS)
             MS.Close()
             MS.Dispose()
 
@@ -327,10 +327,10 @@ Public Class Data
 #Region "| Binary <- -> Generic |"
 
     Public Shared Function SerializeObject(Of T)(ByVal obj As T, ByVal crypted As Boolean, ByVal encryptionKey As String) As Byte()
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, obj)
+        binFormatter.Serialize(MS, obj)
         data = MS.ToArray
         MS.Flush()
         MS.Close()
@@ -350,11 +350,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, encryptionKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim obj As T
             Dim MS As New MemoryStream(data)
-            obj = binReader.Deserialize(MS)
+            obj = binFormatter.Deserialize(MS)
             MS.Flush()
             MS.Close()
             MS.Dispose()
@@ -368,10 +368,10 @@ Public Class Data
     End Function
 
     Public Shared Function SerializeList(Of T)(ByVal list As IList(Of T), ByVal crypted As Boolean, ByVal encryptionKey As String) As Byte()
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, list)
+        binFormatter.Serialize(MS, list)
         data = MS.ToArray
         MS.Flush()
         MS.Close()
@@ -391,11 +391,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, encryptionKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim obj As IList(Of T)
             Dim MS As New MemoryStream(data)
-            obj = binReader.Deserialize(MS)
+            obj = binFormatter.Deserialize(MS)
             MS.Flush()
             MS.Close()
             MS.Dispose()

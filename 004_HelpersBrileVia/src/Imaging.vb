@@ -141,11 +141,11 @@ Public Class Imaging
                 ms.Position = 0
                 ' A VB array bound is the last index, so Length - 1 gives exactly Length
                 ' bytes.
-                Dim mom(CInt(ms.Length - 1)) As Byte
-                ms.Read(mom, 0, CInt(ms.Length))
+                Dim bytes(CInt(ms.Length - 1)) As Byte
+                ms.Read(bytes, 0, CInt(ms.Length))
                 ms.Dispose()
                 ms.Close()
-                Return mom
+                Return bytes
             End Using
         End Using
     End Function

@@ -45,7 +45,6 @@ Public Class Converts
 
     Public Shared Function DateToJulian(inDate As Date) As Double
         Dim cc As Double
-        Dim ljd As Double
         Dim dD As Double
         Dim Jahr As Double
         Dim Monat As Double
@@ -69,8 +68,7 @@ Public Class Converts
         cc = 2 - Math.Floor(Jahr / 100) + Math.Floor(Jahr / 400)
         ' Julian days start at noon, hence the -1524.5. For 2000-01-01 12:00 the sum is 2452653 +
         ' 428 + 1.5 - 13 - 1524.5 = 2451545.
-        ljd = Math.Floor(1461 * (Jahr + 4716) / 4) + Math.Floor(153 * (Monat + 1) / 5) + dD + cc - 1524.5
-        Return ljd
+        Return Math.Floor(1461 * (Jahr + 4716) / 4) + Math.Floor(153 * (Monat + 1) / 5) + dD + cc - 1524.5
     End Function
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''

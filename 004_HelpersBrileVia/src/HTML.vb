@@ -175,8 +175,7 @@ Public Class HTML
         ' alt is also used as title through {1}. For example ImageTag("a.png", "Logo") gives <img
         ' src="a.png" alt="Logo" title="Logo" border="0" />.
         Dim pattern As String = "<img src=""{0}"" alt=""{1}"" title=""{1}"" border=""0""{2}{3} />"
-        Dim result As String = String.Format(pattern, m)
-        Return result
+        Return String.Format(pattern, m)
     End Function
 
 
@@ -189,8 +188,7 @@ Public Class HTML
         Dim m() As String = {href, _target, onClick, innerHTML}
         ' href and innerHTML are inserted as given, without encoding.
         Dim pattern As String = "<a href=""{0}"" target=""{1}""{2}>{3}</a>"
-        Dim result As String = String.Format(pattern, m)
-        Return result
+        Return String.Format(pattern, m)
     End Function
 
 

@@ -126,8 +126,7 @@ Public Class Data
         MS.Dispose()
 
         If crypted Then
-            data = Crypt.TripleDES.EncryptBuffer(data, saltKey)
-            Return data
+            Return Crypt.TripleDES.EncryptBuffer(data, saltKey)
         Else
             Return data
 
@@ -247,8 +246,7 @@ Public Class Data
         Dim xmls As New XmlSerializer(GetType(ArrayList), extraTypes)
         Dim XR As XmlReader = XmlReader.Create(New StringReader(serializedData))
         Try
-            Dim obj As Object = xmls.Deserialize(XR)
-            result = CType(obj, ArrayList)
+            result = CType(xmls.Deserialize(XR), ArrayList)
         Catch ex As Exception
             Throw
         Finally
@@ -316,7 +314,6 @@ Public Class Data
 
                 pro.SetValue(item, paramValue, Nothing)
             Catch ex As Exception
-                Dim EXP As String = ex.Message
             End Try
         Next
         Return item
@@ -362,8 +359,7 @@ Public Class Data
             Return obj
 
         Catch ex As Exception
-            Dim result As T = Nothing
-            Return result
+            Return Nothing
         End Try
     End Function
 
@@ -403,8 +399,7 @@ Public Class Data
             Return obj
 
         Catch ex As Exception
-            Dim l As New List(Of T)
-            Return l
+            Return New List(Of T)
         End Try
     End Function
 
@@ -440,18 +435,15 @@ Public Class Data
             XR = New XmlTextReader(SR)
             XR.DtdProcessing = DtdProcessing.Prohibit
 
-            Dim result As T = DirectCast(serializer.Deserialize(XR), T)
-
-            Return result
+            Return DirectCast(serializer.Deserialize(XR), T)
 
         Catch ex As Exception
-            Dim zz As String = ex.Message
         Finally
             If SR IsNot Nothing Then SR.Close()
             If XR IsNot Nothing Then XR.Close()
         End Try
 
-        Return CType(Nothing, T)
+        Return Nothing
     End Function
 
 #End Region

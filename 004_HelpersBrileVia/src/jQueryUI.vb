@@ -353,7 +353,6 @@ Public Class jQueryUI
         Public Shared Sub ShowInfoBox(ByVal html As String, ByVal type As InfoBoxType, ByVal url As String, ByVal timeout As Double, ByVal registerWithScriptManager As Boolean)
             ' timeout is given in seconds and sent in milliseconds, so 2.5 becomes 2500.
             Dim _scriptString As New StringBuilder
-            Dim _crlf As String = Environment.NewLine
             ' The doubled braces are literal braces for String.Format.
             Const _replacePattern As String = "$(function(){{showInfobox('{0}', {1}, '{2}', {3})}});"
             Dim args As String() = {HttpUtility.JavaScriptStringEncode(html), CStr(CInt(type)), HttpUtility.JavaScriptStringEncode(url), CStr(timeout * 1000)}

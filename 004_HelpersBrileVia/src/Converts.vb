@@ -45,7 +45,6 @@ Public Class Converts
 
     Public Shared Function DateToJulian(inDate As Date) As Double
         Dim cc As Double
-        Dim ljd As Double
         Dim dD As Double
         Dim Jahr As Double
         Dim Monat As Double
@@ -69,8 +68,7 @@ Public Class Converts
         cc = 2 - Math.Floor(Jahr / 100) + Math.Floor(Jahr / 400)
         ' Julian days start at noon, hence the -1524.5. For 2000-01-01 12:00 the sum is 2452653 +
         ' 428 + 1.5 - 13 - 1524.5 = 2451545.
-        ljd = Math.Floor(1461 * (Jahr + 4716) / 4) + Math.Floor(153 * (Monat + 1) / 5) + dD + cc - 1524.5
-        Return ljd
+        Return Math.Floor(1461 * (Jahr + 4716) / 4) + Math.Floor(153 * (Monat + 1) / 5) + dD + cc - 1524.5
     End Function
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -209,8 +207,8 @@ Public Class Converts
 
         Dim name As String
         Dim enumValue As Integer
-        For Each z As Object In enumValues
-            enumValue = CInt(z)
+        For Each item As Object In enumValues
+            enumValue = CInt(item)
             name = [Enum].GetName(CType(inEnum, Type), enumValue)
             ' A member named NotSet, in any case, is left out unless addNotSet is set. When it is
             ' kept, it gets an empty name.
@@ -226,11 +224,11 @@ Public Class Converts
     End Function
 
     Public Shared Function EnumToFileExtensions(ByVal inEnum As Object) As String()
-        Dim temp As String() = [Enum].GetNames(CType(inEnum, Type))
+        Dim names As String() = [Enum].GetNames(CType(inEnum, Type))
         ' Names keep GetNames order, and each gets a leading dot.
-        Dim result As String() = New String(temp.Length - 1) {}
-        For i As Integer = 0 To temp.Length - 1
-            result(i) = String.Format(".{0}", temp(i))
+        Dim result As String() = New String(names.Length - 1) {}
+        For i As Integer = 0 To names.Length - 1
+            result(i) = String.Format(".{0}", names(i))
         Next
         Return result
     End Function

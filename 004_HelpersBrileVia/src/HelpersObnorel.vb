@@ -19,10 +19,10 @@ Public Class Data
         DS.RemotingFormat = SerializationFormat.Binary
         DS.SchemaSerializationMode = SchemaSerializationMode.IncludeSchema
 
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, DS)
+        binFormatter.Serialize(MS, DS)
         data = MS.ToArray
         DS.Clear()
         DS.Dispose()
@@ -43,11 +43,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, saltKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim DS As DataSet
             Dim MS As New MemoryStream(data)
-            DS = binReader.Deserialize(MS)
+            DS = binFormatter.Deserialize(MS)
             MS.Close()
             MS.Dispose()
 
@@ -114,10 +114,10 @@ Public Class Data
         DS.RemotingFormat = SerializationFormat.Binary
         DS.SchemaSerializationMode = SchemaSerializationMode.IncludeSchema
 
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, DS)
+        binFormatter.Serialize(MS, DS)
         data = MS.ToArray
         DS.Clear()
         DS.Dispose()
@@ -126,8 +126,7 @@ Public Class Data
         MS.Dispose()
 
         If crypted Then
-            data = Crypt.TripleDES.EncryptBuffer(data, saltKey)
-            Return data
+            Return Crypt.TripleDES.EncryptBuffer(data, saltKey)
         Else
             Return data
 
@@ -140,11 +139,11 @@ Public Class Data
                 data = Crypt.TripleDES.DecryptBuffer(data, saltKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim DS As DataSet
             Dim MS As New MemoryStream(data)
-            DS = binReader.Deserialize(MS)
+            DS = binFormatter.Deserialize(MS)
             MS.Close()
             MS.Dispose()
 
@@ -247,8 +246,7 @@ Public Class Data
         Dim xmls As New XmlSerializer(GetType(ArrayList), extraTypes)
         Dim XR As XmlReader = XmlReader.Create(New StringReader(serializedData))
         Try
-            Dim obj As Object = xmls.Deserialize(XR)
-            result = CType(obj, ArrayList)
+            result = CType(xmls.Deserialize(XR), ArrayList)
         Catch ex As Exception
             Throw
         Finally
@@ -316,7 +314,6 @@ Public Class Data
 
                 pro.SetValue(item, paramValue, Nothing)
             Catch ex As Exception
-                Dim EXP As String = ex.Message
             End Try
         Next
         Return item
@@ -327,10 +324,10 @@ Public Class Data
 #Region "| Binary <- -> Generic |"
 
     Public Shared Function SerializeObject(Of T)(ByVal obj As T, ByVal crypted As Boolean, ByVal encryptionKey As String) As Byte()
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, obj)
+        binFormatter.Serialize(MS, obj)
         data = MS.ToArray
         MS.Flush()
         MS.Close()
@@ -350,11 +347,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, encryptionKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim obj As T
             Dim MS As New MemoryStream(data)
-            obj = binReader.Deserialize(MS)
+            obj = binFormatter.Deserialize(MS)
             MS.Flush()
             MS.Close()
             MS.Dispose()
@@ -362,16 +359,15 @@ Public Class Data
             Return obj
 
         Catch ex As Exception
-            Dim result As T = Nothing
-            Return result
+            Return Nothing
         End Try
     End Function
 
     Public Shared Function SerializeList(Of T)(ByVal list As IList(Of T), ByVal crypted As Boolean, ByVal encryptionKey As String) As Byte()
-        Dim binReader As New BinaryFormatter
+        Dim binFormatter As New BinaryFormatter
         Dim data As Byte()
         Dim MS As New MemoryStream
-        binReader.Serialize(MS, list)
+        binFormatter.Serialize(MS, list)
         data = MS.ToArray
         MS.Flush()
         MS.Close()
@@ -391,11 +387,11 @@ Public Class Data
                 data = Crypt.NinjaToolsXWCG.DecryptBuffer(data, encryptionKey)
             End If
 
-            Dim binReader As New BinaryFormatter
+            Dim binFormatter As New BinaryFormatter
 
             Dim obj As IList(Of T)
             Dim MS As New MemoryStream(data)
-            obj = binReader.Deserialize(MS)
+            obj = binFormatter.Deserialize(MS)
             MS.Flush()
             MS.Close()
             MS.Dispose()
@@ -403,8 +399,7 @@ Public Class Data
             Return obj
 
         Catch ex As Exception
-            Dim l As New List(Of T)
-            Return l
+            Return New List(Of T)
         End Try
     End Function
 
@@ -440,18 +435,15 @@ Public Class Data
             XR = New XmlTextReader(SR)
             XR.DtdProcessing = DtdProcessing.Prohibit
 
-            Dim result As T = DirectCast(serializer.Deserialize(XR), T)
-
-            Return result
+            Return DirectCast(serializer.Deserialize(XR), T)
 
         Catch ex As Exception
-            Dim zz As String = ex.Message
         Finally
             If SR IsNot Nothing Then SR.Close()
             If XR IsNot Nothing Then XR.Close()
         End Try
 
-        Return CType(Nothing, T)
+        Return Nothing
     End Function
 
 #End Region

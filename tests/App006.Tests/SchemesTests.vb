@@ -45,7 +45,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job1_ListsPagesAndFiltersByIndexAndAgent()
+    Public Sub ListsPagesAndFiltersByIndexAndAgent()
         Dim b = Open("Q6L")
         Dim guids = Enumerable.Range(1, 25).Select(Function(i) Db.AddScheme(String.Format("Q6L {0:00}", i), "q6lphone" & i)).ToList
         Db.SaveRow("ninja_agents", New Dictionary(Of String, Object) From {{"GUID", "a006a006a006a006a006a006a006a007"}, {"Active", 1}, {"IsSuperAdmin", 0}, {"Rights", ""}, {"Schemes", guids(2) & ";" & guids(3)},
@@ -72,7 +72,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job2_AddsAndEditsAScheme()
+    Public Sub AddsAndEditsAScheme()
         Dim b = Open("Q6A")
         b.Get(PagePath, "alphaIndex=Q6A")
         b.Click("btn_InitInsert")
@@ -93,7 +93,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job2_RefusesEachBadInputWithItsMessage()
+    Public Sub RefusesEachBadInputWithItsMessage()
         Dim b = Open("Q6C")
         Db.AddScheme("Q6C taken", "q6ctaken")
         b.Get(PagePath, "alphaIndex=Q6C")
@@ -117,7 +117,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job2_DescriptionAndSetupTemplateStayTextInThePageAndItsScripts()
+    Public Sub DescriptionAndSetupTemplateStayTextInThePageAndItsScripts()
         Dim b = Open("Q6X")
         Dim guid = Db.AddScheme("Q6X <b>""it's""</b>", "q6xphone")
         Db.Execute("UPDATE ninja_schemes SET SetupTemplate='6.7''12</script>' WHERE GUID='" & guid & "'")
@@ -131,7 +131,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job3_DeletesRestoresAndRemoves()
+    Public Sub DeletesRestoresAndRemoves()
         Dim b = Open("Q6D")
         Dim guid = Db.AddScheme("Q6D one", "q6done")
         b.Get(PagePath, "alphaIndex=Q6D")
@@ -149,7 +149,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job4_DuplicatesParamsGroupsAndAccounts()
+    Public Sub DuplicatesParamsGroupsAndAccounts()
         Dim b = Open("Q6U")
         For method As Integer = 1 To 3
             Dim source = Db.AddScheme("Q6U " & method, "q6uphone" & method)
@@ -168,7 +168,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job5_ExportsCopiesGuidAndSendsMessage()
+    Public Sub ExportsCopiesGuidAndSendsMessage()
         Dim b = Open("Q6E")
         Dim guid = Db.AddScheme("Q6E one", "q6eone")
         b.Get(PagePath, "alphaIndex=Q6E")
@@ -187,7 +187,7 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub Job6_LicenceTurnsOnBrandsPollReloadEchoAndColumns()
+    Public Sub LicenceTurnsOnBrandsPollReloadEchoAndColumns()
         Dim listener As New HttpListener
         Dim port As Integer = 18000 + New Random().Next(1000)
         listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", port))

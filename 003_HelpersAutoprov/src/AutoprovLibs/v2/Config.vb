@@ -36,7 +36,7 @@ Namespace Global.AutoprovLibs.v2
             Dim configPath As String = GetConfigFilePath()
 
             Dim failed As Boolean = False
-            Dim seccess As Boolean = True
+            Dim success As Boolean = True
 
             ' Reads the file only when nothing is cached yet or a fresh read is forced. Otherwise
             ' the cached object is reused.
@@ -46,7 +46,7 @@ Namespace Global.AutoprovLibs.v2
                     failed = True
                     ' A missing file skips the backup step and falls back to defaults, which are
                     ' then written to this path.
-                    seccess = False
+                    success = False
                 Else
                     'read file
                     Try
@@ -65,7 +65,7 @@ Namespace Global.AutoprovLibs.v2
 
             ' Runs on every call where the file was not found missing, including cache hits. A
             ' file that failed to parse is still copied.
-            If seccess Then
+            If success Then
                 'create backup file
                 Dim backupFilePath As String = String.Format("{0}.bkp.ini", configPath.Substring(0, configPath.LastIndexOf(".")))
 
